@@ -1,0 +1,11 @@
+namespace omron.contracts.enums
+{
+    /// <summary>
+    /// Kind of reactive power used with CosPhi.
+    /// </summary>
+    public enum CosPhiArt
+    {
+        Induktiv,
+        Kapazitiv
+    }
+}

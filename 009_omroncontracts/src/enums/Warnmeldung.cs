@@ -1,0 +1,13 @@
+namespace omron.contracts.enums
+{
+    /// <summary>
+    /// Warnings shown in the user interface.
+    /// </summary>
+    public enum Warnmeldung
+    {
+        KeineAuslegungMoeglich,
+        VerschaltungFehlerhaft,
+        VerschaltungOptimal,
+        DuennschichtModul
+    }
+}

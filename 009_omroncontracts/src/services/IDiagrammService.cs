@@ -1,0 +1,12 @@
+using omron.contracts.models;
+
+namespace omron.contracts.services
+{
+    /// <summary>
+    /// Provides the diagram model.
+    /// </summary>
+    public interface IDiagrammService
+    {
+        IDiagrammM GetModel();
+    }
+}

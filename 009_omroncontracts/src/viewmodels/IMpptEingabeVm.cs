@@ -1,0 +1,28 @@
+using System.ComponentModel;
+using omron.contracts.models;
+
+namespace omron.contracts.viewmodels
+{
+  /// <summary>
+  /// Called with the MPP tracker number when the wiring of that tracker is to be redone.
+  /// </summary>
+  public delegate void NachverschaltenDelegate(int p_Nummer);
+
+  /// <summary>
+  /// Input of one MPP tracker: strings, module count and module field, with the number limited by
+  /// MpptNummerMax.
+  /// </summary>
+  public interface IMpptEingabeVm : INotifyPropertyChanged
+  {
+    string Strang { get; set; }
+    string ModuleAnzahl { get; set; }
+    string Modulfeld { get; set; }
+    int MpptNummer { get; set; }
+    int MpptNummerMax { get; }
+
+    void SetModel(IMpptEingabeM p_MpptEingabeM);
+    IMpptEingabeM GetModel();
+
+    NachverschaltenDelegate Nachverschalten { get; set; }
+  }
+}

@@ -1,0 +1,63 @@
+using System.ComponentModel;
+using System.Linq.Expressions;
+using omron.contracts.localization;
+
+namespace omron.generator.localization
+{
+	public class TranslationData : INotifyPropertyChanged, ITranslationData
+	{
+		private string m_Key;
+
+		public object Value
+		{
+			get { return TranslationManager.Instance.Translate(this.m_Key); }
+		}
+
+		public string Key
+		{
+			get { return this.m_Key; }
+			set
+			{
+				this.m_Key = value;
+				this.RaisePropertyChanged(() => this.Key);
+				// Value is derived from the key, so bound views must be told it changed too.
+				this.RaisePropertyChanged(() => this.Value);
+			}
+		}
+
+		public TranslationData()
+			: this(string.Empty)
+		{
+
+		}
+
+		public TranslationData(string p_Key)
+		{
+			this.m_Key = p_Key;
+			TranslationManager.LanguageChanged += new TranslationManager.LanguageChangedHandler(this.TranslationManager_LanguageChanged);
+		}
+
+		private void TranslationManager_LanguageChanged()
+		{
+			this.RaisePropertyChanged(() => this.Value);
+		}
+
+		#region INotifyPropertyChanged Members
+		public event PropertyChangedEventHandler PropertyChanged;
+
+		protected virtual void RaisePropertyChanged(string p_PropertyName)
+		{
+			if (this.PropertyChanged != null)
+				this.PropertyChanged(this, new PropertyChangedEventArgs(p_PropertyName));
+		}
+
+		protected virtual void RaisePropertyChanged<T>(Expression<System.Func<T>> p_PropertyExpression)
+		{
+			// The expression body must be a direct member access such as () => this.Value;
+			// otherwise the cast gives null and reading its name throws.
+			MemberExpression l_MemberExpression = p_PropertyExpression.Body as MemberExpression;
+			this.RaisePropertyChanged(l_MemberExpression.Member.Name);
+		}
+		#endregion
+	}
+}

@@ -1,0 +1,13 @@
+namespace Galnelio.WetterdatenSynthese.Interface.Haeufigkeiten
+{
+    /// <summary>
+    /// Die Parameter für das Haeutigkeitsverfahren.
+    /// </summary>
+    public interface IHaeufigkeitenParameter : IParameter
+    {
+        /// <summary>
+        /// Maximale Einstrahlung.
+        /// </summary>
+        int MaximaleEinstrahlung { get; set; }
+    }
+}

@@ -1,0 +1,13 @@
+namespace Galnelio.WetterdatenSynthese.Interface
+{
+    /// <summary>
+    /// Die Rückgabe der temperaturspezifische Parameter.
+    /// </summary>
+    public interface IRueckgabe
+    {
+        /// <summary>
+        /// Die Temperaturwerte.
+        /// </summary>
+        double[] Temperatur { get; set; }
+    }
+}

@@ -1,0 +1,13 @@
+namespace Galnelio.WetterdatenSynthese.Interface
+{
+    /// <summary>
+    /// Rohdaten Schnittstelle.
+    /// </summary>
+    public interface IUebergabe
+    {
+        /// <summary>
+        /// Die Rohdaten.
+        /// </summary>
+        IRohdaten Rohdaten { get; set; }
+    }
+}

@@ -1,0 +1,210 @@
+using Galnelio.WetterdatenSynthese.Data;
+using Galnelio.WetterdatenSynthese.Data.Zeitschritte;
+using Galnelio.WetterdatenSynthese.GeneigteEbene;
+using Galnelio.WetterdatenSynthese.Interface;
+using Galnelio.WetterdatenSynthese.Interface.Zeitschritte;
+using System;
+using System.Collections.Generic;
+using System.Runtime.CompilerServices;
+
+namespace Galnelio.WetterdatenSynthese
+{
+    public static class Zeitschritte
+    {
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        [Obsolete("Bitte nicht mehr benutzen")]
+        public static IZeitschritteRueckgabe GetZeitschritteStunden(IZeitschritteUebergabe p_ZeitschrittenUebergabe)
+        {
+            ZeitschritteRueckgabe rueckgabe = new ZeitschritteRueckgabe();
+            // This array is replaced inside the internal overload, which sizes Temperatur to the
+            // Perez result.
+            rueckgabe.Temperatur = new double[8760];
+
+            GetZeitschritteStunden(rueckgabe, p_ZeitschrittenUebergabe);
+
+            return rueckgabe;
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        internal static IZeitschritteRueckgabe GetZeitschritteStunden(IZeitschritteRueckgabe p_ZeitschritteRueckgabe, IZeitschritteUebergabe p_ZeitschrittenUebergabe)
+        {
+            // The cast throws InvalidCastException if the hourly data comes back as another type.
+            Diffus_Fraction_DataList Sim = (Diffus_Fraction_DataList)Stundenwerte.getStundenWerteEinstahlungHorizontal(p_ZeitschrittenUebergabe);
+
+            double[] Einstr = new double[Sim.StundenWerte.Count];
+            for (int i = 0; i < Sim.StundenWerte.Count; i++)
+            {
+                // The horizontal global values are multiplied by 1000 before they go to the
+                // temperature model. The minute path applies the same factor.
+                Einstr[i] = Sim.StundenWerte[i].G_G_hor_global * 1000;
+            }
+
+            double[] x = (double[])Stundenwerte.UmgebungsTemperaturStundenWerte(p_ZeitschrittenUebergabe.Rohdaten.Temperaturwerte, p_ZeitschrittenUebergabe.Rohdaten.Einstrahlungsdaten, Einstr, p_ZeitschrittenUebergabe.ZeitschritteParameter.Temperaturzone, p_ZeitschrittenUebergabe.Rohdaten.Breitengrad, p_ZeitschrittenUebergabe.Rohdaten.Laengengrad, Sim.E_G_hor_day_global, Sim.E_G_clear_hor_day_global);
+
+            List<Einstrahlungsdaten> Einstrahlungsdaten = Umerechnung.Perez(p_ZeitschrittenUebergabe, Sim);
+
+            p_ZeitschritteRueckgabe.DiffusSchiefeEbende = new double[Einstrahlungsdaten.Count];
+            p_ZeitschritteRueckgabe.GesamtSchiefeEbende = new double[Einstrahlungsdaten.Count];
+            p_ZeitschritteRueckgabe.RefkletiertSchiefeEbende = new double[Einstrahlungsdaten.Count];
+            p_ZeitschritteRueckgabe.Temperatur = new double[Einstrahlungsdaten.Count];
+            // The temperature is matched to the irradiance by index, so x must be at least as long
+            // as the Perez result.
+            for (int i = 0; i < Einstrahlungsdaten.Count; i++)
+            {
+                // Each value is multiplied by 1000 as it is copied, so all three irradiance series
+                // are 1000 times the Perez values.
+                p_ZeitschritteRueckgabe.DiffusSchiefeEbende[i] = Einstrahlungsdaten[i].DiffusSchiefeEbende * 1000;
+                p_ZeitschritteRueckgabe.GesamtSchiefeEbende[i] = Einstrahlungsdaten[i].GesamtSchiefeEbende * 1000;
+                p_ZeitschritteRueckgabe.RefkletiertSchiefeEbende[i] = Einstrahlungsdaten[i].RefkletiertSchiefeEbende * 1000;
+                p_ZeitschritteRueckgabe.Temperatur[i] = x[i];
+            }
+
+            return p_ZeitschritteRueckgabe;
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        internal static IZeitschritteRueckgabe GetZeitschritteMinuten(IZeitschritteRueckgabe p_ZeitschritteRueckgabe, IZeitschritteUebergabe p_ZeitschrittenUebergabe)
+        {
+            Diffus_Fraction_DataList Sim = (Diffus_Fraction_DataList)Stundenwerte.getStundenWerteEinstahlungHorizontal(p_ZeitschrittenUebergabe);
+
+            List<Minuten_Strahlungssynthese.StuendlicheMinuten_Data> Minuten = MinutenWerte.getMinutenWerteEinstahlungHorizontal(p_ZeitschrittenUebergabe, Sim.StundenWerte);
+
+            double[] Einstr = new double[Sim.StundenWerte.Count];
+            for (int i = 0; i < Sim.StundenWerte.Count; i++)
+            {
+                Einstr[i] = Sim.StundenWerte[i].G_G_hor_global * 1000;
+            }
+
+            double[] x = (double[])Stundenwerte.UmgebungsTemperaturStundenWerte(p_ZeitschrittenUebergabe.Rohdaten.Temperaturwerte, p_ZeitschrittenUebergabe.Rohdaten.Einstrahlungsdaten, Einstr, p_ZeitschrittenUebergabe.ZeitschritteParameter.Temperaturzone, p_ZeitschrittenUebergabe.Rohdaten.Breitengrad, p_ZeitschrittenUebergabe.Rohdaten.Laengengrad, Sim.E_G_hor_day_global, Sim.E_G_clear_hor_day_global);
+
+            int j = 0;
+            // 525600 = 8760 hours * 60. Each hourly temperature is repeated unchanged for all 60
+            // minutes of its hour, so x must hold at least 8760 values.
+            double[] TemperaturMinuten = new double[525600];
+
+            for (int h = 0; h < 8760; h++)
+            {
+                for (int i = 0; i < 60; i++)
+                {
+                    TemperaturMinuten[j] = x[h];
+                    j++;
+                }
+            }
+
+            List<Einstrahlungsdaten> Einstrahlungsdaten = Umerechnung.Perez(p_ZeitschrittenUebergabe, Minuten);
+
+            p_ZeitschritteRueckgabe.DiffusSchiefeEbende = new double[Einstrahlungsdaten.Count];
+            p_ZeitschritteRueckgabe.GesamtSchiefeEbende = new double[Einstrahlungsdaten.Count];
+            p_ZeitschritteRueckgabe.RefkletiertSchiefeEbende = new double[Einstrahlungsdaten.Count];
+            p_ZeitschritteRueckgabe.Temperatur = new double[Einstrahlungsdaten.Count];
+
+            // TemperaturMinuten has a fixed length, so this loop assumes the Perez result has no
+            // more than 525600 entries.
+            for (int i = 0; i < Einstrahlungsdaten.Count; i++)
+            {
+                // Unlike the hourly path, these values are copied without the factor 1000.
+                p_ZeitschritteRueckgabe.DiffusSchiefeEbende[i] = Einstrahlungsdaten[i].DiffusSchiefeEbende;
+                p_ZeitschritteRueckgabe.GesamtSchiefeEbende[i] = Einstrahlungsdaten[i].GesamtSchiefeEbende;
+                p_ZeitschritteRueckgabe.RefkletiertSchiefeEbende[i] = Einstrahlungsdaten[i].RefkletiertSchiefeEbende;
+                p_ZeitschritteRueckgabe.Temperatur[i] = TemperaturMinuten[i];
+            }
+
+            return p_ZeitschritteRueckgabe;
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        internal static IZeitschritteRueckgabe GetZeitschritteFuenfZehnMinuten(IZeitschritteRueckgabe p_ZeitschritteRueckgabe, IZeitschritteUebergabe p_ZeitschrittenUebergabe)
+        {
+            // The minute series is built into this separate object, and only its 15-minute
+            // averages go into the caller's object, so the caller never holds the 525600-entry
+            // arrays.
+            IZeitschritteRueckgabe isitzeitschritt = ZeitschritteRueckgabe.Create();
+            // 35040 is 525600 minutes / 15, one slot per quarter hour of a 365-day year. A longer
+            // minute series would run j past the end of these arrays.
+            p_ZeitschritteRueckgabe.DiffusSchiefeEbende = new double[35040];
+            p_ZeitschritteRueckgabe.GesamtSchiefeEbende = new double[35040];
+            p_ZeitschritteRueckgabe.Temperatur = new double[35040];
+            p_ZeitschritteRueckgabe.RefkletiertSchiefeEbende = new double[35040];
+
+            GetZeitschritteMinuten(isitzeitschritt, p_ZeitschrittenUebergabe);
+
+            int j = 0;
+            int b = 0;
+
+            double Tempsum = 0;
+            double Refsum = 0;
+            double GesamsschiefeSum = 0;
+            double Diffusschiefesum = 0;
+            for (int i = 0; i < isitzeitschritt.GesamtSchiefeEbende.GetLength(0); i++)
+            {
+                b++;
+
+                Tempsum += isitzeitschritt.Temperatur[i];
+                GesamsschiefeSum += isitzeitschritt.GesamtSchiefeEbende[i];
+                Diffusschiefesum += isitzeitschritt.DiffusSchiefeEbende[i];
+                Refsum += isitzeitschritt.RefkletiertSchiefeEbende[i];
+
+                // The last minute always closes a block, even an incomplete one, and that block is
+                // still divided by 15. b is reset here, so when the last minute also completes a
+                // full block, the b == 15 branch below does not write it a second time.
+                if (i == isitzeitschritt.GesamtSchiefeEbende.GetLength(0) - 1)
+                {
+                    p_ZeitschritteRueckgabe.Temperatur[j] = (double)Tempsum / 15;
+                    p_ZeitschritteRueckgabe.DiffusSchiefeEbende[j] = (double)Diffusschiefesum / 15;
+                    p_ZeitschritteRueckgabe.GesamtSchiefeEbende[j] = (double)GesamsschiefeSum / 15;
+                    p_ZeitschritteRueckgabe.RefkletiertSchiefeEbende[j] = (double)Refsum / 15;
+                    b = 0;
+                    Tempsum = 0;
+                    GesamsschiefeSum = 0;
+                    Diffusschiefesum = 0;
+                    Refsum = 0;
+                    j++;
+                }
+                // Every 15th minute closes a block. Example: minutes 0 to 14 fill slot 0, and
+                // minute 15 starts slot 1.
+                if (b == 15)
+                {
+                    p_ZeitschritteRueckgabe.Temperatur[j] = (double)Tempsum / 15;
+                    p_ZeitschritteRueckgabe.DiffusSchiefeEbende[j] = (double)Diffusschiefesum / 15;
+                    p_ZeitschritteRueckgabe.GesamtSchiefeEbende[j] = (double)GesamsschiefeSum / 15;
+                    p_ZeitschritteRueckgabe.RefkletiertSchiefeEbende[j] = (double)Refsum / 15;
+                    b = 0;
+                    Tempsum = 0;
+                    GesamsschiefeSum = 0;
+                    Diffusschiefesum = 0;
+                    Refsum = 0;
+                    j++;
+                }
+                else
+                {
+                    continue;
+                }
+            }
+
+            return p_ZeitschritteRueckgabe;
+        }
+
+        [MethodImpl(MethodImplOptions.NoInlining)]
+        internal static double GetJahreSumme(IZeitschritteRueckgabe p_ZeitschritteRueckgabe)
+        {
+            double summgesamt = 0;
+
+            if (p_ZeitschritteRueckgabe != null)
+            {
+                double[] werte = p_ZeitschritteRueckgabe.GesamtSchiefeEbende;
+                for (int i = 0; i < werte.Length; i++)
+                {
+                    double kwhfloat = (double)werte[i];
+                    summgesamt = summgesamt + kwhfloat;
+                }
+                // The division by 1000 is the only step applied to the sum, so its unit is the
+                // series' unit divided by 1000.
+                return summgesamt / 1000; ;
+            }
+            else
+            {
+                return summgesamt / 1000;
+            }
+        }
+    }
+}
