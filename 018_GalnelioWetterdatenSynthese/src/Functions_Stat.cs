@@ -123,6 +123,26 @@ namespace Galnelio.WetterdatenSynthese
 			return result;
 		}
 
+		/// <summary>
+		/// Natürlicher Logarithmus der Gammafunktion für xx &gt; 0 (Lanczos-Näherung, Fehler unter 2e-10).
+		/// </summary>
+		[MethodImpl(MethodImplOptions.NoInlining)]
+		internal static double gammln(double xx)
+		{
+			double[] koeffizienten = { 76.18009172947146, -86.50532032941677, 24.01409824083091, -1.231739572450155, 0.1208650973866179e-2, -0.5395239384953e-5 };
+			double x = xx;
+			double y = xx;
+			double tmp = x + 5.5;
+			tmp -= (x + 0.5) * Logarithmus(tmp);
+			double reihe = 1.000000000190015;
+			for (int j = 0; j < koeffizienten.Length; j++)
+			{
+				y += 1.0;
+				reihe += koeffizienten[j] / y;
+			}
+			return -tmp + Logarithmus(2.5066282746310005 * reihe / x);
+		}
+
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		internal static double gasdev()
 		{
@@ -155,14 +175,14 @@ namespace Galnelio.WetterdatenSynthese
 			}
 			// Heap-style ordering. The first phase shrinks links to build the heap, and the second
 			// moves the top element to rechts and shrinks that end.
-			int links = (int)Aufrunden((anzahl - 1) / 2) + 1;
+			int links = anzahl / 2;
 			int rechts = anzahl - 1;
 			int durchlauf = 1;
 			while (durchlauf <= 10000)
 			{
 				int indexWert;
 				double wert;
-				if (links > 1)
+				if (links > 0)
 				{
 					links--;
 					indexWert = indizes[links];
@@ -172,17 +192,17 @@ namespace Galnelio.WetterdatenSynthese
 				{
 					indexWert = indizes[rechts];
 					wert = p_ar1_series1[indexWert];
-					indizes[rechts] = indizes[1];
+					indizes[rechts] = indizes[0];
 					rechts--;
-					if (rechts == 1)
+					if (rechts == 0)
 					{
-						indizes[1] = indexWert;
+						indizes[0] = indexWert;
 						return indizes;
 					}
 				}
 				int i = links;
-				int j = links * 2;
-				while (j < rechts)
+				int j = links * 2 + 1;
+				while (j <= rechts)
 				{
 					if (j < rechts && p_ar1_series1[indizes[j]] < p_ar1_series1[indizes[j + 1]])
 					{
@@ -192,7 +212,7 @@ namespace Galnelio.WetterdatenSynthese
 					{
 						indizes[i] = indizes[j];
 						i = j;
-						j++;
+						j = j * 2 + 1;
 					}
 					else
 					{

@@ -80,7 +80,7 @@ namespace Galnelio.WetterdatenSynthese
                     maxTemperatur = u[iAuswertung];
                 }
 
-                if (Perez[iAuswertung].GesamtSchiefeEbende > p_HaeufigkeitenUebergabe.HaeufigkeitenParameter.MaximaleEinstrahlung)
+                if (Perez[iAuswertung].GesamtSchiefeEbende * 1000d > p_HaeufigkeitenUebergabe.HaeufigkeitenParameter.MaximaleEinstrahlung - 1)
                 {
                     p_HaeufigkeitenRueckgabe.Einstrahlungshaeufigkeit[p_HaeufigkeitenUebergabe.HaeufigkeitenParameter.MaximaleEinstrahlung - 1]++;
                     p_HaeufigkeitenRueckgabe.Temperatur[p_HaeufigkeitenUebergabe.HaeufigkeitenParameter.MaximaleEinstrahlung - 1] += u[iAuswertung];

@@ -86,12 +86,10 @@ namespace Galnelio.WetterdatenSynthese.ClearnessIndex
 
             for (int i = 0; i < 24; i++)
             {
-                // Unlike the generator, this passes the hourly extraterrestrial value without the
-                // factor 1000.
                 Clear_Sky_Stuendlich_Data Hourly_Clear_Sky_Data = Clear_Sky.Clear_Sky_Stuendlich
                                                                 (p_Truebungszone, p_TruebungFourier, p_HoeheNN,
                                                                 (Clearnessindex_Stuendlich.SonnenStand[i]).Sonnenhoeh, p_Tag,
-                                                                Clearnessindex_Stuendlich.ExtraTerrestrischeHorizontalStahlung[i]);
+                                                                Clearnessindex_Stuendlich.ExtraTerrestrischeHorizontalStahlung[i] * 1000);
 
                 if (Hourly_Clear_Sky_Data.kh_max_global_Unkorregiert > 0)
                 {
@@ -173,8 +171,7 @@ namespace Galnelio.WetterdatenSynthese.ClearnessIndex
             for (int i = 0; i < 24; i++)
             {
                 double Sonnenhoehe = SonnenStand.Berechnung(p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, p_Tag, i + 1).Sonnenhoeh;
-                // Scaled by 1000 before passing to the clear-sky routine, unlike the call in the
-                // caller.
+                // Scaled by 1000 before passing to the clear-sky routine, which works in W/m².
                 double Luftweg_extraterrestrische_Strahlung = extraterrestrischen_Horizontalstrahlung.BerechneStundenwert(Sonnenhoehe, p_Tag) * 1000;
                 Clear_Sky_Stuendlich_Data tmpClear_Sky_Stuendlich_Data = Clear_Sky.Clear_Sky_Stuendlich((Truebungszone)p_Truebungszone,
                                                                 (FourierKoeffizienten)p_TruebungFourier, p_HoeheNN, Sonnenhoehe, p_Tag, Luftweg_extraterrestrische_Strahlung);

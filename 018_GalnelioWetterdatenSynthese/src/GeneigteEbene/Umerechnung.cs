@@ -158,10 +158,14 @@ namespace Galnelio.WetterdatenSynthese.GeneigteEbene
                                   p_Diffus_Fraction.StundenWerte[j].Sonnenstand.Azimut,
                                   p_HaeufigkeitenUebergabe.HaeufigkeitenParameter.Ausrichtung,
                                   p_HaeufigkeitenUebergabe.HaeufigkeitenParameter.Neigung,
-                                  p_Diffus_Fraction.StundenWerte[j].G_dir_hor_global,
-                                  p_Diffus_Fraction.StundenWerte[j].G_diff_hor_global,
+                                  p_Diffus_Fraction.StundenWerte[j].G_dir_hor_global * 1000,
+                                  p_Diffus_Fraction.StundenWerte[j].G_diff_hor_global * 1000,
                                   p_HaeufigkeitenUebergabe.HaeufigkeitenParameter.HoeheUeberNormalNull,
                                   p_HaeufigkeitenUebergabe.HaeufigkeitenParameter.Albedo);
+            // perez rechnet in W/m² (delta); die Stundenwerte bleiben in kW/m².
+            einstrahlung.RefkletiertSchiefeEbende /= 1000;
+            einstrahlung.DiffusSchiefeEbende /= 1000;
+            einstrahlung.GesamtSchiefeEbende /= 1000;
           }
           zuSchreibendeDaten.Add(einstrahlung);
 
@@ -198,10 +202,14 @@ namespace Galnelio.WetterdatenSynthese.GeneigteEbene
                                           p_Diffus_Fraction.StundenWerte[j].Sonnenstand.Azimut,
                                           p_ZeitschrittenUebergabe.ZeitschritteParameter.Ausrichtung,
                                           p_ZeitschrittenUebergabe.ZeitschritteParameter.Neigung,
-                                          p_Diffus_Fraction.StundenWerte[j].G_dir_hor_global,
-                                          p_Diffus_Fraction.StundenWerte[j].G_diff_hor_global,
+                                          p_Diffus_Fraction.StundenWerte[j].G_dir_hor_global * 1000,
+                                          p_Diffus_Fraction.StundenWerte[j].G_diff_hor_global * 1000,
                                           p_ZeitschrittenUebergabe.ZeitschritteParameter.HoeheUeberNormalNull,
                                           p_ZeitschrittenUebergabe.ZeitschritteParameter.Albedo);
+                    // perez rechnet in W/m² (delta); die Stundenwerte bleiben in kW/m².
+                    einstrahlung.RefkletiertSchiefeEbende /= 1000;
+                    einstrahlung.DiffusSchiefeEbende /= 1000;
+                    einstrahlung.GesamtSchiefeEbende /= 1000;
                 }
                 zuSchreibendeDaten.Add(einstrahlung);
 

@@ -12,7 +12,7 @@ namespace Galnelio.WetterdatenSynthese.Data.Zeitschritte
             // over keeping them valid.
             this.ZeitschritteParameter = new global::Galnelio.WetterdatenSynthese.Data.Zeitschritte.ZeitschritteParameter();
             // Starts empty; the caller is expected to load the raw data before the step runs.
-            this.Rohdaten = new global::Galnelio.WetterdatenSynthese.Rohdaten();
+            this.Rohdaten = new global::Galnelio.WetterdatenSynthese.Data.Rohdaten();
         }
 
         private global::Galnelio.WetterdatenSynthese.Interface.Zeitschritte.IZeitschritteParameter ____ZeitschritteParameter;

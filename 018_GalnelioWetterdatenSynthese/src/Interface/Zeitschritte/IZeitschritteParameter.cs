@@ -1,0 +1,9 @@
+namespace Galnelio.WetterdatenSynthese.Interface.Zeitschritte
+{
+    /// <summary>
+    /// Die Parameter für das Zeitschrittverfahren.
+    /// </summary>
+    public interface IZeitschritteParameter : IParameter
+    {
+    }
+}
