@@ -69,9 +69,7 @@ namespace Galnelio.Artikel
                 }
                 if (p_PVModul.Rahmen != null)
                 {
-                    // The frame is assigned without Copy, so the copy and the original share one
-                    // Rahmen object.
-                    Rahmen = p_PVModul.Rahmen;
+                    Rahmen = p_PVModul.Rahmen.Copy();
                 }
                 if (p_PVModul.Wirkungsgrad != null)
                 {
@@ -80,6 +78,10 @@ namespace Galnelio.Artikel
                 if (p_PVModul.ElektrischeBelastbarkeit != null)
                 {
                     ElektrischeBelastbarkeit = p_PVModul.ElektrischeBelastbarkeit.Copy();
+                }
+                if (p_PVModul.ZulaessigesPotenzial != null)
+                {
+                    ZulaessigesPotenzial = p_PVModul.ZulaessigesPotenzial.Copy();
                 }
             }
         }
@@ -144,6 +146,10 @@ namespace Galnelio.Artikel
             if (p1.Uoc != p2.Uoc)
                 return false;
             if (p1.Pmpp != p2.Pmpp)
+                return false;
+            if (p1.Abmessung != p2.Abmessung)
+                return false;
+            if (p1.Anschlusskabel != p2.Anschlusskabel)
                 return false;
             if (p1.Zelle != p2.Zelle)
                 return false;

@@ -98,13 +98,9 @@ namespace Galnelio.Artikel
       return true;
     }
 
-    /// <summary>
-    /// obj is passed as object, so this call binds to the inherited static Equals(object, object),
-    /// and the Schiene-specific checks below it do not run.
-    /// </summary>
     public override bool Equals(Object obj)
     {
-      return Schiene.Equals(this, obj);
+      return Schiene.Equals(this, obj as Schiene);
     }
 
     #region IEquatable<Schiene> Members

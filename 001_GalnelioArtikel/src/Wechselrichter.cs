@@ -18,7 +18,7 @@ namespace Galnelio.Artikel
 	/// shares them with the source it was built from.
 	/// </summary>
 	[Serializable]
-	public class Wechselrichter : BasisArtikel, IEquatable<Wechselrichter>, ICloneable
+	public partial class Wechselrichter : BasisArtikel, IEquatable<Wechselrichter>, ICloneable
 	{
 		#region Konstruktor/Destruktor
 
@@ -160,7 +160,7 @@ namespace Galnelio.Artikel
 		/// with default values instead of throwing.
 		/// </summary>
 		public Wechselrichter(Wechselrichter p_Wechselrichter)
-			: base()
+			: base(p_Wechselrichter ?? new BasisArtikel())
 		{
 			if (p_Wechselrichter != null)
 			{
@@ -258,6 +258,9 @@ namespace Galnelio.Artikel
 				{
 					ZulaessigesPotenzial = p_Wechselrichter.ZulaessigesPotenzial.Copy();
 				}
+				if (p_Wechselrichter.UAC != null) UAC = p_Wechselrichter.UAC.Copy();
+				if (p_Wechselrichter.Abmessung != null) Abmessung = p_Wechselrichter.Abmessung.Copy();
+				if (p_Wechselrichter.IDCMax != null) IDCMax = p_Wechselrichter.IDCMax.Copy();
 			}
 		}
 		#endregion

@@ -18,7 +18,7 @@ namespace Galnelio.Artikel.Data
         {
             // Every number starts as an empty string instead of null, so a default instance can be
             // compared and hashed without null checks.
-            ArtikelnummerMelvaTo = string.Empty;
+            ArtikelnummerSolS = string.Empty;
             ArtikelnummerKunde = string.Empty;
             BestellNummer = string.Empty;
             RevisionNummer = string.Empty;
@@ -35,7 +35,7 @@ namespace Galnelio.Artikel.Data
         {
             // The values are stored as given; null is accepted here and is not replaced by an
             // empty string.
-            ArtikelnummerMelvaTo = p_ArtikelnummerMelvaTo;
+            ArtikelnummerSolS = p_ArtikelnummerMelvaTo;
             ArtikelnummerKunde = p_ArtikelnummerKunde;
             BestellNummer = p_BestellNummer;
             RevisionNummer = p_Revisionsnummer;
@@ -53,7 +53,7 @@ namespace Galnelio.Artikel.Data
             {
                 // Strings are immutable, so copying the references is enough for an independent
                 // copy.
-                ArtikelnummerMelvaTo = p_Artikelnummer.ArtikelnummerMelvaTo;
+                ArtikelnummerSolS = p_Artikelnummer.ArtikelnummerSolS;
                 ArtikelnummerKunde = p_Artikelnummer.ArtikelnummerKunde;
                 BestellNummer = p_Artikelnummer.BestellNummer;
                 RevisionNummer = p_Artikelnummer.RevisionNummer;
@@ -79,7 +79,7 @@ namespace Galnelio.Artikel.Data
         /// einer bekannten Komponenten- und Herstellernummer zugewiesen werden kann.</para>
         /// </summary> 
         [XmlElement(ElementName = "MELVATO")]
-        public string ArtikelnummerMelvaTo { get; set; }
+        public string ArtikelnummerSolS { get; set; }
 
         /// <summary>
         /// <para>
@@ -133,7 +133,7 @@ namespace Galnelio.Artikel.Data
                 return false;
             else if ((object)p_ObjB == null)
                 return false;
-            else if (p_ObjA.ArtikelnummerMelvaTo != p_ObjB.ArtikelnummerMelvaTo)
+            else if (p_ObjA.ArtikelnummerSolS != p_ObjB.ArtikelnummerSolS)
                 return false;
             else if (p_ObjA.ArtikelnummerKunde != p_ObjB.ArtikelnummerKunde)
                 return false;
@@ -207,10 +207,10 @@ namespace Galnelio.Artikel.Data
         #region Überladung der Object-Methoden
         public override int GetHashCode()
         {
-            // Calling GetHashCode on a null string throws, so all four numbers must be non-null
-            // here. Instances from the parameterless constructor meet this, but the other
-            // constructors may not.
-            return ArtikelnummerMelvaTo.GetHashCode() + ArtikelnummerKunde.GetHashCode() + BestellNummer.GetHashCode() + RevisionNummer.GetHashCode();
+            // Calling GetHashCode on a null string throws, so the three numbers Equals compares must
+            // be non-null here. Instances from the parameterless constructor meet this, but the
+            // other constructors may not.
+            return ArtikelnummerSolS.GetHashCode() + ArtikelnummerKunde.GetHashCode() + BestellNummer.GetHashCode();
         }
         #endregion
     }

@@ -114,7 +114,7 @@ namespace Galnelio.Artikel.PVM.Data
         /// <summary>
         /// RSERIESa bei 1000 W/m2 auf Zelle
         /// </summary>
-        [XmlElement(ElementName = "RS100W_OHM")]
+        [XmlElement(ElementName = "RS_1000W_OHM")]
         public WertMitEinheit RS1000W_Ohm { get; set; }
 
         #endregion Properties
