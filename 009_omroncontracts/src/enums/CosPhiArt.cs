@@ -6,6 +6,10 @@ namespace omron.contracts.enums
     public enum CosPhiArt
     {
         Induktiv,
-        Kapazitiv
+        Kapazitiv,
+        // Further names of the same two kinds, as the generator page calls them.
+        INDUKTIV = Induktiv,
+        Ind = Induktiv,
+        KAPAZITIV = Kapazitiv
     }
 }

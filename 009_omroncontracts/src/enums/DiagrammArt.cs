@@ -6,6 +6,13 @@ namespace omron.contracts.enums
     public enum DiagrammArt
     {
         PKennlinie,
-        UiKennlinie
+        UiKennlinie,
+        // Further names of the same two diagrams, as the results page and the print call them.
+        Leistung = PKennlinie,
+        P_U = PKennlinie,
+        Udc = PKennlinie,
+        Strom = UiKennlinie,
+        U_I = UiKennlinie,
+        Iarray = UiKennlinie
     }
 }

@@ -8,6 +8,13 @@ namespace omron.contracts.enums
         KeineAuslegungMoeglich,
         VerschaltungFehlerhaft,
         VerschaltungOptimal,
-        DuennschichtModul
+        DuennschichtModul,
+        Message,
+        Betriebsbereichsverletzug,
+        Ok,
+        ZelltypUnzulaessig,
+        GeneratorMitFalscherZelltechnologieAusgewaehlt,
+        WartungRegler,
+        GeneratoranwahlGesperrt
     }
 }

@@ -4,11 +4,6 @@ using omron.contracts.models;
 namespace omron.contracts.viewmodels
 {
   /// <summary>
-  /// Called with the MPP tracker number when the wiring of that tracker is to be redone.
-  /// </summary>
-  public delegate void NachverschaltenDelegate(int p_Nummer);
-
-  /// <summary>
   /// Input of one MPP tracker: strings, module count and module field, with the number limited by
   /// MpptNummerMax.
   /// </summary>

@@ -1,0 +1,9 @@
+namespace omron.contracts.druck
+{
+    /// <summary>
+    /// A range of content that the print engine prints.
+    /// </summary>
+    public interface IPrintRange
+    {
+    }
+}

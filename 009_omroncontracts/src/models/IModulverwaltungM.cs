@@ -1,0 +1,9 @@
+namespace omron.contracts.models
+{
+    /// <summary>
+    /// Model of the PV module manager.
+    /// </summary>
+    public interface IModulverwaltungM
+    {
+    }
+}

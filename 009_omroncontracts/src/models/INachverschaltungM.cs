@@ -1,0 +1,9 @@
+namespace omron.contracts.models
+{
+    /// <summary>
+    /// Model of the manual rewiring.
+    /// </summary>
+    public interface INachverschaltungM
+    {
+    }
+}
