@@ -253,7 +253,7 @@ Public Module Ertrag_Obsolete
 
                         Else
                             'zum angleichen, bei nicht erreichter Mindeststartspannung und '0' Leistung kommt die Spannung in die nächste Rechnung...
-                            If _u_MPP_V >= p_WR_UmppMAX(j) Then
+                            If _u_MPP_V * _join >= p_WR_UmppMAX(j) Then
                                 'System mit Leistung X
                                 _i_MPP_A = _u_MPP_V * _join * _i_MPP_A / p_WR_UmppMAX(j)
 

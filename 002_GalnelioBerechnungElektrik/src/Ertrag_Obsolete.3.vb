@@ -60,8 +60,6 @@ Partial Public Module Ertrag_Obsolete
         Try
             v_Ertrag_rueck = New Galnelio.Ertragsberechnung.Zeitschritte.Rueckgabe
 
-            'Initialisierung der Anzahl in Reihe
-            v_Stringmenge = CInt(p_PV_tensionOC_V(0) / 0.6)
 
             'Holen der Wechselrichterdaten
             v_WKL = New Galnelio.Data.WechselrichterKurvenListe
@@ -103,6 +101,8 @@ Partial Public Module Ertrag_Obsolete
                             v_Ertrag_rueck.MppTErgebnis.Add(New Galnelio.Ertragsberechnung.Zeitschritte.MppTErgebnis(p_GesamtStrahlung_WproQm(v_AnlagenID).Count))
                         End If
 
+                        'Initialisierung der Anzahl in Reihe (Zellen je Modul dieses Strings)
+                        v_Stringmenge = CInt(p_PV_tensionOC_V(v_AnlagenID) / 0.6)
                         v_factor_n = 0.0
                         v_factor_C0 = 0.0
                         v_Rs_Ohm = 0.0
@@ -131,10 +131,8 @@ Partial Public Module Ertrag_Obsolete
                         If (Simulation.m_Stop = True) Then
                             Return Nothing
                         End If
-                        ' The count test compares against the string index, not the time step.
-                        ' Each temperature list therefore needs an entry for every time step, or
-                        ' the Item call throws.
-                        If (Not p_Temperaturen_Celsius Is Nothing) AndAlso (p_Temperaturen_Celsius(v_AnlagenID).Count >= v_AnlagenID) Then
+                        ' A temperature list without an entry for this time step keeps 25 °C.
+                        If (Not p_Temperaturen_Celsius Is Nothing) AndAlso (p_Temperaturen_Celsius(v_AnlagenID).Count > v_ZS) Then
                             v_Umpp_temp_V_WR_Temp = p_Temperaturen_Celsius(v_AnlagenID).Item(v_ZS)
                         Else
                             'Auch wenn ich die Temperaturdaten bei den Löschbeispiel nicht mit in die Simulation gebe, habe ich trotzdem meine 
@@ -213,7 +211,7 @@ Partial Public Module Ertrag_Obsolete
                             'Vorher wurden v_Stringmenge_molex &  v_Stringmenge_Reihenschaltung ausgelessen. Wofür ist welche Anzahl wichtig>
 
 
-                            If v_Umpp_V >= p_WR_UmppMAX(v_AnlagenID) Then
+                            If v_Umpp_V * v_Stringmenge_Reihenschaltung >= p_WR_UmppMAX(v_AnlagenID) Then
                                 ' The over-voltage branch pins the voltage to the inverter maximum
                                 ' and raises the current by Umpp·series/UmppMax. Example: 40 V,
                                 ' series 20, 8 A, UmppMax 600 V gives 40·20·8/600 ≈ 10.67 A, then
@@ -411,8 +409,6 @@ Partial Public Module Ertrag_Obsolete
         Try
             v_Ertrag_rueck = New Galnelio.Ertragsberechnung.Zeitschritte.Rueckgabe
 
-            'Initialisierung der Anzahl in Reihe
-            v_Stringmenge = CInt(p_PV_tensionOC_V(0) / 0.6)
 
             'Holen der Wechselrichterdaten
             v_WKL = New Galnelio.Data.WechselrichterKurvenListe
@@ -450,6 +446,8 @@ Partial Public Module Ertrag_Obsolete
                             v_Ertrag_rueck.MppTErgebnis.Add(New Galnelio.Ertragsberechnung.Zeitschritte.MppTErgebnis(p_GesamtStrahlung_WproQm(v_AnlagenID).Count))
                         End If
 
+                        'Initialisierung der Anzahl in Reihe (Zellen je Modul dieses Strings)
+                        v_Stringmenge = CInt(p_PV_tensionOC_V(v_AnlagenID) / 0.6)
                         v_factor_n = 0.0
                         v_factor_C0 = 0.0
                         v_Rs_Ohm = 0.0
@@ -473,9 +471,8 @@ Partial Public Module Ertrag_Obsolete
                         If (Simulation.m_Stop = True) Then
                             Return Nothing
                         End If
-                        ' Each temperature list must have an entry for every time step. The count
-                        ' test does not guard the Item call.
-                        If (Not p_Temperaturen_Celsius Is Nothing) AndAlso (p_Temperaturen_Celsius(v_AnlagenID).Count >= v_AnlagenID) Then
+                        ' A temperature list without an entry for this time step keeps 25 °C.
+                        If (Not p_Temperaturen_Celsius Is Nothing) AndAlso (p_Temperaturen_Celsius(v_AnlagenID).Count > v_ZS) Then
                             v_Umpp_temp_V_WR_Temp = p_Temperaturen_Celsius(v_AnlagenID).Item(v_ZS)
                         End If
 
@@ -513,7 +510,7 @@ Partial Public Module Ertrag_Obsolete
                             v_Ertrag_rueck.MppTErgebnis(v_AnlagenID).Impp_A(v_ZS) = 0.0
                             v_Ertrag_rueck.MppTErgebnis(v_AnlagenID).Pmpp_W(v_ZS) = 0.0
                         Else
-                            If v_Umpp_V >= p_WR_UmppMAX(v_AnlagenID) Then
+                            If v_Umpp_V * v_Stringmenge_Reihenschaltung >= p_WR_UmppMAX(v_AnlagenID) Then
                                 ' Over the inverter maximum, the voltage is pinned and the current
                                 ' is raised by Umpp·series/UmppMax, without DC voltage losses or
                                 ' mismatch.

@@ -59,9 +59,6 @@ Partial Public Module Ertrag_Obsolete
     Dim ZellenanzahlJeModul As Integer
     Dim ErtragRueckgabe As New Galnelio.Ertragsberechnung.Zeitschritte.Rueckgabe
 
-    ' The cell count comes only from the first string's open-circuit voltage divided by 0.6 and is
-    ' used for every string. Example: 36 V gives 60.
-    ZellenanzahlJeModul = CInt(p_PV_tensionOC_V(0) / 0.6)
     annualEnergylosses = (p_globalEnergylossesEnd_AC - p_globalEnergylossesStart_AC) / 1000
     empty2Wechselrichterkurvenliste = New Galnelio.Data.WechselrichterKurvenListe
     empty2Wechselrichterkurvenliste.Add(p_WR_efficiencycurves.ToArray())
@@ -135,6 +132,9 @@ Partial Public Module Ertrag_Obsolete
             End If
             haufigkeitenJeString.Add(p_Haufigkeiten(stringIndex)(einstrahlung_Wm2 - 1))
 
+            ' The cell count comes from this string's open-circuit voltage divided by 0.6. Example:
+            ' 36 V gives 60.
+            ZellenanzahlJeModul = CInt(p_PV_tensionOC_V(stringIndex) / 0.6)
             Diodenfaktorn = 0
             temperaturkoef_C0 = 0
             Serienwiederstand_Rs = 0
@@ -196,7 +196,7 @@ Partial Public Module Ertrag_Obsolete
             End If
 
             ' Without temperatures, 25 °C is assumed.
-            If p_Temperaturen_Celsius IsNot Nothing AndAlso p_Temperaturen_Celsius(stringIndex).Count >= stringIndex Then
+            If p_Temperaturen_Celsius IsNot Nothing AndAlso p_Temperaturen_Celsius(stringIndex).Count >= einstrahlung_Wm2 Then
                 zugrundeliegendeTemperatur_Celsius = p_Temperaturen_Celsius(stringIndex)(einstrahlung_Wm2 - 1)
             End If
 
@@ -235,11 +235,10 @@ Partial Public Module Ertrag_Obsolete
                                                             25D,
                                                             1000D))
 
-            ' A minimum at or above the maximum is treated as a fixed input voltage. The string is
-            ' held at UmppMAX and the current is rescaled so the power stays the same. Example: 30
-            ' V x 20 modules = 600 V at 8 A becomes 500 V at 9.6 A. DC voltage losses and mismatch
-            ' are not applied in this branch.
-            If p_WR_UmppMin >= p_WR_UmppMAX Then
+            ' A string voltage at or above the maximum is held at UmppMAX and the current is
+            ' rescaled so the power stays the same. Example: 30 V x 20 modules = 600 V at 8 A
+            ' becomes 500 V at 9.6 A. DC voltage losses and mismatch are not applied in this branch.
+            If Umpp_Modul_V * anzModuleInSerie >= p_WR_UmppMAX Then
                 Umpp_String_V = p_WR_UmppMAX
                 Impp_Sta_nImpp_Modul_A = Umpp_Modul_V * anzModuleInSerie * Impp_Sta_nImpp_Modul_A / p_WR_UmppMAX
                 ErtragRueckgabe.MppTErgebnis(stringIndex).Umpp_V(einstrahlung_Wm2 - 1) = p_WR_UmppMAX

@@ -8,7 +8,7 @@ Imports Galnelio.Berechnung
 
 Partial Public Class TechnischeGrenzen
 
-    Protected m_AuslegungsVariante As [Enum].AuslegungsVariante
+    ' m_AuslegungsVariante is declared once, in TechnischeGrenzen.vb
 
     ''' <summary>
     ''' Ermittelt die technischen Grenzen der Verschaltung eines Moduls mit einem Wechselrichter vom Typ Solardiehl Ako R3 M2DXB.
@@ -33,22 +33,22 @@ Partial Public Class TechnischeGrenzen
         ReDim m_minAnzStringsProMPPTracker(m_Wechselrichter.ListMPPTracker.Count - 1)
 
         ' Maximale Anzahl von Strings am Wechselrichter.
-        m_maxAnzStrings = CInt(Math.Truncate(m_Wechselrichter.MaxEingangsstrom_A / getIMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, getTempFuerIMPPBerechnung())))
+        m_maxAnzStrings = CInt(Math.Truncate(m_Wechselrichter.getIdcMax_A / getIMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, getTempFuerIMPPBerechnung())))
 
         For i As Integer = 0 To m_Wechselrichter.ListMPPTracker.Count - 1
 
             ' Maximale Anzahl von Modulen je String auf Basis der Leerlaufspannung.
-            m_maxAnzModuleProString(i) = CInt(Math.Truncate(CDbl(m_Wechselrichter.MaxSpannungDerVerschaltung) / getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)))
+            m_maxAnzModuleProString(i) = CInt(Math.Truncate(CDbl(m_Wechselrichter.UdcMax_V) / getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)))
             ' Uoc at minimum temperature is the highest voltage a module reaches. The string must
             ' stay under both the inverter and the module system limit, and truncation rounds down
             ' so neither is exceeded.
-            m_maxAnzModuleProString(i) = Math.Min(m_maxAnzModuleProString(i), CInt(Math.Truncate(CDbl(m_PVModul.MaxSystemspannung_V) / getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul))))
+            m_maxAnzModuleProString(i) = Math.Min(m_maxAnzModuleProString(i), CInt(Math.Truncate(CDbl(m_PVModul.UmaxSystem_V) / getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul))))
 
             ' Maximale Anzahl von Modulen je String auf Basis der MPP-Spannung.
-            m_maxAnzModuleProString(i) = Math.Min(m_maxAnzModuleProString(i), CInt(Math.Truncate(CDbl(m_Wechselrichter.MPPT_MaxSpannung_Volt) / getUMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul))))
+            m_maxAnzModuleProString(i) = Math.Min(m_maxAnzModuleProString(i), CInt(Math.Truncate(CDbl(m_Wechselrichter.UmppMax_V) / getUMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul))))
 
             ' Minimale Spannung am MPP Tracker.
-            minSpannung = 240 * Math.Sqrt(2) * 1.042 + CDbl(2 * CDec(Spannungsabfall_mV) / 1000)
+            minSpannung = 240 * Math.Sqrt(2) * 1.042 + CDbl(2 * CDec(My.Settings.Spannungsabfall_mV) / 1000)
             ' Only the tracker at index 1 uses a fixed 150 V minimum; index 0 and any index from 2
             ' up keep the value from the formula above. That formula gives 240 × √2 × 1.042 ≈
             ' 353.7 V plus twice Spannungsabfall_mV in volts.
@@ -61,7 +61,7 @@ Partial Public Class TechnischeGrenzen
             m_minAnzModuleProString(i) = CInt(Math.Ceiling(minSpannung / getUMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_maxTemperatur_grad, m_PVModul)))
 
             ' Maximale Anzahl von Strings je MPP Tracker.
-            m_maxAnzStringsProMPPTracker(i) = CInt(Math.Truncate(getMaxStromAmMPPTracker(i, m_Wechselrichter) / getIMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, getTempFuerIMPPBerechnung())))
+            m_maxAnzStringsProMPPTracker(i) = CInt(Math.Truncate(Controller.WechselrichterController.getIdcMax_A(i, m_Wechselrichter) / getIMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, getTempFuerIMPPBerechnung())))
 
             If i = 0 Then
                 ' The first tracker needs at least two strings, while the other trackers may stay
@@ -80,8 +80,8 @@ Partial Public Class TechnischeGrenzen
         ' The minimum is rounded up and the maximum is truncated, so both counts stay inside the
         ' power ratio band. For example, with 10000 W, 80 % and 250 Wp the minimum is 32 modules,
         ' and with 120 % the maximum is 48 modules.
-        m_minAnzModuleAmWechselrichter = CInt(Math.Ceiling(m_bezugsleistung * m_minLeistungsverhaeltnis_prozent / 100 / CDbl(m_PVModul.Leistung_Wp)))
-        m_maxAnzModuleAmWechselrichter = CInt(Math.Truncate(m_bezugsleistung * m_maxLeistungsverhaeltnis_prozent / 100 / CDbl(m_PVModul.Leistung_Wp)))
+        m_minAnzModuleAmWechselrichter = CInt(Math.Ceiling(m_bezugsleistung * m_minLeistungsverhaeltnis_prozent / 100 / CDbl(m_PVModul.Pmpp_W)))
+        m_maxAnzModuleAmWechselrichter = CInt(Math.Truncate(m_bezugsleistung * m_maxLeistungsverhaeltnis_prozent / 100 / CDbl(m_PVModul.Pmpp_W)))
 
         ' When the flag is set, the StringBuilder must not be Nothing. The module-per-string
         ' limits are reported only for tracker 0.
@@ -110,7 +110,7 @@ Partial Public Class TechnischeGrenzen
         ' This picks the temperature that gives the larger Impp. A non-negative coefficient raises
         ' current with heat, and a negative one raises it with cold, so string counts based on
         ' this current stay on the safe side.
-        If m_PVModul.Temperatur_Abhaengigkeit_Impp >= 0 Then
+        If m_PVModul.TK_Impp_AproK >= 0 Then
             Return m_maxTemperatur_grad
         Else
             Return m_minTemperaturFuerMpp_grad
@@ -136,7 +136,7 @@ Partial Public Class TechnischeGrenzen
         Dim anzahlZellen As Integer
 
         uoc_V = CDbl(m_PVModul.Uoc_V)
-        tkUoc = CDbl(m_PVModul.Temperatur_Abhaengigkeit_Uoc)
+        tkUoc = CDbl(m_PVModul.TK_Uoc_VproK)
 
         ' For Tripower, the initial Uoc and its coefficient replace the standard values
         ' independently of each other. For the Sputnik variants, both must be non-zero to replace
@@ -147,24 +147,24 @@ Partial Public Class TechnischeGrenzen
                 If m_PVModul.Uoc_Initial_V > 0 Then
                     uoc_V = CDbl(m_PVModul.Uoc_Initial_V)
                 End If
-                If m_PVModul.Temperatur_Abhaengigkeit_Uoc_Initial <> 0 Then
-                    tkUoc = CDbl(m_PVModul.Temperatur_Abhaengigkeit_Uoc_Initial)
+                If m_PVModul.TK_Initial_Uoc_VproK <> 0 Then
+                    tkUoc = CDbl(m_PVModul.TK_Initial_Uoc_VproK)
                 End If
             End If
 
         ElseIf p_AuslegungsVariante = [Enum].AuslegungsVariante.SputnikMTSerie OrElse p_AuslegungsVariante = [Enum].AuslegungsVariante.SputnikStandard OrElse p_AuslegungsVariante = [Enum].AuslegungsVariante.SputnikMTSerieSymmetrisch Then
 
             If p_InitialwerteVerwenden Then
-                If m_PVModul.Uoc_Initial_V <> 0 AndAlso m_PVModul.Temperatur_Abhaengigkeit_Uoc_Initial <> 0 Then
+                If m_PVModul.Uoc_Initial_V <> 0 AndAlso m_PVModul.TK_Initial_Uoc_VproK <> 0 Then
                     uoc_V = CDbl(m_PVModul.Uoc_Initial_V)
-                    tkUoc = CDbl(m_PVModul.Temperatur_Abhaengigkeit_Uoc_Initial)
+                    tkUoc = CDbl(m_PVModul.TK_Initial_Uoc_VproK)
                 End If
             End If
 
         End If
 
         ' Ist die Anzahl der Zellen nicht bekannt, wird sie aus der Leerlaufspannung abgeschätzt.
-        anzahlZellen = p_PVModul.AnzahlZellen
+        anzahlZellen = p_PVModul.ZellenInReihe
         ' This estimate assumes about 0.6 V per cell and always uses the standard Uoc. For
         ' example, 37.5 V / 0.6 = 62.5 rounds up to 63 cells.
         If anzahlZellen <= 0 Then
@@ -172,8 +172,8 @@ Partial Public Class TechnischeGrenzen
         End If
 
         ' The reference values are passed by position, so their order must match the parameter
-        ' list of berechneUoc.
-        Return CDbl(berechneUoc(CDec(p_Temperatur), CDec(p_Einstrahlung_W_pro_qm), getIdealitaetsfaktor(p_PVModul.Zelltechnologie), anzahlZellen, CDec(uoc_V), p_PVModul.MPP_Spannung_V, p_PVModul.Temperatur_Abhaengigkeit_Isc, p_PVModul.MPP_Strom_A, p_PVModul.Temperatur_Abhaengigkeit_Impp, p_PVModul.Temperatur_Abhaengigkeit_Pmpp, CDec(tkUoc), 10000D, 0.00000000000000000018D, 0.0000000000000000001602D, 298.15D, 273.15D, 25D, 1000D, 0.00000000000000000000001381D))
+        ' list of PVModul.getUoc_V.
+        Return CDbl(Global.Galnelio.Berechnung.Elektrik.PVModul.getUoc_V(CDec(p_Temperatur), CDec(p_Einstrahlung_W_pro_qm), getZellTechnologie(p_PVModul.Zellenmaterial), anzahlZellen, CDec(uoc_V), p_PVModul.Umpp_V, p_PVModul.Isc_A, p_PVModul.Impp_A, p_PVModul.TK_Impp_AproK, p_PVModul.TK_Umpp_VproK, CDec(tkUoc), 10000D, 0.00000000000000000018D, 0.0000000000000000001602D, 298.15D, 273.15D, 25D, 1000D, 0.00000000000000000000001381D))
 
     End Function
 
@@ -182,10 +182,10 @@ Partial Public Class TechnischeGrenzen
         Dim isc As Double
         Dim tkIsc As Double
 
-        tkIsc = CDbl(m_PVModul.Temperatur_Abhaengigkeit_Isc)
-        isc = CDbl(m_PVModul.Kurzschlussstrom)
+        tkIsc = CDbl(m_PVModul.TK_Isc_AproK)
+        isc = CDbl(m_PVModul.Isc_A)
 
-        Return CDbl(berechneIsc(CDec(p_Temperatur), CDec(p_Einstrahlung_W_pro_qm), CDec(isc), CDec(tkIsc), 25D, 1000D))
+        Return CDbl(Global.Galnelio.Berechnung.Elektrik.PVModul.getIsc_A(CDec(p_Temperatur), CDec(p_Einstrahlung_W_pro_qm), CDec(tkIsc), CDec(isc), 25D, 1000D))
 
     End Function
 
@@ -194,10 +194,10 @@ Partial Public Class TechnischeGrenzen
         Dim impp As Double
         Dim tkImpp As Double
 
-        impp = CDbl(m_PVModul.MPP_Strom_A)
-        tkImpp = CDbl(m_PVModul.Temperatur_Abhaengigkeit_Impp)
+        impp = CDbl(m_PVModul.Impp_A)
+        tkImpp = CDbl(m_PVModul.TK_Impp_AproK)
 
-        Return berechneImpp(p_Temperatur, p_Einstrahlung_W_pro_qm, tkImpp, impp, 25, 1000)
+        Return CDbl(Global.Galnelio.Berechnung.Elektrik.PVModul.getIMpp_A(CDec(p_Temperatur), CDec(p_Einstrahlung_W_pro_qm), CDec(tkImpp), CDec(impp), 25D, 1000D))
 
     End Function
 

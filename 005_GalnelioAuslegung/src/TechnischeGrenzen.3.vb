@@ -5,7 +5,7 @@ Partial Public Class TechnischeGrenzen
 
 #Region "Berechnungsvariablen"
 
-  Protected m_AuslegungsVariante As [Enum].AuslegungsVariante
+  ' m_AuslegungsVariante is declared once, in TechnischeGrenzen.vb
 
 #End Region
 
@@ -22,7 +22,7 @@ Partial Public Class TechnischeGrenzen
                                               Optional ByVal p_schreibeDebugstringTechnischMoeglicheVerschaltungen As Boolean = False)
 
     m_minAnzStrings = 1
-    m_maxAnzStrings = CInt(Math.Floor(m_Wechselrichter.MaxEingangsstrom / calcModulStrom(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, TemperaturFuerStrom)))
+    m_maxAnzStrings = CInt(Math.Floor(m_Wechselrichter.getIdcMax_A / getIMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, getTempFuerIMPPBerechnung())))
 
     ReDim m_maxAnzStringsProMPPTracker(m_Wechselrichter.ListMPPTracker.Count - 1)
     ReDim m_minAnzStringsProMPPTracker(m_Wechselrichter.ListMPPTracker.Count - 1)
@@ -33,33 +33,33 @@ Partial Public Class TechnischeGrenzen
     For mpptcounter As Integer = 0 To m_Wechselrichter.ListMPPTracker.Count - 1
       ' Rounded down so the string stays under the inverter's maximum input voltage at the lowest
       ' temperature.
-      m_maxAnzModuleProString(mpptcounter) = CInt(Math.Floor(CDbl(m_Wechselrichter.MaxEingangsspannung) /
-                             calcModulLeerlaufspannung(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)))
+      m_maxAnzModuleProString(mpptcounter) = CInt(Math.Floor(CDbl(m_Wechselrichter.UdcMax_V) /
+                             getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)))
 
       ' A factor of zero or less would zero out the limit below, so it falls back to 1.
-      Dim spannungsFaktor As Double = CDbl(Vorgaben.SpannungsFaktor)
+      Dim spannungsFaktor As Double = CDbl(My.Settings.FaktorMaxSystemspannung)
       If spannungsFaktor <= 0 Then
         spannungsFaktor = 1
       End If
 
-      m_maxAnzModuleProString(mpptcounter) = Math.Min(m_maxAnzModuleProString(mpptcounter), CInt(Math.Floor(CDbl(m_PVModul.MaxSystemspannung) * spannungsFaktor /
-                             calcModulLeerlaufspannung(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul))))
-      m_maxAnzModuleProString(mpptcounter) = Math.Min(m_maxAnzModuleProString(mpptcounter), CInt(Math.Floor(CDbl(m_Wechselrichter.MaxMppSpannung) /
-                             calcModulMppSpannung(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul))))
+      m_maxAnzModuleProString(mpptcounter) = Math.Min(m_maxAnzModuleProString(mpptcounter), CInt(Math.Floor(CDbl(m_PVModul.UmaxSystem_V) * spannungsFaktor /
+                             getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul))))
+      m_maxAnzModuleProString(mpptcounter) = Math.Min(m_maxAnzModuleProString(mpptcounter), CInt(Math.Floor(CDbl(m_Wechselrichter.UmppMax_V) /
+                             getUMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul))))
 
       ' If a start voltage is given, the lower of start voltage and minimum MPP voltage sets the
       ' lower bound.
-      Dim minSpannung As Double = CDbl(m_Wechselrichter.MinMppSpannung)
-      If m_Wechselrichter.StartSpannung > 0 Then
-        minSpannung = CDbl(Math.Min(m_Wechselrichter.StartSpannung, m_Wechselrichter.MinMppSpannung))
+      Dim minSpannung As Double = CDbl(m_Wechselrichter.UmppMin_V)
+      If m_Wechselrichter.UStartMin > 0 Then
+        minSpannung = CDbl(Math.Min(m_Wechselrichter.UStartMin, m_Wechselrichter.UmppMin_V))
       End If
 
       'm_minAnzModuleProString checken  neu mehrere Trackers
       m_minAnzModuleProString(mpptcounter) = CInt(Math.Ceiling(minSpannung /
-                             calcModulMppSpannung(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_maxTemperatur_grad, m_PVModul)))
+                             getUMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_maxTemperatur_grad, m_PVModul)))
 
-      m_maxAnzStringsProMPPTracker(mpptcounter) = CInt(Math.Floor(getMaxEingangsstromMPPTracker(mpptcounter, m_Wechselrichter) /
-                             calcModulStrom(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, TemperaturFuerStrom)))
+      m_maxAnzStringsProMPPTracker(mpptcounter) = CInt(Math.Floor(Controller.WechselrichterController.getIdcMax_A(mpptcounter, m_Wechselrichter) /
+                             getIMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, getTempFuerIMPPBerechnung())))
       ' A single string drawing more current than the tracker allows floors to 0. It is forced to
       ' 1 so every tracker can take a string.
       If m_maxAnzStringsProMPPTracker(mpptcounter) = 0 Then
@@ -70,15 +70,15 @@ Partial Public Class TechnischeGrenzen
 
     ' Order: a preset reference power above 0 wins. Otherwise the inverter type picks DC or AC
     ' power, and the default is maximum DC power.
-    m_bezugsleistung = CDbl(m_Wechselrichter.MaxDCLeistung)
+    m_bezugsleistung = CDbl(m_Wechselrichter.getPdcMax_W)
 
-    If Vorgaben.Bezugsleistung > 0 Then
-      m_bezugsleistung = CDbl(Vorgaben.Bezugsleistung)
+    If My.Settings.Bezugsleistung_W > 0 Then
+      m_bezugsleistung = CDbl(My.Settings.Bezugsleistung_W)
     ElseIf m_IstStrangWechsleichterBeachten Then
-      If m_Wechselrichter.IstDCLeistungMassgebend Then
-        m_bezugsleistung = CDbl(m_Wechselrichter.MaxDCLeistung)
+      If Not m_Wechselrichter.istStrangWechselrichter Then
+        m_bezugsleistung = CDbl(m_Wechselrichter.getPdcMax_W)
       Else
-        m_bezugsleistung = CDbl(m_Wechselrichter.NennleistungAC)
+        m_bezugsleistung = CDbl(m_Wechselrichter.PacNenn_VA)
       End If
     End If
 
@@ -88,18 +88,18 @@ Partial Public Class TechnischeGrenzen
 
     ' Example: 10000 W at 80 % and 120 % with 250 W modules gives a minimum of 32 and a maximum of
     ' 48. Ceiling and floor keep both counts inside the ratio band.
-    m_minAnzModuleAmWechselrichter = CInt(Math.Ceiling(m_bezugsleistung * m_minLeistungsverhaeltnis_prozent / 100 / CDbl(m_PVModul.Nennleistung)))
-    m_maxAnzModuleAmWechselrichter = CInt(Math.Floor(m_bezugsleistung * m_maxLeistungsverhaeltnis_prozent / 100 / CDbl(m_PVModul.Nennleistung)))
+    m_minAnzModuleAmWechselrichter = CInt(Math.Ceiling(m_bezugsleistung * m_minLeistungsverhaeltnis_prozent / 100 / CDbl(m_PVModul.Pmpp_W)))
+    m_maxAnzModuleAmWechselrichter = CInt(Math.Floor(m_bezugsleistung * m_maxLeistungsverhaeltnis_prozent / 100 / CDbl(m_PVModul.Pmpp_W)))
 
     ' Needs a non-null builder and at least one tracker, because index 0 is read below.
     If p_schreibeDebugstringTechnischMoeglicheVerschaltungen Then
       p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("Keine Variablen bekannt: Berechnung abgebrochen.")
       p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("Bezugsleistung Wechselrichter: " & CStr(m_minTemperaturFuerMpp_grad) & " " &
-                                                               CStr(calcModulMppSpannung(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)) & " W")
+                                                               CStr(getUMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)) & " W")
       p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("Bezugsleistung Wechselrichter: " & CStr(m_minTemperaturFuerMpp_grad) & " " &
-                                                               CStr(calcModulLeerlaufspannung(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)) & " W")
-      p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("" & CStr(TemperaturFuerStrom) & " " &
-                                                               CStr(calcModulStrom(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, TemperaturFuerStrom)) & "")
+                                                               CStr(getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)) & " W")
+      p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("" & CStr(getTempFuerIMPPBerechnung()) & " " &
+                                                               CStr(getIMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, getTempFuerIMPPBerechnung())) & "")
       p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("Anzahl Module Je String: " & CStr(m_maxAnzModuleProString(0)) & "")
       p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("" & CStr(m_minAnzModuleProString(0)) & "")
       p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("" & CStr(m_maxAnzStrings) & "")

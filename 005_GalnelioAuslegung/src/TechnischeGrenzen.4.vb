@@ -12,7 +12,7 @@ Imports Galnelio.Helper.StringHelper
 Partial Public Class TechnischeGrenzen
 
 #Region "Variablen"
-    Protected m_AuslegungsVariante As Galnelio.Auslegung.Enum.AuslegungsVariante
+    ' m_AuslegungsVariante is declared once, in TechnischeGrenzen.vb
 #End Region
 
 #Region "Sputnik MT"
@@ -27,9 +27,9 @@ Partial Public Class TechnischeGrenzen
         Dim i_minSpannung As Double
 
         Me.m_minAnzStrings = 0
-        ' Floored, so the strings' total current at maxTemperaturFuerStrom_grad stays within
+        ' Floored, so the strings' total current at getTempFuerIMPPBerechnung() stays within
         ' praefIMaxMpp; for example 30 A / 9.5 A = 3.15 gives 3 strings.
-        Me.m_maxAnzStrings = CInt(Math.Floor(m_Wechselrichter.praefIMaxMpp / calcIStr(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, maxTemperaturFuerStrom_grad)))
+        Me.m_maxAnzStrings = CInt(Math.Floor(m_Wechselrichter.getIdcMax_A / getIMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, getTempFuerIMPPBerechnung())))
 
         ' All four arrays are indexed like ListMPPTracker and are rebuilt on every call.
         Me.m_maxAnzStringsProMPPTracker = New Int32(m_Wechselrichter.ListMPPTracker.Count - 1) {}
@@ -41,9 +41,9 @@ Partial Public Class TechnischeGrenzen
         For i_MPPTracker = 0 To m_Wechselrichter.ListMPPTracker.Count - 1
             ' Floored, so the string's open-circuit voltage at the minimum temperature stays
             ' within praefVMax; for example 1000 V / 45.2 V = 22.1 gives 22 modules.
-            Me.m_maxAnzModuleProString(i_MPPTracker) = CInt(Math.Floor(m_Wechselrichter.praefVMax / calcVOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)))
+            Me.m_maxAnzModuleProString(i_MPPTracker) = CInt(Math.Floor(m_Wechselrichter.UdcMax_V / getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)))
 
-            i_SpannungsFaktor = Einstellungen.Spannungsfaktor
+            i_SpannungsFaktor = My.Settings.FaktorMaxSystemspannung
             ' A non-positive factor falls back to 1, so the module system voltage is then used
             ' unscaled.
             If i_SpannungsFaktor <= 0 Then
@@ -52,22 +52,22 @@ Partial Public Class TechnischeGrenzen
             ' Math.Max keeps the largest candidate, so this and the next bound can only raise the
             ' limit from the line above, never lower it.
             Me.m_maxAnzModuleProString(i_MPPTracker) = Math.Max(m_maxAnzModuleProString(i_MPPTracker),
-                                                                CInt(Math.Floor(m_PVModul.praefVMaxSystem * i_SpannungsFaktor / calcVOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul))))
+                                                                CInt(Math.Floor(m_PVModul.UmaxSystem_V * i_SpannungsFaktor / getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul))))
 
             Me.m_maxAnzModuleProString(i_MPPTracker) = Math.Max(m_maxAnzModuleProString(i_MPPTracker),
-                                                                CInt(Math.Floor(Me.m_Wechselrichter.praefVMppTrackerMax / calcVMpp(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, Me.m_minTemperaturFuerMpp_grad, Me.m_PVModul))))
+                                                                CInt(Math.Floor(Me.m_Wechselrichter.UmppMax_V / getUMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, Me.m_minTemperaturFuerMpp_grad, Me.m_PVModul))))
 
-            i_minSpannung = m_Wechselrichter.praefVmppMin
+            i_minSpannung = m_Wechselrichter.UmppMin_V
             ' The start voltage counts only when it is positive, and then only if it is above
             ' praefVmppMin.
-            If m_Wechselrichter.praefVStart > 0 Then
-                i_minSpannung = Math.Max(m_Wechselrichter.praefVStart, m_Wechselrichter.praefVmppMin)
+            If m_Wechselrichter.UStartMin > 0 Then
+                i_minSpannung = Math.Max(m_Wechselrichter.UStartMin, m_Wechselrichter.UmppMin_V)
             End If
             ' Rounded up with VMpp at the maximum temperature; for example 200 V / 30.1 V = 6.64
             ' gives 7 modules.
-            Me.m_minAnzModuleProString(i_MPPTracker) = CInt(Math.Ceiling(i_minSpannung / calcVMpp(Me.m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_maxTemperatur_grad, m_PVModul)))
+            Me.m_minAnzModuleProString(i_MPPTracker) = CInt(Math.Ceiling(i_minSpannung / getUMPP(Me.m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_maxTemperatur_grad, m_PVModul)))
 
-            Me.m_maxAnzStringsProMPPTracker(i_MPPTracker) = CInt(Math.Floor(getIMaxMPPTracker(i_MPPTracker, m_Wechselrichter) / calcIStr(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, maxTemperaturFuerStrom_grad)))
+            Me.m_maxAnzStringsProMPPTracker(i_MPPTracker) = CInt(Math.Floor(Controller.WechselrichterController.getIdcMax_A(i_MPPTracker, m_Wechselrichter) / getIMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, getTempFuerIMPPBerechnung())))
             ' A tracker whose current limit is below one string's current still gets one string.
             If Me.m_maxAnzStringsProMPPTracker(i_MPPTracker) = 0 Then
                 Me.m_maxAnzStringsProMPPTracker(i_MPPTracker) = 1
@@ -82,16 +82,16 @@ Partial Public Class TechnischeGrenzen
         Next
         '-----------------------------------------
 
-        Me.m_bezugsleistung = m_Wechselrichter.praefILeistung
+        Me.m_bezugsleistung = m_Wechselrichter.BezugsleistungLV_W
         ' A positive Bezugsleistung setting always wins. Otherwise the string-inverter rule picks
         ' praefILeistung or PtomMaxLeistung, and without that rule praefILeistung stays.
-        If Einstellungen.Bezugsleistung > 0 Then
-            Me.m_bezugsleistung = Einstellungen.Bezugsleistung
+        If My.Settings.Bezugsleistung_W > 0 Then
+            Me.m_bezugsleistung = My.Settings.Bezugsleistung_W
         ElseIf Me.m_IstStrangWechsleichterBeachten Then
             If m_Wechselrichter.IstStrangWechselrichter Then
-                Me.m_bezugsleistung = m_Wechselrichter.praefILeistung
+                Me.m_bezugsleistung = m_Wechselrichter.BezugsleistungLV_W
             Else
-                Me.m_bezugsleistung = m_Wechselrichter.PtomMaxLeistung
+                Me.m_bezugsleistung = m_Wechselrichter.getPdcMax_W
             End If
         End If
         ' The sign of the shift factor is ignored; a factor of 0 makes both module limits below 0.
@@ -100,14 +100,14 @@ Partial Public Class TechnischeGrenzen
         ' The lower bound is rounded up and the upper bound rounded down, so the count stays
         ' inside the ratio range. For example, 10000 W at 90 % over 400 W is 22.5, giving 23; at
         ' 120 % it is 30. A narrow range can leave the minimum above the maximum.
-        Me.m_minAnzModuleAmWechselrichter = CInt(Math.Ceiling(m_bezugsleistung * m_minLeistungsverhaeltnis_prozent / 100.0R / m_PVModul.praefILeistung))
-        Me.m_maxAnzModuleAmWechselrichter = CInt(Math.Floor(m_bezugsleistung * m_maxLeistungsverhaeltnis_prozent / 100.0R / m_PVModul.praefILeistung))
+        Me.m_minAnzModuleAmWechselrichter = CInt(Math.Ceiling(m_bezugsleistung * m_minLeistungsverhaeltnis_prozent / 100.0R / m_PVModul.Impp_A))
+        Me.m_maxAnzModuleAmWechselrichter = CInt(Math.Floor(m_bezugsleistung * m_maxLeistungsverhaeltnis_prozent / 100.0R / m_PVModul.Impp_A))
 
         If p_schreibeDebugstringTechnischMoeglicheVerschaltungen Then
             p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("Technische Grenzen der Verschaltung:")
-            p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("VMpp bei " & m_minTemperaturFuerMpp_grad & " Grad = " & calcVMpp(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul) & " V")
-            p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("VOC bei " & m_minTemperaturFuerMpp_grad & " Grad = " & calcVOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul) & " V")
-            p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("IStr bei " & maxTemperaturFuerStrom_grad & " Grad = " & calcIStr(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, maxTemperaturFuerStrom_grad) & " A")
+            p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("VMpp bei " & m_minTemperaturFuerMpp_grad & " Grad = " & getUMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul) & " V")
+            p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("VOC bei " & m_minTemperaturFuerMpp_grad & " Grad = " & getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul) & " V")
+            p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("IStr bei " & getTempFuerIMPPBerechnung() & " Grad = " & getIMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, getTempFuerIMPPBerechnung()) & " A")
             ' Only tracker 0's module counts are logged, although every tracker gets the same
             ' values.
             p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("m_maxAnzModuleProString(0) = " & m_maxAnzModuleProString(0) & ";")

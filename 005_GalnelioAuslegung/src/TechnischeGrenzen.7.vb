@@ -6,7 +6,7 @@ Partial Public Class TechnischeGrenzen
 
     '===========
 
-    Protected m_AuslegungsVariante As [Enum].AuslegungsVariante
+    ' m_AuslegungsVariante is declared once, in TechnischeGrenzen.vb
 
     '================================================================================
 End Class

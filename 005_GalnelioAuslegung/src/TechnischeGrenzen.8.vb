@@ -32,7 +32,7 @@ Partial Public Class TechnischeGrenzen
 
         '//Max-Grenze für maximalen Strang
         '--------------------------------------------------------------
-        m_maxAnzStrings = CInt(Math.Floor(m_Wechselrichter.IMaxDC * iDCMaxFaktor / berechneIModul(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, TemperaturFuerStrom_grad)))
+        m_maxAnzStrings = CInt(Math.Floor(m_Wechselrichter.getIdcMax_A * iDCMaxFaktor / getIMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, getTempFuerIMPPBerechnung())))
 
         ' ReDim without Preserve sizes the arrays to the tracker count and discards earlier
         ' results.
@@ -47,21 +47,21 @@ Partial Public Class TechnischeGrenzen
         For MPPTracker = 0 To m_Wechselrichter.ListMPPTracker.Count - 1
             '//Max Anzahl an Module pro String
             '--------------------------------------------------------------------------------------
-            m_maxAnzModuleProString(MPPTracker) = CInt(Math.Floor(CDbl(m_Wechselrichter.UMaxDC) * uSysMaxFaktor / berechneULeerlaufModul(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)))
+            m_maxAnzModuleProString(MPPTracker) = CInt(Math.Floor(CDbl(m_Wechselrichter.UdcMax_V) * uSysMaxFaktor / getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)))
             faktorUSys = uSysMaxFaktor
             ' Keeps the smaller of the inverter limit and the module's own maximum system voltage,
             ' both allowing 1% over, so a string stays within either. Example: 1000 V with 45 V
             ' open-circuit per module gives floor(1010 / 45) = 22.
-            m_maxAnzModuleProString(MPPTracker) = Math.Min(m_maxAnzModuleProString(MPPTracker), CInt(Math.Floor(CDbl(m_PVModul.MaxSystemspannung) * faktorUSys / berechneULeerlaufModul(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul))))
+            m_maxAnzModuleProString(MPPTracker) = Math.Min(m_maxAnzModuleProString(MPPTracker), CInt(Math.Floor(CDbl(m_PVModul.UmaxSystem_V) * faktorUSys / getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul))))
 
             '//Bestimme die minimalen Moduleanzahlen pro String..
             'Rechnung: Eingangsspannung / (Spannung pro Modul)
             '---------------------------------------------------
-            m_minAnzModuleProString(MPPTracker) = CInt(Math.Ceiling(CDbl(m_Wechselrichter.UMinMPP) / berechneUMppModul(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_maxTemperatur_grad, m_PVModul)))
+            m_minAnzModuleProString(MPPTracker) = CInt(Math.Ceiling(CDbl(m_Wechselrichter.UmppMin_V) / getUMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_maxTemperatur_grad, m_PVModul)))
 
             '//Max. Anzahl an parallelen PV-Strängen pro MPP-Tracker
             '----------------------------------------------------------------------------
-            m_maxAnzStringsProMPPTracker(MPPTracker) = CInt(Math.Floor(getIMaxDCMPPTracker(MPPTracker, m_Wechselrichter) * iDCMaxFaktor / berechneIModul(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, TemperaturFuerStrom_grad)))
+            m_maxAnzStringsProMPPTracker(MPPTracker) = CInt(Math.Floor(Controller.WechselrichterController.getIdcMax_A(MPPTracker, m_Wechselrichter) * iDCMaxFaktor / getIMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, getTempFuerIMPPBerechnung())))
 
             '//min Anzahl an parallelen Strings pro MPP Tracker
             '----------------------------------------------------------------
@@ -75,14 +75,14 @@ Partial Public Class TechnischeGrenzen
 
         ' Reference power is the plant value if positive. Otherwise, when the check is on, it is
         ' AC or DC nominal power by inverter type. In all other cases it is AC nominal power.
-        m_bezugsleistung = CDbl(m_Wechselrichter.PNennAC)
-        If Me.Anlage.Bezugsleistung > 0D Then
-            m_bezugsleistung = CDbl(Me.Anlage.Bezugsleistung)
+        m_bezugsleistung = CDbl(m_Wechselrichter.PacNenn_VA)
+        If My.Settings.Bezugsleistung_W > 0D Then
+            m_bezugsleistung = CDbl(My.Settings.Bezugsleistung_W)
         ElseIf m_IstStrangWechsleichterBeachten = True Then
             If m_Wechselrichter.IstStrangWechselrichter Then
-                m_bezugsleistung = CDbl(m_Wechselrichter.PNennAC)
+                m_bezugsleistung = CDbl(m_Wechselrichter.PacNenn_VA)
             Else
-                m_bezugsleistung = CDbl(m_Wechselrichter.PNennDC)
+                m_bezugsleistung = CDbl(m_Wechselrichter.PdcNenn_W)
             End If
         End If
         ' Only the magnitude of the shift factor scales the reference power; its sign is ignored.
@@ -90,16 +90,16 @@ Partial Public Class TechnischeGrenzen
 
         ' Rounding the minimum up and the maximum down keeps the module count inside the
         ' percentage range. Example: 10000 W at 90% with 250 W modules gives 36.
-        m_minAnzModuleAmWechselrichter = CInt(Math.Ceiling(m_bezugsleistung * m_minLeistungsverhaeltnis_prozent / 100.0 / CDbl(m_PVModul.Nennleistung)))
-        m_maxAnzModuleAmWechselrichter = CInt(Math.Floor(m_bezugsleistung * m_maxLeistungsverhaeltnis_prozent / 100.0 / CDbl(m_PVModul.Nennleistung)))
+        m_minAnzModuleAmWechselrichter = CInt(Math.Ceiling(m_bezugsleistung * m_minLeistungsverhaeltnis_prozent / 100.0 / CDbl(m_PVModul.Pmpp_W)))
+        m_maxAnzModuleAmWechselrichter = CInt(Math.Floor(m_bezugsleistung * m_maxLeistungsverhaeltnis_prozent / 100.0 / CDbl(m_PVModul.Pmpp_W)))
 
         ' The builder is used without a Nothing check, so it must be passed whenever this flag is
         ' True.
         If p_schreibeDebugstringTechnischMoeglicheVerschaltungen = True Then
             p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("")
-            p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("" & CStr(m_minTemperaturFuerMpp_grad) & "" & CStr(berechneUMppModul(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)) & "")
-            p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("" & CStr(m_minTemperaturFuerMpp_grad) & "" & CStr(berechneULeerlaufModul(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)) & "")
-            p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("" & CStr(TemperaturFuerStrom_grad) & "" & CStr(berechneIModul(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, TemperaturFuerStrom_grad)) & "")
+            p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("" & CStr(m_minTemperaturFuerMpp_grad) & "" & CStr(getUMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)) & "")
+            p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("" & CStr(m_minTemperaturFuerMpp_grad) & "" & CStr(getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul)) & "")
+            p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("" & CStr(getTempFuerIMPPBerechnung()) & "" & CStr(getIMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, getTempFuerIMPPBerechnung())) & "")
             p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("PV Module pro String: " & CStr(m_maxAnzModuleProString(0)) & "")
             p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("" & CStr(m_minAnzModuleProString(0)) & "")
             p_DebugstringTechnischMoeglicheVerschaltungen.AppendLine("Pv Module pro Strang: " & CStr(m_maxAnzStrings) & "")

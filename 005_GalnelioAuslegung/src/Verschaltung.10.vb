@@ -20,11 +20,11 @@ Partial Public Class Verschaltung
     ''' consulted.
     ''' </summary>
     Public Function getPVModulAnMPPT(ByVal p_MPPT As Integer) As [Interface].Elektrik.IPVModul Implements [Interface].Strangverschaltung.IVerschaltung.getPVModulAnMPPT
-        If Not (Me.Generator IsNot Nothing) Then Return Nothing
-        If Not (Me.Generator.Anschlussklemmen IsNot Nothing) Then Return Nothing
-        If Not (Me.Generator.Anschlussklemmen.GetLength(0) >= 1) Then Return Nothing
+        If Not (Me.m_arrAnschlussklemmen IsNot Nothing) Then Return Nothing
+        If Not (Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing) Then Return Nothing
+        If Not (Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1) Then Return Nothing
 
-        Dim Klemmen = CType(Me.Generator.Anschlussklemmen, Anschlussklemme.Data())
+        Dim Klemmen = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
         For Each Klemme In Klemmen
             If Klemme IsNot Nothing AndAlso _
                 Klemme.MPPT = p_MPPT _
@@ -38,26 +38,26 @@ Partial Public Class Verschaltung
     Public Function getAnzahlStraengeAnMPPT(ByVal p_MPPT As Integer) As Integer Implements [Interface].Strangverschaltung.IVerschaltung.getAnzahlStraengeAnMPPT
         Dim Anzahl As Integer = 0
 
-        If Not (Me.Generator IsNot Nothing) Then Return 0
-        If Not (Me.Generator.Anschlussklemmen IsNot Nothing) Then Return 0
-        If Not (Me.Generator.Anschlussklemmen.GetLength(0) >= 1) Then Return 0
+        If Not (Me.m_arrAnschlussklemmen IsNot Nothing) Then Return 0
+        If Not (Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing) Then Return 0
+        If Not (Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1) Then Return 0
 
         ' A negative tracker number counts strings on all terminals, the same result as
         ' getAnzahlStraengeGesamt.
         If p_MPPT < 0 Then
-            Dim Klemmen = CType(Me.Generator.Anschlussklemmen, Anschlussklemme.Data())
+            Dim Klemmen = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
             For Each Klemme In Klemmen
                 If Klemme IsNot Nothing Then
-                    Anzahl += Klemme.Anzahl
+                    Anzahl += Klemme.AnzahlStrings
                 End If
             Next
         Else
-            Dim Klemmen = CType(Me.Generator.Anschlussklemmen, Anschlussklemme.Data())
+            Dim Klemmen = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
             For Each Klemme In Klemmen
                 If Klemme IsNot Nothing AndAlso _
                     Klemme.MPPT = p_MPPT Then
 
-                    Anzahl += Klemme.Anzahl
+                    Anzahl += Klemme.AnzahlStrings
 
                 End If
             Next
@@ -69,15 +69,15 @@ Partial Public Class Verschaltung
     Public Function getAnzahlStraengeGesamt() As Integer Implements [Interface].Strangverschaltung.IVerschaltung.getAnzahlStraengeGesamt
         Dim Anzahl As Integer = 0
 
-        If Not (Me.Generator IsNot Nothing) Then Return 0
-        If Not (Me.Generator.Anschlussklemmen IsNot Nothing) Then Return 0
-        If Not (Me.Generator.Anschlussklemmen.GetLength(0) >= 1) Then Return 0
+        If Not (Me.m_arrAnschlussklemmen IsNot Nothing) Then Return 0
+        If Not (Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing) Then Return 0
+        If Not (Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1) Then Return 0
 
-        Dim Klemmen = CType(Me.Generator.Anschlussklemmen, Anschlussklemme.Data())
+        Dim Klemmen = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
 
         For Each Klemme In Klemmen
             If Klemme IsNot Nothing Then
-                Anzahl += Klemme.Anzahl
+                Anzahl += Klemme.AnzahlStrings
             End If
         Next
         Return Anzahl
@@ -88,16 +88,16 @@ Partial Public Class Verschaltung
     ''' on this tracker.
     ''' </summary>
     Public Function getAnzahlModuleProStrangAnMPPT(ByVal p_MPPT As Integer) As Integer Implements [Interface].Strangverschaltung.IVerschaltung.getAnzahlModuleProStrangAnMPPT
-        If Not (Me.Generator IsNot Nothing) Then Return 0
-        If Not (Me.Generator.Anschlussklemmen IsNot Nothing) Then Return 0
-        If Not (Me.Generator.Anschlussklemmen.GetLength(0) >= 1) Then Return 0
+        If Not (Me.m_arrAnschlussklemmen IsNot Nothing) Then Return 0
+        If Not (Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing) Then Return 0
+        If Not (Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1) Then Return 0
 
-        Dim Klemmen = CType(Me.Generator.Anschlussklemmen, Anschlussklemme.Data())
+        Dim Klemmen = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
         For Each Klemme In Klemmen
             If Klemme IsNot Nothing AndAlso _
                  Klemme.MPPT = p_MPPT Then
 
-                Return Klemme.Module_pro_Strang
+                Return Klemme.AnzahlModuleProString
             End If
         Next
         Return 0
@@ -108,15 +108,15 @@ Partial Public Class Verschaltung
     ''' on this tracker. Callers can tell the two cases apart.
     ''' </summary>
     Public Function getInterneVerschaltungIndexAnMPPT(ByVal p_MPPT As Integer) As Integer Implements [Interface].Strangverschaltung.IVerschaltung.getInterneVerschaltungIndexAnMPPT
-        If Not (Me.Generator IsNot Nothing) Then Return 0
-        If Not (Me.Generator.Anschlussklemmen IsNot Nothing) Then Return 0
-        If Not (Me.Generator.Anschlussklemmen.GetLength(0) >= 1) Then Return 0
+        If Not (Me.m_arrAnschlussklemmen IsNot Nothing) Then Return 0
+        If Not (Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing) Then Return 0
+        If Not (Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1) Then Return 0
 
-        Dim Klemmen = CType(Me.Generator.Anschlussklemmen, Anschlussklemme.Data())
+        Dim Klemmen = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
         For Each Klemme In Klemmen
             If Klemme IsNot Nothing AndAlso _
                 Klemme.MPPT = p_MPPT Then
-                Return Klemme.ID
+                Return Klemme.InterneVerschaltungsIndex
             End If
         Next
         Return -1
@@ -127,14 +127,14 @@ Partial Public Class Verschaltung
     ''' when no terminal matches.
     ''' </summary>
     Public Function getDachVonMPPT(ByVal p_MPPT As Integer) As Integer Implements [Interface].Strangverschaltung.IVerschaltung.getDachVonMPPT
-        If Not Me.Generator Is Nothing Then
-            If Me.Generator.Anschlussklemmen IsNot Nothing Then
-                If Me.Generator.Anschlussklemmen.GetLength(0) >= 1 Then
-                    Dim Klemmen = CType(Me.Generator.Anschlussklemmen, Anschlussklemme.Data())
+        If Not Me.m_arrAnschlussklemmen Is Nothing Then
+            If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing Then
+                If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
+                    Dim Klemmen = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
                     For Each Klemme In Klemmen
                         If Klemme IsNot Nothing AndAlso _
                             Klemme.MPPT = p_MPPT Then
-                            Return Klemme.ID
+                            Return Klemme.InterneVerschaltungsIndex
                         End If
                     Next
                 Else
@@ -152,13 +152,13 @@ Partial Public Class Verschaltung
     Public Function getDachVonASKIndex(ByVal p_ASKIndex As Integer) As Integer Implements [Interface].Strangverschaltung.IVerschaltung.getDachVonASKIndex
         Dim DachID As Integer = -1
 
-        If Me.Generator IsNot Nothing Then
-            If Me.Generator.Anschlussklemmen IsNot Nothing Then
-                If Me.Generator.Anschlussklemmen.GetLength(0) >= 1 Then
+        If Me.m_arrAnschlussklemmen IsNot Nothing Then
+            If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing Then
+                If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
 
-                    If Me.Generator IsNot Nothing AndAlso _
-                        Me.Generator(p_ASKIndex) IsNot Nothing Then
-                        Return Me.Generator(p_ASKIndex).ID
+                    If Me.m_arrAnschlussklemmen IsNot Nothing AndAlso _
+                        Me.m_arrAnschlussklemmen.getAnschlussklemme(p_ASKIndex) IsNot Nothing Then
+                        Return Me.m_arrAnschlussklemmen.getAnschlussklemme(p_ASKIndex).InterneVerschaltungsIndex
                     End If
                     Return DachID
                 Else
@@ -179,21 +179,21 @@ Partial Public Class Verschaltung
     Public Function getMPPTVonDach(ByVal p_DachID As Integer) As String Implements [Interface].Strangverschaltung.IVerschaltung.getMPPTVonDach
         Dim temp As String = String.Empty
 
-        If Not Me.Generator Is Nothing Then
+        If Not Me.m_arrAnschlussklemmen Is Nothing Then
 
-            If Me.Generator.Anschlussklemmen Is Nothing Then Return "-"
+            If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then Return "-"
 
-            If Me.Generator.Anschlussklemmen.GetLength(0) >= 1 Then
+            If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
 
-                For j2 = 0 To Me.Generator.Anschlussklemmen.GetLength(0) - 1
+                For j2 = 0 To Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) - 1
                     ' Empty slots in the terminal array are skipped so that they do not break the
                     ' ID comparison.
-                    If CType(Me.Generator.Anschlussklemmen(j2), Anschlussklemme.Data) Is Nothing Then Continue For
-                    If CType(Me.Generator.Anschlussklemmen(j2), Anschlussklemme.Data).ID = p_DachID Then
+                    If CType(Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(j2), Anschlussklemme.Data) Is Nothing Then Continue For
+                    If CType(Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(j2), Anschlussklemme.Data).InterneVerschaltungsIndex = p_DachID Then
                         If temp <> String.Empty Then
                             temp &= ";"
                         End If
-                        temp &= CStr(CType(Me.Generator.Anschlussklemmen(j2), Anschlussklemme.Data).MPPT)
+                        temp &= CStr(CType(Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(j2), Anschlussklemme.Data).MPPT)
                     End If
                 Next
             Else
@@ -212,10 +212,10 @@ Partial Public Class Verschaltung
     ''' Returns 0 when nothing matches, which cannot be told apart from a real orientation of 0.
     ''' </summary>
     Public Function getAusrichtungAnMPPT(ByVal p_MPPT As Integer) As Double Implements [Interface].Strangverschaltung.IVerschaltung.getAusrichtungAnMPPT
-        If Me.Generator IsNot Nothing Then
-            If Me.Generator.Anschlussklemmen IsNot Nothing AndAlso _
-                Me.Generator.Anschlussklemmen.GetLength(0) >= 1 Then
-                Dim Klemmen = CType(Me.Generator.Anschlussklemmen, Anschlussklemme.Data())
+        If Me.m_arrAnschlussklemmen IsNot Nothing Then
+            If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing AndAlso _
+                Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
+                Dim Klemmen = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
                 For Each Klemme In Klemmen
                     If Klemme IsNot Nothing AndAlso _
                         Klemme.MPPT = p_MPPT Then
@@ -238,11 +238,11 @@ Partial Public Class Verschaltung
     ''' </summary>
     Public Function getNeigungAnMPPT(ByVal p_MPPT As Integer) As Double Implements [Interface].Strangverschaltung.IVerschaltung.getNeigungAnMPPT
 
-        If Me.Generator IsNot Nothing Then
-            If Me.Generator.Anschlussklemmen IsNot Nothing AndAlso _
-                Me.Generator.Anschlussklemmen.GetLength(0) >= 1 Then
+        If Me.m_arrAnschlussklemmen IsNot Nothing Then
+            If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing AndAlso _
+                Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
 
-                Dim Klemmen = CType(Me.Generator.Anschlussklemmen, Anschlussklemme.Data())
+                Dim Klemmen = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
                 For Each Klemme In Klemmen
                     If Klemme IsNot Nothing AndAlso _
                          Klemme.MPPT = p_MPPT Then
@@ -265,13 +265,13 @@ Partial Public Class Verschaltung
         ' For example, 10000 W with the default 0.7 on 2 trackers gives 10000 * 0.7 / 2 * 100 =
         ' 350000. The division is floating-point, so a tracker count of zero gives infinity rather
         ' than an exception.
-        Return ((Me.getGesamtPVLeistung_W(False) * p_Begrenzung) / CInt(Me.Projekt.Wechselrichter.AnzahlTracker) * 100)
+        Return ((Me.getGesamtPVLeistung_W(False) * p_Begrenzung) / CInt(Me.Wechselrichter.AnzahlMppTracker) * 100)
     End Function
 
     Public Function CosPhiWarnung() As Boolean Implements [Interface].Strangverschaltung.IVerschaltung.CosPhiWarnung
         ' True only when the project power factor exceeds the set value and the set value is above
         ' 0.7. The field starts at 0, so no warning appears until a value above 0.7 has been set.
-        If Me.Projekt.PhasenLeistungsfaktor > Me.m_CosPhi_Eingestellt AndAlso Me.m_CosPhi_Eingestellt > 0.7 Then
+        If Me.Wechselrichter.CosPhi > Me.m_CosPhi_Eingestellt AndAlso Me.m_CosPhi_Eingestellt > 0.7 Then
             Return True
         Else
             Return False
@@ -282,7 +282,7 @@ Partial Public Class Verschaltung
     ''' The check itself lives in AllgemeineMethoden. This instance is passed in as the wiring to
     ''' check.
     ''' </summary>
-    Public Function CheckMppSpannung(ByVal p_MinTemperaturGrad As Double, ByVal p_EinstrahlungWProQm As Double, ByVal p_AuslegungsVariante As [Enum].AuslegungsVariante) As Boolean Implements [Interface].Strangverschaltung.IVerschaltung.CheckMppSpannung
+    Public Function CheckMppSpannung(ByVal p_MinTemperaturGrad As Double, ByVal p_EinstrahlungWProQm As Double, ByVal p_AuslegungsVariante As [Enum].AuslegungsVariante) As Boolean
 
         'Benutze Vorhandene Methode/Berechnung
         Dim p_Aktuelles_Verteilerprojekt As New MehrereDaecher.AllgemeineMethoden

@@ -9,39 +9,39 @@ Partial Public Class Verschaltung
     Implements IXmlSerializable
     Implements IVerschaltung
 #Region "Public Methods"
-    Public Function CheckStrom(p_MaxTemperaturGrad As Double, p_EinstrahlungWProQm As Double, ByVal p_AuslegungsVariante As [Enum].AuslegungsVariante) As Boolean Implements IVerschaltung.CheckStrom
+    Public Function CheckStrom(p_MaxTemperaturGrad As Double, p_EinstrahlungWProQm As Double, ByVal p_AuslegungsVariante As [Enum].AuslegungsVariante) As Boolean
         Dim anzahlModuleProStrangAnMppt As Integer
         Dim strangStrom As Decimal
         Dim allgMeth As New MehrereDaecher.AllgemeineMethoden
 
-        For i As Integer = 0 To Me.Wechselrichter.AnzahlMppt - 1
-            Dim modul As IPVModul = Me.getModulVonMppt(i)
+        For i As Integer = 0 To Me.Wechselrichter.AnzahlMppTracker - 1
+            Dim modul As IPVModul = Me.getPVModulAnMPPT(i)
             ' Trackers without a module are skipped, so they never make the check fail.
             If modul Is Nothing Then
                 Continue For
             End If
 
-            anzahlModuleProStrangAnMppt = Me.getMaxAnzahModulelProStrangAnMppt(i)
+            anzahlModuleProStrangAnMppt = Me.getAnzahlModuleProStrangAnMPPT(i)
 
             ' Isc is scaled from the 25 °C and 1000 W/m² reference to the given temperature and
             ' irradiance, then multiplied by the largest module count of any string on this
             ' tracker.
-            strangStrom = VerhalteModulStromBeiTemp(CDec(p_MaxTemperaturGrad), CDec(p_EinstrahlungWProQm), modul.TkIsc, modul.Isc, 25, 1000) * anzahlModuleProStrangAnMppt
+            strangStrom = Galnelio.Berechnung.Elektrik.PVModul.getIsc_A(CDec(p_MaxTemperaturGrad), CDec(p_EinstrahlungWProQm), modul.TK_Isc_AproK, modul.Isc_A, 25, 1000) * anzahlModuleProStrangAnMppt
 
             If p_AuslegungsVariante = [Enum].AuslegungsVariante.KOSTALNeueGeneration Then
                 ' The new-generation variant replaces the value from the line above and starts
                 ' from IscMax instead of Isc.
-                strangStrom = VerhalteModulStromBeiTempNeueGeneration(CDec(p_MaxTemperaturGrad), CDec(p_EinstrahlungWProQm), modul.TkIsc, modul.IscMax, 25, 1000) * anzahlModuleProStrangAnMppt
+                strangStrom = Galnelio.Berechnung.Elektrik.PVModul.getIsc_A(CDec(p_MaxTemperaturGrad), CDec(p_EinstrahlungWProQm), modul.TK_Isc_AproK, modul.Isc_A, 25, 1000) * anzahlModuleProStrangAnMppt
             End If
 
             ' Layouts allowed for SMA Sunny High Power are checked against short-circuit current
             ' plus reserve. All others are checked against the maximum input current.
             If allgMeth.IstVerschaltungFuerSMAsunnyHighPowerZulaessig(Me) Then
-                If strangStrom > Me.Wechselrichter.ListMPPTracker(i).MaxKurzschlussstrom + Me.Wechselrichter.ListMPPTracker(i).Stromreserve Then
+                If strangStrom > Me.Wechselrichter.ListMPPTracker(i).IscMax_A Then
                     Return False
                 End If
             Else
-                If strangStrom > Me.Wechselrichter.ListMPPTracker(i).MaxEingangsstrom Then
+                If strangStrom > Me.Wechselrichter.ListMPPTracker(i).IdcMax_A Then
                     Return False
                 End If
             End If
@@ -53,15 +53,15 @@ Partial Public Class Verschaltung
     End Function
     Public Function getInterneVerschaltungenString() As String Implements IVerschaltung.getInterneVerschaltungenString
         Dim strangBelegung As New Generic.List(Of Integer)
-        For Each anschluss As Anschlussklemme.Data In Me.Anschlussklemmen.Liste
+        For Each anschluss As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
             If anschluss Is Nothing Then
                 Continue For
             End If
             ' Each terminal is listed once, however many entries use it.
-            If strangBelegung.Contains(anschluss.Klemme) Then
+            If strangBelegung.Contains(anschluss.InterneVerschaltungsIndex) Then
                 Continue For
             End If
-            strangBelegung.Add(anschluss.Klemme)
+            strangBelegung.Add(anschluss.InterneVerschaltungsIndex)
         Next
 
         ' For example, terminals 3, 1, 3 give "1" & Chr(13) & "3" & Chr(13). An empty list gives
@@ -87,11 +87,11 @@ Partial Public Class Verschaltung
             Return 0
         End If
 
-        If Me.Anschlussklemmen.Liste Is Nothing Then
+        If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
             Return 0
         End If
 
-        If Me.Anschlussklemmen.Liste.GetLength(0) < 1 Then
+        If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) < 1 Then
             Return 0
         End If
 
@@ -100,21 +100,21 @@ Partial Public Class Verschaltung
         modulProStrang = Integer.MaxValue
         alleModule = 0
 
-        For i As Integer = 0 To Me.Wechselrichter.AnzahlMppt - 1
-            modul = Me.getModulVonMppt(i)
-            Dim leerlaufspannung As Decimal = modul.getLeerlaufspannung(p_MinTemperatur, 1000, True)
+        For i As Integer = 0 To Me.Wechselrichter.AnzahlMppTracker - 1
+            modul = Me.getPVModulAnMPPT(i)
+            Dim leerlaufspannung As Decimal = modul.getUoc_V(p_MinTemperatur, 1000, True)
 
-            minModule = p_DCOptimizer.MinAnzahlModuleProStrang
-            maxModule = p_DCOptimizer.MaxAnzahlModuleProStrang
+            minModule = p_DCOptimizer.DCO_pro_Strang_Min_3Phasig
+            maxModule = p_DCOptimizer.DCO_pro_Strang_Max_3Phasig
 
             ' Single-phase inverters use the optimizer's single-phase string limits.
-            If Me.Wechselrichter.AnzahlPhasen = 1 Then
-                maxModule = p_DCOptimizer.MaxAnzahlModuleProStrangEinphasig
-                minModule = p_DCOptimizer.MinAnzahlModuleProStrangEinphasig
+            If Me.Wechselrichter.AnzahlEinspeisePhasen = 1 Then
+                maxModule = p_DCOptimizer.DCO_pro_Strang_Max_1Phasig
+                minModule = p_DCOptimizer.DCO_pro_Strang_Min_1Phasig
             End If
 
-            For Each klemmen As Anschlussklemme.Data In Me.Anschlussklemmen.Liste
-                anzahlProStrang = klemmen.AnzahlModule
+            For Each klemmen As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
+                anzahlProStrang = klemmen.getAnzahlModule
 
                 If anzahlProStrang <= 0 Then
                     Continue For
@@ -124,10 +124,10 @@ Partial Public Class Verschaltung
                     Continue For
                 End If
 
-                If p_DCOptimizer.MaxAnzahlModuleProOptimizer > 1 Then
+                If p_DCOptimizer.MaxAnzahlPVModule > 1 Then
                     ' Carries the smallest modules-per-optimizer value across all strings seen so
                     ' far.
-                    modulProStrang = Math.Min(p_DCOptimizer.MaxAnzahlModuleProOptimizer, modulProStrang)
+                    modulProStrang = Math.Min(p_DCOptimizer.MaxAnzahlPVModule, modulProStrang)
 
                     If anzahlProStrang < minModule * modulProStrang Then
                         modulProStrang = 0
@@ -190,24 +190,24 @@ Partial Public Class Verschaltung
 
         DCOpt = Me.DCOptimierer.Optimierer
 
-        modul = Me.getModulVonMppt(p_Mppt)
+        modul = Me.getPVModulAnMPPT(p_Mppt)
 
-        io = DCOpt.Strom
-        If Me.Wechselrichter.AnzahlPhasen = 1 Then
+        io = DCOpt.Ausgangsstrom_Max_Ampere
+        If Me.Wechselrichter.AnzahlEinspeisePhasen = 1 Then
             ' Single-phase inverters are limited by the optimizer's reverse current.
-            io = DCOpt.ReversStrom
+            io = DCOpt.Eingangstrom_Max_Volt
         End If
 
-        anzahlModule = Me.getMaxAnzahModulelProStrangAnMppt(p_Mppt)
+        anzahlModule = Me.getAnzahlModuleProStrangAnMPPT(p_Mppt)
 
         ' The tracker's share of total current, scaled by the percentage.
-        mstrom = Me.getGesamtstrom(Me.Modultyp, True) / Me.Wechselrichter.AnzahlMppt * CDbl(p_MaxLV_Prozent) / 100
+        mstrom = (Me.m_arrAnschlussklemmen.getAnzahlStraenge() * CDbl(Me.PVModul.Impp_A)) / Me.Wechselrichter.AnzahlMppTracker * CDbl(p_MaxLV_Prozent) / 100
 
         ' The per-module share is capped at the optimizer's current.
         anz = Math.Min(mstrom / anzahlModule, io)
 
         ' For example, 9 A over an Imp of 4 A gives Floor(2.25) = 2 modules.
-        i = CInt(Math.Floor(anz / CDbl(modul.Imp)))
+        i = CInt(Math.Floor(anz / CDbl(modul.Impp_A)))
 
         Return i
 
@@ -217,13 +217,13 @@ Partial Public Class Verschaltung
             Return False
         End If
 
-        If Me.Anschlussklemmen.Liste Is Nothing Then
+        If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
             Return False
         End If
 
-        For i As Integer = 0 To Me.Wechselrichter.AnzahlMppt - 1
+        For i As Integer = 0 To Me.Wechselrichter.AnzahlMppTracker - 1
             ' One tracker with no string modules makes the whole wiring incomplete.
-            If Me.getAnzahlStrangModuleProMppt(i) = 0 Then
+            If Me.getAnzahlModuleAnMPPT(i) = 0 Then
                 Return False
             End If
         Next

@@ -135,7 +135,7 @@ Partial Public Class Verschaltung
 
 		' The AC cable and the string coupling line are stored through their setters, not assigned
 		' directly.
-		SetACKabel(p_ACVerkabelung)
+		Me.ACVerkabelung = p_ACVerkabelung
 
 		m_Warnung = p_Warnung
 		m_CosPhi_Eingestellt = p_CosPhi_Eingestellt
@@ -144,7 +144,7 @@ Partial Public Class Verschaltung
 			m_Kabelstrecke = CType(p_Kabelstrecke.copy, [Interface].Elektrik.IVerkabelungStrecke)
 		End If
 		If p_Strangkoppelleitung IsNot Nothing Then
-			SetStrangkoppelleitung(p_Strangkoppelleitung.copy)
+			Me.Strangkoppelleitung = CType(p_Strangkoppelleitung.copy, Stufe.StrangkoppelleitungStufe)
 		End If
 
 		m_EnergieErtragSpezifisch_Gedaempft_kWhProkWp = p_EnergieErtragSpezifisch_Gedaempft_kWhProkWp
@@ -163,7 +163,7 @@ Partial Public Class Verschaltung
 		m_FehlerMppSpannungMax = p_FehlerMppSpannungMax
 		' The article number starts as String.Empty above, and the setter then decides what is
 		' stored.
-		SetArtikelnummerPvSpeicher(ArktikelnummerPvSpeicher)
+		Me.ArtikelnummerPvSpeicher = ArktikelnummerPvSpeicher
 
 	End Sub
 

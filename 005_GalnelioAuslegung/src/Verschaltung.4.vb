@@ -18,7 +18,7 @@ Partial Public Class Verschaltung
     ''' This is the same list object that ArrAnschlussklemmen returns. Assigning a new list
     ''' through ArrAnschlussklemmen changes what this interface member returns.
     ''' </summary>
-    Public ReadOnly Property Anschlussklemmen As Galnelio.Interface.Strangverschaltung.Anschlussklemme.IDataList Implements IAnschlussklemmenKombination.Anschlussklemmen
+    Public ReadOnly Property Anschlussklemmen As Galnelio.Interface.Strangverschaltung.Anschlussklemme.IDataList Implements IVerschaltung.Anschlussklemmen
         Get
             Return Me.m_arrAnschlussklemmen
         End Get
@@ -155,8 +155,8 @@ Partial Public Class Verschaltung
 
         If Me.m_arrAnschlussklemmen Is Nothing Then Return True
 
-        For Each klemme In Me.m_arrAnschlussklemmen.ToArray()
-            If Not Object.Equals(Me.m_arrAnschlussklemmen(0), klemme) Then
+        For Each klemme In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
+            If Not Object.Equals(Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(0), klemme) Then
                 Return False
             End If
         Next
@@ -275,8 +275,8 @@ Partial Public Class Verschaltung
         Get
             If Not Me.StufeYStecker1 Is Nothing Then
                 If Me.StufeYStecker1.Anzahl <> 0 Then
-                    If Not Me.StufeYStecker1.SteckerPlus Is Nothing AndAlso _
-                            Not Me.StufeYStecker1.SteckerMinus Is Nothing Then
+                    If Not Me.StufeYStecker1.YSteckerStecker Is Nothing AndAlso _
+                            Not Me.StufeYStecker1.YSteckerBuchse Is Nothing Then
                         Return True
                     Else
                         Return False
@@ -519,8 +519,8 @@ Partial Public Class Verschaltung
 
         ' When a maximum apparent power above zero is set, the string inverter flag is never
         ' consulted.
-        If p_Wechselrichter.Scheinleistung_max_VA > 0 Then
-            Return CDbl(p_Wechselrichter.Scheinleistung_max_VA) * CosPhiHelper.lambdaWinkel(p_VerschiebungsFaktor)
+        If p_Wechselrichter.PacMax_VA > 0 Then
+            Return CDbl(p_Wechselrichter.PacMax_VA) * Global.Galnelio.Berechnung.Elektrik.CosPhiHelper.lambdaWinkel(p_VerschiebungsFaktor)
         End If
 
         ' With the flag set, string inverters are rated by maximum active power and all other
@@ -528,12 +528,12 @@ Partial Public Class Verschaltung
         ' used.
         If p_IstStrangWechsleichterBeachten Then
             If p_Wechselrichter.IstStrangWechselrichter Then
-                Return CDbl(p_Wechselrichter.Wirkleistung_max_W) * CosPhiHelper.lambdaWinkel(p_VerschiebungsFaktor)
+                Return CDbl(p_Wechselrichter.PacMax_VA) * Global.Galnelio.Berechnung.Elektrik.CosPhiHelper.lambdaWinkel(p_VerschiebungsFaktor)
             Else
-                Return CDbl(p_Wechselrichter.Wirkleistung_Nenn_W) * CosPhiHelper.lambdaWinkel(p_VerschiebungsFaktor)
+                Return CDbl(p_Wechselrichter.PacNenn_VA) * Global.Galnelio.Berechnung.Elektrik.CosPhiHelper.lambdaWinkel(p_VerschiebungsFaktor)
             End If
         Else
-            Return CDbl(p_Wechselrichter.Wirkleistung_max_W) * CosPhiHelper.lambdaWinkel(p_VerschiebungsFaktor)
+            Return CDbl(p_Wechselrichter.PacMax_VA) * Global.Galnelio.Berechnung.Elektrik.CosPhiHelper.lambdaWinkel(p_VerschiebungsFaktor)
         End If
 
     End Function
@@ -557,20 +557,20 @@ Partial Public Class Verschaltung
         gesamtPVLeistung_W = 0
         ' ArrAnschlussklemmen must not be Nothing here, unlike in
         ' alleKlemmenGleichVerschaltet. Clamps that are Nothing are skipped.
-        For i = 0 To Me.ArrAnschlussklemmen.ToArray().GetLength(0) - 1
+        For i = 0 To Me.ArrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) - 1
 
-            If Not Me.ArrAnschlussklemmen(i) Is Nothing Then
+            If Not Me.ArrAnschlussklemmen.ArrAnschlussklemmen(i) Is Nothing Then
 
                 ' Each clamp adds Anzahl times ModuleProString times the module rating. For
                 ' example, 2 strings of 12 modules at 400 W give 9,600 W.
-                pvLeistung_W = Me.ArrAnschlussklemmen(i).Anzahl * Me.ArrAnschlussklemmen(i).ModuleProString
+                pvLeistung_W = Me.ArrAnschlussklemmen.ArrAnschlussklemmen(i).AnzahlStrings * Me.ArrAnschlussklemmen.ArrAnschlussklemmen(i).AnzahlModuleProString
 
                 ' A module set on the clamp takes precedence over the module of the whole
                 ' system.
-                If Not Me.ArrAnschlussklemmen(i).PVModul Is Nothing Then
-                    pvLeistung_W *= CDbl(Me.ArrAnschlussklemmen(i).PVModul.NennLeistung_W)
+                If Not Me.ArrAnschlussklemmen.ArrAnschlussklemmen(i).PVModul Is Nothing Then
+                    pvLeistung_W *= CDbl(Me.ArrAnschlussklemmen.ArrAnschlussklemmen(i).PVModul.Pmpp_W)
                 ElseIf Not Me.PVModul Is Nothing Then
-                    pvLeistung_W *= CDbl(Me.PVModul.NennLeistung_W)
+                    pvLeistung_W *= CDbl(Me.PVModul.Pmpp_W)
                 End If
 
                 gesamtPVLeistung_W += pvLeistung_W
@@ -588,8 +588,8 @@ Partial Public Class Verschaltung
     ''' Gibt an, ob eine symmetrische Einspeisung möglich ist.
     ''' </summary>
     Public Function istSymmetrischeEinspeisungTauglich() As Boolean
-        ' The result is exactly IstAnzahl3PhasenTauglich. No other condition is checked.
-        If Me.IstAnzahl3PhasenTauglich Then
+        ' The result is exactly istWr3PhasenGeraet. No other condition is checked.
+        If Me.istWr3PhasenGeraet Then
             Return True
         End If
 
@@ -603,7 +603,7 @@ Partial Public Class Verschaltung
             Else
                 ' Without an inverter the result is False. Only exactly 3 phases counts as a
                 ' three-phase device.
-                Return CBool(IIf(Me.Wechselrichter.AnzahlPhasen = 3, True, False))
+                Return CBool(IIf(Me.Wechselrichter.AnzahlEinspeisePhasen = 3, True, False))
             End If
         End Get
     End Property

@@ -9,19 +9,19 @@ Partial Public Class Verschaltung
     ''' </summary>
     Public Overloads Function getModuleProStringAmMPPT(ByVal p_mppt As Integer) As Double Implements Galnelio.[Interface].Strangverschaltung.IVerschaltung.getModuleProStringAmMPPT
 
-        If Not Anschlussklemmen Is Nothing Then
+        If Not Me.m_arrAnschlussklemmen Is Nothing Then
 
-            If Not Anschlussklemmen.Items Is Nothing Then
+            If Not Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
 
-                If Anschlussklemmen.Items.GetLength(0) >= 1 Then
+                If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
 
-                    For Each dataItem As Anschlussklemme.Data In Anschlussklemmen.Items
+                    For Each dataItem As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
                         If Not dataItem Is Nothing Then
                             If Not dataItem.MPPT = p_mppt Then
                                 Continue For
                             End If
 
-                            Return dataItem.ModuleProString
+                            Return dataItem.AnzahlModuleProString
 
                         End If
                     Next
@@ -44,19 +44,19 @@ Partial Public Class Verschaltung
 
         Dim strang As Integer = 0
 
-        If Anschlussklemmen Is Nothing Then
+        If Me.m_arrAnschlussklemmen Is Nothing Then
             Return strang
         End If
 
-        If Anschlussklemmen.Items Is Nothing Then
+        If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
             Return strang
         End If
 
-        If Anschlussklemmen.Items.GetLength(0) < 1 Then
+        If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) < 1 Then
             Return strang
         End If
 
-        For Each dataItem As Anschlussklemme.Data In Anschlussklemmen.Items
+        For Each dataItem As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
 
             If dataItem Is Nothing Then
                 Continue For
@@ -74,15 +74,15 @@ Partial Public Class Verschaltung
 
     Public Overloads Function getModuleAnzahl() As Double Implements Galnelio.[Interface].Strangverschaltung.IVerschaltung.getModuleAnzahl
 
-        If Not Anschlussklemmen Is Nothing Then
+        If Not Me.m_arrAnschlussklemmen Is Nothing Then
 
-            If Not Anschlussklemmen.Items Is Nothing Then
+            If Not Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
 
-                If Anschlussklemmen.Items.GetLength(0) >= 1 Then
+                If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
 
                     ' Counts with getAnzahlModule(True), while the area and the texts count with
                     ' False, so the two figures may differ.
-                    Return Anschlussklemmen.getAnzahlModule(True)
+                    Return Me.m_arrAnschlussklemmen.getAnzahlModule(True)
 
                 End If
 
@@ -96,15 +96,15 @@ Partial Public Class Verschaltung
 
     Public Overloads Function getGeneratorFlaeche_qm() As Double Implements Galnelio.[Interface].Strangverschaltung.IVerschaltung.getGeneratorFlaeche_qm
 
-        If Not Anschlussklemmen Is Nothing Then
+        If Not Me.m_arrAnschlussklemmen Is Nothing Then
 
-            If Not Anschlussklemmen.Items Is Nothing Then
+            If Not Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
 
-                If Anschlussklemmen.Items.GetLength(0) >= 1 Then
+                If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
 
                     ' Dividing by 1,000,000 turns mm² into m² when Laenge and Breite are in
                     ' millimetres, so 10 modules of 1700 × 1000 give 17 m².
-                    Return CDbl(((Anschlussklemmen.getAnzahlModule(False) * Modul.Laenge) * Modul.Breite) / 1000000)
+                    Return CDbl(((Me.m_arrAnschlussklemmen.getAnzahlModule(False) * Me.PVModul.Laenge_mm) * Me.PVModul.Breite_mm) / 1000000)
 
                 End If
 
@@ -122,16 +122,16 @@ Partial Public Class Verschaltung
 
         strReturn = String.Empty
 
-        strReturn = strReturn & Anschlussklemmen.getAnzahlModule(False).ToString("") & ""
+        strReturn = strReturn & Me.m_arrAnschlussklemmen.getAnzahlModule(False).ToString("") & ";"
 
-        For Each dataItem As Anschlussklemme.Data In Anschlussklemmen.Items
+        For Each dataItem As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
 
             If dataItem Is Nothing Then
                 strReturn &= ""
                 Continue For
             End If
 
-            strReturn = strReturn & dataItem.AnzahlStrings.ToString() & "" & dataItem.ModuleProString.ToString() & ""
+            strReturn = strReturn & dataItem.AnzahlStrings.ToString() & "" & dataItem.AnzahlModuleProString.ToString() & ""
 
         Next
 
@@ -150,17 +150,17 @@ Partial Public Class Verschaltung
 
         strReturn = String.Empty
 
-        strReturn = strReturn & "" & Trim(Replace(Me.Bezeichnung, "", "")) & "" & Me.getStrangspannung(True, False, p_VerschiebungsFaktor).ToString("#,##0 V") & "" & Me.getStrangspannung(False, False, p_VerschiebungsFaktor).ToString("#,##0 V") & "" & Me.StrangstromText
+        strReturn = strReturn & "" & Trim(Replace(Me.Wechselrichter.Artikelnummer, "", "")) & "" & Me.getUmppStrang().ToString("#,##0 V") & "" & Me.getUmppStrang().ToString("#,##0 V") & "" & Me.getAnzahlStraengeGesamt().ToString()
 
         If p_zeigeWRTyp = True Then
 
             If Not Me.Wechselrichter Is Nothing Then
-                strReturn = strReturn & "" & Me.Wechselrichter.Bezeichnung
+                strReturn = strReturn & "" & Me.Wechselrichter.Typ
             End If
 
         End If
 
-        intAnzahlStraenge = Me.getAnzahlStraenge()
+        intAnzahlStraenge = Me.getAnzahlStraengeGesamt()
 
         ' With no strings the stage parts are never appended, even if stages are set.
         If intAnzahlStraenge <= 0 Then
@@ -171,11 +171,11 @@ Partial Public Class Verschaltung
         strReturn = strReturn & "" & intAnzahlStraenge.ToString("") & ""
 
         If Not m_DCFreischalterStufe Is Nothing Then
-            strReturn = strReturn & m_DCFreischalterStufe.Typ.Bezeichnung & "" & CStr(m_DCFreischalterStufe.Anzahl) & ""
+            strReturn = strReturn & m_DCFreischalterStufe.Freischalter.Typ & "" & CStr(m_DCFreischalterStufe.Anzahl) & ""
         End If
 
         If Not m_ModulverteilerStufe1 Is Nothing Then
-            strReturn = strReturn & m_ModulverteilerStufe1.Typ.Bezeichnung & "" & CStr(m_ModulverteilerStufe1.Anzahl) & ""
+            strReturn = strReturn & m_ModulverteilerStufe1.Modulverteiler.Typ & "" & CStr(m_ModulverteilerStufe1.Anzahl) & ""
         End If
 
         ' Stage 2 only follows stage 1 in the text; a missing stage 2 ends the text here.
@@ -183,7 +183,7 @@ Partial Public Class Verschaltung
             Return strReturn
         End If
 
-        strReturn = strReturn & m_ModulverteilerStufe2.Typ.Bezeichnung & "" & CStr(m_ModulverteilerStufe2.Anzahl) & ""
+        strReturn = strReturn & m_ModulverteilerStufe2.Modulverteiler.Typ & "" & CStr(m_ModulverteilerStufe2.Anzahl) & ""
 
         Return strReturn
 
@@ -195,18 +195,18 @@ Partial Public Class Verschaltung
 
         strReturn = String.Empty
 
-        strReturn = strReturn & Anschlussklemmen.getAnzahlModule(False).ToString("") & ""
+        strReturn = strReturn & Me.m_arrAnschlussklemmen.getAnzahlModule(False).ToString("") & ";"
 
-        For Each dataItem As Anschlussklemme.Data In Anschlussklemmen.Items
+        For Each dataItem As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
 
             If dataItem Is Nothing Then
                 strReturn &= ""
                 Continue For
             End If
 
-            ' Every non-empty terminal needs a Dach here, since its name is read for the per-roof
-            ' text.
-            strReturn = strReturn & "" & dataItem.Dach.Bezeichnung & "" & dataItem.AnzahlStrings.ToString() & "" & dataItem.ModuleProString.ToString() & ""
+            ' Each terminal adds its roof (internal wiring index), strings and modules per string, separated by ";" so that
+            ' different counts (1 x 18 and 11 x 8) give different keys.
+            strReturn = strReturn & ";" & dataItem.InterneVerschaltungsIndex.ToString() & ";" & dataItem.AnzahlStrings.ToString() & ";" & dataItem.AnzahlModuleProString.ToString() & ";"
 
         Next
 
@@ -227,15 +227,15 @@ Partial Public Class Verschaltung
 
         ' -1 stands for the whole wiring with the main module. If Modul is Nothing, the MPPT
         ' branch runs even with -1.
-        If p_MPPT = -1 AndAlso Not Modul Is Nothing Then
+        If p_MPPT = -1 AndAlso Not Me.PVModul Is Nothing Then
 
             ' The MPP voltage of one string is module Umpp times modules per string, so 30 V × 20
             ' gives 600 V.
-            dblReturn = CDbl(Modul.Umpp * Anschlussklemmen.getModuleProString())
+            dblReturn = CDbl(Me.PVModul.Umpp_V * Me.m_arrAnschlussklemmen.getMaxAnzahlModuleProString())
 
         Else
 
-            dblReturn = CDbl(getModul(p_MPPT).Umpp * Anschlussklemmen.getModuleProString(p_MPPT))
+            dblReturn = CDbl(getPVModulAnMPPT(p_MPPT).Umpp_V * Me.m_arrAnschlussklemmen.getAnzahlModuleProString(p_MPPT))
 
         End If
 

@@ -93,11 +93,11 @@ Partial Public Class Verschaltung : Implements System.Xml.Serialization.IXmlSeri
 
                 ''' Ist die Anschlussnummer bereits in der Liste vorhanden da die Anschlussklemme als Verknüpfung
                 ''' von An- und Abschlussklemmen mehrmals vorkommt
-                If p_Listeder_InternerVerschaltungen.Contains(p_Element.interneVerschaltungsnummer()) Then
+                If p_Listeder_InternerVerschaltungen.Contains(p_Element.InterneVerschaltungsIndex()) Then
                     Continue For
                 Else
                     ''' interne Verschaltungsnummer in Liste
-                    p_Listeder_InternerVerschaltungen.Add(p_Element.interneVerschaltungsnummer())
+                    p_Listeder_InternerVerschaltungen.Add(p_Element.InterneVerschaltungsIndex())
                 End If
 
             End If
@@ -128,9 +128,9 @@ Partial Public Class Verschaltung : Implements System.Xml.Serialization.IXmlSeri
                 Continue For
             End If
 
-            If p_Element.interneVerschaltungsnummer = p_InternerVerschaltungsindex Then
+            If p_Element.InterneVerschaltungsIndex = p_InternerVerschaltungsindex Then
                 'Anschlussklamme der intternen Verschaltung gefunden, wird zugehöriger Strang ermittelt
-                p_Anzahl += p_Element.getAnzahlStraenge()
+                p_Anzahl += p_Element.AnzahlStrings()
             End If
         Next
 
@@ -155,7 +155,7 @@ Partial Public Class Verschaltung : Implements System.Xml.Serialization.IXmlSeri
         ' result 3.
         For Each p_Element As Galnelio.Auslegung.Anschlussklemme.Data In ArrAnschlussklemmen.ArrAnschlussklemmen
             If p_Element IsNot Nothing Then
-                If p_Element.interneVerschaltungsnummer = p_InternerVerschaltungsindex Then
+                If p_Element.InterneVerschaltungsIndex = p_InternerVerschaltungsindex Then
                     'Anschlussklemme der intternen Verschaltung gefunden, Anzahl an Strängen des MPP-Trackers merken
                     If p_Liste.Contains(getAnzahlStraengeAnMppt(p_Element.Mppt)) Then
                         Continue For
@@ -189,10 +189,10 @@ Partial Public Class Verschaltung : Implements System.Xml.Serialization.IXmlSeri
             ' Only the first matching terminal is read. The value is correct for the whole circuit
             ' only if all its strings have the same length.
             If p_Element IsNot Nothing Then
-                If p_Element.interneVerschaltungsnummer = p_InternerVerschaltungsindex Then
+                If p_Element.InterneVerschaltungsIndex = p_InternerVerschaltungsindex Then
                     ''' Anschlussklemme der internen Verschaltung gefunden
                     ''' Dann werden die Möuble des Strangs in Abhängigkeit von der verschalteten Spannung abgefragt
-                    Return p_Element.getAnzahlModuleInStrang()
+                    Return p_Element.AnzahlModuleProString()
                 End If
             End If
         Next
@@ -220,7 +220,7 @@ Partial Public Class Verschaltung : Implements System.Xml.Serialization.IXmlSeri
             If p_Element Is Nothing Then Continue For
 
             ''' Suche nach interenVerschaltungsnummer
-            If p_Element.interneVerschaltungsnummer = p_InternerVerschaltungsindex Then
+            If p_Element.InterneVerschaltungsIndex = p_InternerVerschaltungsindex Then
                 ''' interneVerschaltungsnummer gefunden
                 If Not p_mpptListeproInternerVerschaltung.Contains(p_Element.Mppt) Then
                     p_mpptListeproInternerVerschaltung.Add(p_Element.Mppt)
@@ -247,7 +247,7 @@ Partial Public Class Verschaltung : Implements System.Xml.Serialization.IXmlSeri
 
             ' The first matching terminal decides the module. Unlike getModule, there is no
             ' fallback to the plant-level PVModul, so an unknown circuit gives Nothing.
-            If p_Element.interneVerschaltungsnummer = p_InternerVerschaltungsindex Then
+            If p_Element.InterneVerschaltungsIndex = p_InternerVerschaltungsindex Then
                 ''' Anschlussklemme der gesuchten internen Verschaltung wurde gefunden
                 ''' Modul der Anschlussklemmen zurückgeben
                 Return CType(p_Element.PVModul, Galnelio.Interface.Elektrik.IPVModul)
@@ -300,7 +300,7 @@ Partial Public Class Verschaltung : Implements System.Xml.Serialization.IXmlSeri
                 Continue For
             End If
             ''Wenn der Anschluss nicht belegt ist? 
-            If pAnschlussklemme.ValueVerschaltung <= 0 Then
+            If pAnschlussklemme.getAnzahlModule <= 0 Then
                 Continue For
             End If
 
@@ -308,13 +308,13 @@ Partial Public Class Verschaltung : Implements System.Xml.Serialization.IXmlSeri
             ' Every later used terminal is compared against it.
             If pErsteAnschlussklemme Then
                 pErsteAnschlussklemme = False
-                pAnzahlModuleproStrang = pAnschlussklemme.getAnzahlModuleInStrang
+                pAnzahlModuleproStrang = pAnschlussklemme.AnzahlModuleProString
                 pModul1 = CType(pAnschlussklemme.PVModul, Galnelio.Interface.Elektrik.IPVModul)
                 Continue For
             End If
 
             'prüfen ob alle Anzahl der Stränge gleich ist?
-            If pAnzahlModuleproStrang <> pAnschlussklemme.getAnzahlModuleInStrang Then
+            If pAnzahlModuleproStrang <> pAnschlussklemme.AnzahlModuleProString Then
                 Return False
             End If
 

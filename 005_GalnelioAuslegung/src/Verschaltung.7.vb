@@ -26,11 +26,11 @@ Implements IVerschaltung
     ''' <remarks></remarks>
     Public Function SindMaxUnterschiedlicheStraengeEnthalten(ByVal p_MaxAnz As Integer) As Boolean Implements IVerschaltung.SindMaxUnterschiedlicheStraengeEnthalten
 
-        If Me.Klemmenbelegung Is Nothing Then Return False
-        If Me.Klemmenbelegung.AnschlussPVM Is Nothing Then Return False
+        If Me.m_arrAnschlussklemmen Is Nothing Then Return False
+        If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then Return False
 
         ' An empty assignment is reported as False, the same as a missing one.
-        If Not (DirectCast(Me.Klemmenbelegung.AnschlussPVM, Anschlussklemme.Data()).Length > 0) Then
+        If Not (Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.Length > 0) Then
             Return False
         End If
 
@@ -44,9 +44,9 @@ Implements IVerschaltung
         Dim a As Integer = 0
 
         ' Module auswerten
-        For i = 0 To DirectCast(Me.Klemmenbelegung.AnschlussPVM, Anschlussklemme.Data()).Length - 1
+        For i = 0 To Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.Length - 1
 
-            tmpanschl = DirectCast(Me.Klemmenbelegung.AnschlussPVM, Anschlussklemme.Data())(i)
+            tmpanschl = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(i)
 
             ' liegt kein Anschluss vor, dann weitermachen
             If tmpanschl Is Nothing Then
@@ -57,19 +57,19 @@ Implements IVerschaltung
                 ersterAnschluss = False
                 ' The first existing terminal always opens a string, even without modules, and is
                 ' not checked against p_MaxAnz.
-                ListeStraengeProAnschluss.Add(tmpanschl.getStrangindex)
-                mod1 = DirectCast(tmpanschl.getPVModul, IPVModul)
+                ListeStraengeProAnschluss.Add(tmpanschl.InterneVerschaltungsIndex)
+                mod1 = DirectCast(tmpanschl.PVModul, IPVModul)
                 ' The internal index of a terminal is the position of its string index in the
                 ' order in which strings first appear. For example, string indices 5, 2, 5, 7 give
                 ' internal indices 0, 1, 0, 2.
-                DirectCast(Me.Klemmenbelegung.AnschlussMPPT, Anschlussklemme.Data())(i).setInternenVerschaltungsindex(ListeStraengeProAnschluss.IndexOf(tmpanschl.getStrangindex))
+                Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(i).InterneVerschaltungsIndex = ListeStraengeProAnschluss.IndexOf(tmpanschl.InterneVerschaltungsIndex)
 
                 ' Neue Verschaltung? Nur wenn die Verschaltung Module enthält
-            ElseIf tmpanschl.getAnzahlModule > 0 AndAlso Not ListeStraengeProAnschluss.Contains(tmpanschl.getStrangindex) Then
+            ElseIf tmpanschl.getAnzahlModule > 0 AndAlso Not ListeStraengeProAnschluss.Contains(tmpanschl.InterneVerschaltungsIndex) Then
 
                 ' Neue Verschaltung hinzufügen
                 a += 1
-                ListeStraengeProAnschluss.Add(tmpanschl.getStrangindex)
+                ListeStraengeProAnschluss.Add(tmpanschl.InterneVerschaltungsIndex)
 
                 ' The check runs after adding, so exactly p_MaxAnz distinct strings still pass.
                 ' With p_MaxAnz = 2, the third new string returns False, and later terminals keep
@@ -78,17 +78,17 @@ Implements IVerschaltung
                     Return False
                 End If
 
-                DirectCast(Me.Klemmenbelegung.AnschlussMPPT, Anschlussklemme.Data())(i).setInternenVerschaltungsindex(ListeStraengeProAnschluss.IndexOf(tmpanschl.getStrangindex))
+                Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(i).InterneVerschaltungsIndex = ListeStraengeProAnschluss.IndexOf(tmpanschl.InterneVerschaltungsIndex)
 
             ElseIf tmpanschl.getAnzahlModule <> 0 Then
-                DirectCast(Me.Klemmenbelegung.AnschlussMPPT, Anschlussklemme.Data())(i).setInternenVerschaltungsindex(ListeStraengeProAnschluss.IndexOf(tmpanschl.getStrangindex))
+                Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(i).InterneVerschaltungsIndex = ListeStraengeProAnschluss.IndexOf(tmpanschl.InterneVerschaltungsIndex)
 
             ElseIf i <= 0 Then
-                DirectCast(Me.Klemmenbelegung.AnschlussMPPT, Anschlussklemme.Data())(i).setInternenVerschaltungsindex(0)
+                Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(i).InterneVerschaltungsIndex = 0
 
             Else
                 ' Ohne Module den Index des vorherigen Anschlusses übernehmen
-                DirectCast(Me.Klemmenbelegung.AnschlussMPPT, Anschlussklemme.Data())(i).setInternenVerschaltungsindex(DirectCast(Me.Klemmenbelegung.AnschlussMPPT, Anschlussklemme.Data())(i - 1).getInternenVerschaltungsindex)
+                Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(i).InterneVerschaltungsIndex = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(i - 1).InterneVerschaltungsIndex
             End If
 
 weiter:
@@ -112,23 +112,23 @@ weiter:
         Dim tmpanschl As Anschlussklemme.Data
         Dim letzterAnschluss As Anschlussklemme.Data = Nothing
 
-        If Me.Klemmenbelegung Is Nothing Then Return False
-        If Me.Klemmenbelegung.AnschlussPVM Is Nothing Then Return False
+        If Me.m_arrAnschlussklemmen Is Nothing Then Return False
+        If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then Return False
 
-        If Not (DirectCast(Me.Klemmenbelegung.AnschlussPVM, Anschlussklemme.Data()).Length > 0) Then
+        If Not (Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.Length > 0) Then
             Return False
         End If
 
         ' Module auswerten
-        For i = 0 To DirectCast(Me.Klemmenbelegung.AnschlussPVM, Anschlussklemme.Data()).Length - 1
+        For i = 0 To Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.Length - 1
 
-            tmpanschl = DirectCast(Me.Klemmenbelegung.AnschlussPVM, Anschlussklemme.Data())(i)
+            tmpanschl = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(i)
             If tmpanschl Is Nothing Then
                 ' wenn kein Anschluss vorbereitet wurde, diesen anhand des letzten Anschlusses anlegen
-                DirectCast(Me.Klemmenbelegung.AnschlussPVM, Anschlussklemme.Data())(i) = New Anschlussklemme.Data(0, 0, letzterAnschluss.getMPPTindex, p_InternerVerschaltungsindex, letzterAnschluss.getEingangsindex, letzterAnschluss.getStrangposition, DirectCast(letzterAnschluss.getPVModul, IPVModul))
+                Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(i) = New Anschlussklemme.Data(0, 0, letzterAnschluss.MPPT, p_InternerVerschaltungsindex, letzterAnschluss.Neigung, letzterAnschluss.Ausrichtung, DirectCast(letzterAnschluss.PVModul, IPVModul))
 
             Else
-                tmpanschl.setInternenVerschaltungsindex(p_InternerVerschaltungsindex)
+                tmpanschl.InterneVerschaltungsIndex = p_InternerVerschaltungsindex
                 ' Only existing terminals update letzterAnschluss, so several empty slots in a row
                 ' all copy the same earlier terminal.
                 letzterAnschluss = tmpanschl
@@ -153,23 +153,23 @@ weiter:
         ' Anzahl worst Case
         Dim anz As Integer = 0
 
-        If Me.Klemmenbelegung Is Nothing Then Return 0
-        If Me.Klemmenbelegung.AnschlussPVM Is Nothing Then Return 0
+        If Me.m_arrAnschlussklemmen Is Nothing Then Return 0
+        If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then Return 0
 
         ' Laufvariablen innerhalb der Zeile
         Dim i As Integer = 0
         Dim tmpanschl As Anschlussklemme.Data
         ' Module auswerten
-        For i = 0 To DirectCast(Me.Klemmenbelegung.AnschlussPVM, Anschlussklemme.Data()).Length - 1
+        For i = 0 To Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.Length - 1
 
             ' wenn kein Anschluss vorbereitet wurde
-            tmpanschl = DirectCast(Me.Klemmenbelegung.AnschlussPVM, Anschlussklemme.Data())(i)
+            tmpanschl = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(i)
             If tmpanschl Is Nothing Then
                 GoTo weiter
             End If
 
             ' Nur die Anzahl an Modulen herauszählen
-            If tmpanschl.getInternenVerschaltungsindex = p_InternerVerschaltungsindex Then
+            If tmpanschl.InterneVerschaltungsIndex = p_InternerVerschaltungsindex Then
                 ' Several trackers connected in parallel can share one internal index, so this sum
                 ' can span more than one tracker.
                 anz += tmpanschl.getAnzahlModule
@@ -193,24 +193,24 @@ weiter:
         ' Anzahl worst Case
         Dim anz As Integer = 0
 
-        If Me.Klemmenbelegung Is Nothing Then Return 0
-        If Me.Klemmenbelegung.AnschlussPVM Is Nothing Then Return 0
+        If Me.m_arrAnschlussklemmen Is Nothing Then Return 0
+        If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then Return 0
 
         ' Laufvariablen innerhalb der Zeile
         Dim i As Integer = 0
         Dim tmpanschl As Anschlussklemme.Data
         ' Module auswerten
-        For i = 0 To DirectCast(Me.Klemmenbelegung.AnschlussPVM, Anschlussklemme.Data()).Length - 1
+        For i = 0 To Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.Length - 1
 
             ' wenn kein Anschluss vorbereitet wurde
-            tmpanschl = DirectCast(Me.Klemmenbelegung.AnschlussPVM, Anschlussklemme.Data())(i)
+            tmpanschl = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(i)
             If tmpanschl Is Nothing Then
                 GoTo weiter
             End If
 
             ' Nur Anschlüsse an MPPT auswerten, ohne MPPT-Angabe alle Module zählen
             If p_MPPT >= 0 Then
-                If tmpanschl.getMPPTindex = p_MPPT Then
+                If tmpanschl.MPPT = p_MPPT Then
                     anz += tmpanschl.getAnzahlModule
                 End If
             Else
@@ -239,8 +239,8 @@ weiter:
         Dim ZustaendeMaxMPPT As List(Of Boolean)
         Dim k As Integer
 
-        If Me.Klemmenbelegung Is Nothing Then Return True
-        If Me.Klemmenbelegung.AnschlussPVM Is Nothing Then Return True
+        If Me.m_arrAnschlussklemmen Is Nothing Then Return True
+        If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then Return True
         ' A single occupied tracker passes even if it is not tracker 0. When no tracker is
         ' occupied, every flag is False and the result is also True.
         If Me.getAnzahlBeschaltenerMPPT() = 1 Then Return True
@@ -248,7 +248,7 @@ weiter:
         ZustaendeMaxMPPT = New List(Of Boolean)
 
         ' Alle MPPT durchlaufen und festhalten, ob Module an ihnen beschaltet sind
-        For k = 0 To Me.Wechselrichter.MppCount - 1
+        For k = 0 To Me.Wechselrichter.AnzahlMppTracker - 1
             ' Only tracker indices below MppCount are considered here.
             If Me.getAnzahlModuleAnMPPT(k) > 0 Then
                 ZustaendeMaxMPPT.Add(True)
@@ -284,18 +284,18 @@ weiter:
         Dim MaxLeistungMPPT As Integer = 0
 
         ' Unlike the consecutive check, a missing assignment counts as not descending.
-        If Me.Klemmenbelegung Is Nothing Then Return False
-        If Me.Klemmenbelegung.AnschlussPVM Is Nothing Then Return False
+        If Me.m_arrAnschlussklemmen Is Nothing Then Return False
+        If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then Return False
 
         MaxLeistungMPPT = 0
 
         ' Alle MPPT durchlaufen und herausfinden, ob die Leistung je MPPT abnimmt
-        For j As Integer = 0 To Me.Wechselrichter.MppCount - 1
+        For j As Integer = 0 To Me.Wechselrichter.AnzahlMppTracker - 1
             ' Die maximal leistung festlegen, an der man sich orientiert
             If j = 0 Then
-                MaxLeistungMPPT = Me.getAnzahlStringsProMppt(j) * Me.getAnzahlModuleProString(j)
-            ElseIf Me.getAnzahlStringsProMppt(j) * Me.getAnzahlModuleProString(j) <= MaxLeistungMPPT Then
-                MaxLeistungMPPT = Me.getAnzahlStringsProMppt(j) * Me.getAnzahlModuleProString(j)
+                MaxLeistungMPPT = Me.getAnzahlStraengeAnMPPT(j) * Me.getAnzahlModuleProStrangAnMPPT(j)
+            ElseIf Me.getAnzahlStraengeAnMPPT(j) * Me.getAnzahlModuleProStrangAnMPPT(j) <= MaxLeistungMPPT Then
+                MaxLeistungMPPT = Me.getAnzahlStraengeAnMPPT(j) * Me.getAnzahlModuleProStrangAnMPPT(j)
             Else
                 Return False
             End If
@@ -315,17 +315,17 @@ weiter:
         ' Nur die Gesamtzahl interessiert!
         Dim ListeMPPT As New List(Of Integer)
 
-        If Me.Klemmenbelegung Is Nothing Then Return 0
-        If Me.Klemmenbelegung.AnschlussPVM Is Nothing Then Return 0
+        If Me.m_arrAnschlussklemmen Is Nothing Then Return 0
+        If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then Return 0
 
         ' Laufvariablen innerhalb der Zeile
         Dim i As Integer = 0
         Dim tmpanschl As Anschlussklemme.Data
         ' Module auswerten
-        For i = 0 To DirectCast(Me.Klemmenbelegung.AnschlussPVM, Anschlussklemme.Data()).Length - 1
+        For i = 0 To Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.Length - 1
 
             ' wenn kein Anschluss vorbereitet wurde
-            tmpanschl = DirectCast(Me.Klemmenbelegung.AnschlussPVM, Anschlussklemme.Data())(i)
+            tmpanschl = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(i)
             If tmpanschl Is Nothing Then
                 GoTo weiter
             End If
@@ -336,8 +336,8 @@ weiter:
             End If
 
             ' Liegt noch kein anstehender MPPT vor, dann hinzufügen
-            If Not ListeMPPT.Contains(tmpanschl.getMPPTindex) Then
-                ListeMPPT.Add(tmpanschl.getMPPTindex)
+            If Not ListeMPPT.Contains(tmpanschl.MPPT) Then
+                ListeMPPT.Add(tmpanschl.MPPT)
             End If
 
 weiter:

@@ -11,12 +11,12 @@ Partial Public Class Verschaltung
     Dim ergeb As Double = 0
 
     ' Missing or empty terminal data gives 0, the same as when no terminal matches.
-    If Anschlussklemmen IsNot Nothing AndAlso Anschlussklemmen.Daten IsNot Nothing AndAlso Anschlussklemmen.Daten.GetLength(0) >= 1 Then
-      For Each klemmat As Data In CType(Anschlussklemmen.Daten, Data())
+    If Me.m_arrAnschlussklemmen IsNot Nothing AndAlso Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing AndAlso Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
+      For Each klemmat As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
         If klemmat IsNot Nothing Then
           If klemmat.InterneVerschaltungsindex = p_InternerVerschaltungsindex Then
             ' Example: 2 × 1.7 × 1.0 × 1000000 = 3400000.
-            ergeb = ergeb + System.Convert.ToDouble(klemmat.Multiplikator * klemmat.PVModul.Laenge * klemmat.PVModul.Breite * 1000000)
+            ergeb = ergeb + System.Convert.ToDouble(klemmat.getAnzahlModule * klemmat.PVModul.Laenge_mm * klemmat.PVModul.Breite_mm * 1000000)
           End If
         End If
       Next
@@ -32,26 +32,26 @@ Partial Public Class Verschaltung
     Dim anz As Integer = 0
 
 
-    If NMultEinspeisung IsNot Nothing Then
-      anz = anz + NMultEinspeisung.AnzahlDerGeraete
+    If m_YSteckerStufe1 IsNot Nothing Then
+      anz = anz + m_YSteckerStufe1.Anzahl
     End If
-    If StrahlungssensorOderNull IsNot Nothing Then
-      anz = anz + StrahlungssensorOderNull.AnzahlDerGeraete
+    If m_YSteckerStufe2 IsNot Nothing Then
+      anz = anz + m_YSteckerStufe2.Anzahl
     End If
-    If WindsensorOderNull IsNot Nothing Then
-      anz = anz + WindsensorOderNull.AnzahlDerGeraete
+    If m_ModulverteilerStufe1 IsNot Nothing Then
+      anz = anz + m_ModulverteilerStufe1.Anzahl
     End If
-    If CtrlDiskreteSignaleOderNull IsNot Nothing Then
-      anz = anz + CtrlDiskreteSignaleOderNull.AnzahlDerGeraete
+    If m_ModulverteilerStufe2 IsNot Nothing Then
+      anz = anz + m_ModulverteilerStufe2.Anzahl
     End If
-    If CtrlGruKlimaNeuOderNull IsNot Nothing Then
-      anz = anz + CtrlGruKlimaNeuOderNull.AnzahlDerGeraete
+    If m_DCFreischalterStufe IsNot Nothing Then
+      anz = anz + m_DCFreischalterStufe.Anzahl
     End If
-    If CtrlKunOderNull IsNot Nothing Then
-      anz = anz + CtrlKunOderNull.AnzahlDerGeraete
+    If m_AdapterStufe IsNot Nothing Then
+      anz = anz + m_AdapterStufe.Anzahl
     End If
-    If ElektrLueftungOderNull IsNot Nothing Then
-      anz = anz + ElektrLueftungOderNull.AnzahlDerGeraete
+    If m_Reduzierungskasten IsNot Nothing Then
+      anz = anz + m_Reduzierungskasten.Anzahl
     End If
 
     Return anz
@@ -59,11 +59,11 @@ Partial Public Class Verschaltung
   Public Function getGeneratorLeistungDerInternerVerschaltungen_kW(ByVal p_InternerVerschaltungsindex As Integer) As Double Implements [Interface].Strangverschaltung.IVerschaltung.getGeneratorLeistungDerInternerVerschaltungen_kW
     Dim ergeb As Double = 0
 
-    If Anschlussklemmen IsNot Nothing AndAlso Anschlussklemmen.Daten IsNot Nothing AndAlso Anschlussklemmen.Daten.GetLength(0) >= 1 Then
-      For Each klemmat As Data In CType(Anschlussklemmen.Daten, Data())
+    If Me.m_arrAnschlussklemmen IsNot Nothing AndAlso Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing AndAlso Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
+      For Each klemmat As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
         If klemmat IsNot Nothing Then
           If klemmat.InterneVerschaltungsindex = p_InternerVerschaltungsindex Then
-            ergeb = ergeb + System.Convert.ToDouble(((klemmat.Multiplikator * klemmat.PVModul.Pmpp) * 1000)) ' In Watt
+            ergeb = ergeb + System.Convert.ToDouble(((klemmat.getAnzahlModule * klemmat.PVModul.Pmpp_W) * 1000)) ' In Watt
           End If
         End If
       Next
@@ -76,11 +76,11 @@ Partial Public Class Verschaltung
   Public Function getGeneratorLeistungAnMppt_kW(ByVal p_MPPT As Integer) As Double Implements [Interface].Strangverschaltung.IVerschaltung.getGeneratorLeistungAnMppt_kW
     Dim ergeb As Double = 0
 
-    If Anschlussklemmen IsNot Nothing AndAlso Anschlussklemmen.Daten IsNot Nothing AndAlso Anschlussklemmen.Daten.GetLength(0) >= 1 Then
-      For Each klemmat As Data In CType(Anschlussklemmen.Daten, Data())
+    If Me.m_arrAnschlussklemmen IsNot Nothing AndAlso Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing AndAlso Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
+      For Each klemmat As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
         If klemmat IsNot Nothing Then
-          If klemmat.MPPTIndex = p_MPPT Then
-            ergeb = ergeb + System.Convert.ToDouble(((klemmat.Multiplikator * klemmat.PVModul.Pmpp) * 1000)) ' In Watt
+          If klemmat.MPPT = p_MPPT Then
+            ergeb = ergeb + System.Convert.ToDouble(((klemmat.getAnzahlModule * klemmat.PVModul.Pmpp_W) * 1000)) ' In Watt
           End If
         End If
       Next
@@ -95,23 +95,23 @@ Partial Public Class Verschaltung
     Dim Leistungsverhaeltnis As Double = 0
 
     ' Without terminal data the ratio is 0, and Netzanschluss is never read.
-    If Anschlussklemmen Is Nothing OrElse Anschlussklemmen.Daten Is Nothing OrElse Anschlussklemmen.Daten.GetLength(0) < 1 Then
+    If Me.m_arrAnschlussklemmen Is Nothing OrElse Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing OrElse Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) < 1 Then
       Return 0
     End If
 
-    pdecl = System.Convert.ToDouble(Netzanschluss.PdeclStrang)
+    pdecl = System.Convert.ToDouble(Me.Wechselrichter.PacNenn_VA)
     ' A manual value above 0 always wins. Otherwise PdeclStrang is used only when the flag is
     ' set and the connection is a string inverter. Every other case uses PdeclGesamt.
-    If Netzanschluss.PdeclManuell > 0 Then
-      pdecl = System.Convert.ToDouble(Netzanschluss.PdeclManuell)
+    If My.Settings.Bezugsleistung_W > 0 Then
+      pdecl = System.Convert.ToDouble(My.Settings.Bezugsleistung_W)
     ElseIf p_IstStrangWechsleichterBeachten Then
-      If Netzanschluss.IstStrangWechselrichter Then
-        pdecl = System.Convert.ToDouble(Netzanschluss.PdeclStrang)
+      If Me.Wechselrichter.istStrangWechselrichter Then
+        pdecl = System.Convert.ToDouble(Me.Wechselrichter.PacNenn_VA)
       Else
-        pdecl = System.Convert.ToDouble(Netzanschluss.PdeclGesamt)
+        pdecl = System.Convert.ToDouble(Me.Wechselrichter.PdcNenn_W)
       End If
     Else
-      pdecl = System.Convert.ToDouble(Netzanschluss.PdeclGesamt)
+      pdecl = System.Convert.ToDouble(Me.Wechselrichter.PdcNenn_W)
     End If
 
     Leistungsverhaeltnis = getGeneratorLeistungDerInternerVerschaltungen_kW(p_InternerVerschaltungsindex) * 1000 / (pdecl * Math.Cos(p_CosPhi) / p_AnzahlVonLeistungsteilenGesamt * p_AnzahlVonBenutzetenLeistungsteilen)
@@ -124,25 +124,25 @@ Partial Public Class Verschaltung
                                              p_AnzahlStingsProASK As Integer, p_AnzahlModuleProStrang As Integer, p_ausrichtung As Double, p_neigung As Double, p_PVM As [Interface].Elektrik.IPVModul) Implements [Interface].Strangverschaltung.IVerschaltung.setASKDerInternenVerschaltung
     Dim askIndex As Integer = 0
 
-    If Anschlussklemmen Is Nothing Then
+    If Me.m_arrAnschlussklemmen Is Nothing Then
       Return
     End If
-    If Anschlussklemmen.Daten Is Nothing Then
+    If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
       Return
     End If
-    If Anschlussklemmen.Daten.GetLength(0) < 1 Then
+    If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) < 1 Then
       Return
     End If
 
-    For Each klemmat As Data In CType(Anschlussklemmen.Daten, Data())
+    For Each klemmat As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
       If klemmat IsNot Nothing Then
         If klemmat.InterneVerschaltungsindex = p_InternerVerschaltungsindex Then
           ' askIndex is the zero-based position among non-null terminals of this internal
           ' circuit only. Only the first matching entry is changed. An index past the end
           ' changes nothing and reports nothing.
           If askIndex = p_ASKIndex Then
-            klemmat.AnzahlStingsProASK = p_AnzahlStingsProASK
-            klemmat.AnzahlModuleProStrang = p_AnzahlModuleProStrang
+            klemmat.AnzahlStrings = p_AnzahlStingsProASK
+            klemmat.AnzahlModuleProString = p_AnzahlModuleProStrang
             klemmat.Neigung = p_neigung
             klemmat.Ausrichtung = p_ausrichtung
             ' The new module also changes the area and power sums for this circuit.

@@ -25,26 +25,26 @@ Partial Public Class Verschaltung
         Dim Rest As Integer
         Dim objASK As Anschlussklemme.Data
 
-        If Not MyWechselrichter Is Nothing Then
+        If Not Me.m_arrAnschlussklemmen Is Nothing Then
 
-            If Not MyWechselrichter.Children Is Nothing Then
+            If Not Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
 
-                If MyWechselrichter.Children.GetLength(0) >= 1 Then
+                If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
 
                     ' Children must hold an Anschlussklemme.Data array, because the CType cast
                     ' below throws InvalidCastException for any other array type.
                     ListStringsJeMPPT = New List(Of Integer)
 
                     'loope über alle ASK --> nehme die, die die interne Verschaltungsindex ist
-                    For Each objASK In CType(Me.MyWechselrichter.Children, Anschlussklemme.Data())
+                    For Each objASK In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
 
                         If Not objASK Is Nothing Then
-                            If objASK.IntVerschaltung = p_InternerVerschaltungsindex Then
+                            If objASK.InterneVerschaltungsIndex = p_InternerVerschaltungsindex Then
                                 ' Several terminals can share one ID. The list keeps each ID once,
                                 ' in Children order, and the strings of an ID are later split
                                 ' among its terminals.
-                                If Not ListStringsJeMPPT.Contains(objASK.ID) Then
-                                    ListStringsJeMPPT.Add(objASK.ID)
+                                If Not ListStringsJeMPPT.Contains(objASK.InterneVerschaltungsIndex) Then
+                                    ListStringsJeMPPT.Add(objASK.InterneVerschaltungsIndex)
                                 End If
                             End If
                         End If
@@ -81,14 +81,14 @@ Partial Public Class Verschaltung
                         Next
 
                         'verteile die Module
-                        For mppt As Integer = 0 To CType(MyWechselrichter, IWechselrichter).ListMPPTracker.Count - 1
+                        For mppt As Integer = 0 To Me.Wechselrichter.ListMPPTracker.Count - 1
 
                             For indexListe As Integer = 0 To ListAnzahlModuleJeMPPT.Count - 1
 
                                 ' Each pass over the trackers reassigns the same terminals, so the
                                 ' split that stands uses AnzahlStringeingaenge of the last tracker
                                 ' in ListMPPTracker.
-                                Dim AnzahlEingaenge As Integer = CType(MyWechselrichter, IWechselrichter).ListMPPTracker(mppt).AnzahlStringeingaenge
+                                Dim AnzahlEingaenge As Integer = Me.Wechselrichter.ListMPPTracker(mppt).AnzahlAnschlussklemmen
 
                                 ' AnzahlStringeingaenge must be above zero, because Integer Mod by
                                 ' zero throws. For example, 5 strings on 2 inputs gives
@@ -112,19 +112,19 @@ Partial Public Class Verschaltung
                                 Dim VerbleibendeStrings As Integer = ListAnzahlModuleJeMPPT(indexListe)
 
                                 'durchlaufe alle ASK
-                                For Each objKlemme As Anschlussklemme.Data In CType(Me.MyWechselrichter.Children, Anschlussklemme.Data())
+                                For Each objKlemme As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
 
                                     If Not objKlemme Is Nothing Then
 
-                                        If objKlemme.IntVerschaltung = p_InternerVerschaltungsindex Then
+                                        If objKlemme.InterneVerschaltungsIndex = p_InternerVerschaltungsindex Then
 
-                                            If ListStringsJeMPPT(indexListe) = objKlemme.ID Then
+                                            If ListStringsJeMPPT(indexListe) = objKlemme.InterneVerschaltungsIndex Then
 
                                                 If VerbleibendeStrings > 0 Then
 
                                                     If RestStrings > 0 Then
                                                         objKlemme.AnzahlStrings = AnzahlModuleJeString + 1
-                                                        objKlemme.AnzahlModuleProStrang = p_AnzahlModuleProStrang
+                                                        objKlemme.AnzahlModuleProString = p_AnzahlModuleProStrang
                                                         objKlemme.Neigung = p_neigung
                                                         objKlemme.Ausrichtung = p_ausrichtung
                                                         objKlemme.PVModul = p_PVM
@@ -132,7 +132,7 @@ Partial Public Class Verschaltung
                                                         VerbleibendeStrings = VerbleibendeStrings - (AnzahlModuleJeString + 1)
                                                     Else
                                                         objKlemme.AnzahlStrings = AnzahlModuleJeString
-                                                        objKlemme.AnzahlModuleProStrang = p_AnzahlModuleProStrang
+                                                        objKlemme.AnzahlModuleProString = p_AnzahlModuleProStrang
                                                         objKlemme.Neigung = p_neigung
                                                         objKlemme.Ausrichtung = p_ausrichtung
                                                         objKlemme.PVModul = p_PVM
@@ -145,7 +145,7 @@ Partial Public Class Verschaltung
                                                     ' panel, so every terminal of the group carries the
                                                     ' same settings.
                                                     objKlemme.AnzahlStrings = 0
-                                                    objKlemme.AnzahlModuleProStrang = p_AnzahlModuleProStrang
+                                                    objKlemme.AnzahlModuleProString = p_AnzahlModuleProStrang
                                                     objKlemme.Neigung = p_neigung
                                                     objKlemme.Ausrichtung = p_ausrichtung
                                                     objKlemme.PVModul = p_PVM
@@ -181,20 +181,20 @@ Partial Public Class Verschaltung
     ''' <remarks></remarks>
     Public Function getNeigungAnInternerVerschaltung(p_InternerVerschaltungsindex As Integer) As Double Implements IVerschaltung.getNeigungAnInternerVerschaltung
 
-        If Not MyWechselrichter Is Nothing Then
+        If Not Me.m_arrAnschlussklemmen Is Nothing Then
 
-            If Not MyWechselrichter.Children Is Nothing Then
+            If Not Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
 
-                If MyWechselrichter.Children.GetLength(0) >= 1 Then
+                If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
 
                     Dim ASK As Anschlussklemme.Data()
-                    ASK = CType(Me.MyWechselrichter.Children, Anschlussklemme.Data())
+                    ASK = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
 
                     For Each ak In ASK
 
                         If ak IsNot Nothing Then
 
-                            If ak.IntVerschaltung = p_InternerVerschaltungsindex Then
+                            If ak.InterneVerschaltungsIndex = p_InternerVerschaltungsindex Then
 
                                 ' The first matching terminal in Children order decides. This
                                 ' relies on all terminals of the group carrying the same tilt.
@@ -229,20 +229,20 @@ Partial Public Class Verschaltung
 
         Dim Anzahl As Integer = 0
 
-        If Not MyWechselrichter Is Nothing Then
+        If Not Me.m_arrAnschlussklemmen Is Nothing Then
 
-            If Not MyWechselrichter.Children Is Nothing Then
+            If Not Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
 
-                If MyWechselrichter.Children.GetLength(0) >= 1 Then
+                If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
 
                     Dim ASK As Anschlussklemme.Data()
-                    ASK = CType(Me.MyWechselrichter.Children, Anschlussklemme.Data())
+                    ASK = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
 
                     For Each ak In ASK
 
                         If ak IsNot Nothing Then
 
-                            If ak.IntVerschaltung = p_InternerVerschaltungsindex Then
+                            If ak.InterneVerschaltungsIndex = p_InternerVerschaltungsindex Then
 
                                 ' This counts terminals, so two terminals with the same ID count
                                 ' twice. getAnzahlLeistungsteileInternerVerschaltung counts
@@ -273,20 +273,20 @@ Partial Public Class Verschaltung
     ''' <remarks></remarks>
     Public Function getAusrichtungAnInternerVerschaltung(p_InternerVerschaltungsindex As Integer) As Double Implements IVerschaltung.getAusrichtungAnInternerVerschaltung
 
-        If Not MyWechselrichter Is Nothing Then
+        If Not Me.m_arrAnschlussklemmen Is Nothing Then
 
-            If Not MyWechselrichter.Children Is Nothing Then
+            If Not Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
 
-                If MyWechselrichter.Children.GetLength(0) >= 1 Then
+                If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
 
                     Dim ASK As Anschlussklemme.Data()
-                    ASK = CType(Me.MyWechselrichter.Children, Anschlussklemme.Data())
+                    ASK = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
 
                     For Each ak In ASK
 
                         If ak IsNot Nothing Then
 
-                            If ak.IntVerschaltung = p_InternerVerschaltungsindex Then
+                            If ak.InterneVerschaltungsIndex = p_InternerVerschaltungsindex Then
 
                                 ' The first matching terminal in Children order decides the
                                 ' orientation of the whole group.
@@ -319,17 +319,17 @@ Partial Public Class Verschaltung
     ''' <remarks></remarks>
     Public Function getAnzahlLeistungsteileInternerVerschaltung(p_InternerVerschaltungsindex As Integer) As Integer Implements IVerschaltung.getAnzahlLeistungsteileInternerVerschaltung
 
-        If Not MyWechselrichter Is Nothing Then
+        If Not Me.m_arrAnschlussklemmen Is Nothing Then
 
-            If Not MyWechselrichter.Children Is Nothing Then
+            If Not Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
 
-                If MyWechselrichter.Children.GetLength(0) >= 1 Then
+                If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
 
                     Dim IdListeDerLeistungsteile As List(Of Integer) = Nothing
                     Dim Anzahl As Integer = 0
 
                     Dim ASKArray As Anschlussklemme.Data()
-                    ASKArray = CType(Me.MyWechselrichter.Children, Anschlussklemme.Data())
+                    ASKArray = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
 
                     For Each ak In ASKArray
 
@@ -337,16 +337,16 @@ Partial Public Class Verschaltung
                             ' Each distinct terminal ID of the group counts once. This is the same
                             ' number of IDs that VerteileStringsAufMPPTDerInternenVerschaltung
                             ' splits the strings over.
-                            If ak.IntVerschaltung = p_InternerVerschaltungsindex Then
+                            If ak.InterneVerschaltungsIndex = p_InternerVerschaltungsindex Then
                                 'eine neue anschlussklemme und gleicher Leistungsteiltyp hinzugefügt
                                 If IdListeDerLeistungsteile Is Nothing Then
                                     IdListeDerLeistungsteile = New List(Of Integer)
-                                    IdListeDerLeistungsteile.Add(ak.ID)
+                                    IdListeDerLeistungsteile.Add(ak.InterneVerschaltungsIndex)
                                     Anzahl = Anzahl + 1
 
-                                ElseIf Not IdListeDerLeistungsteile.Contains(ak.ID) Then
+                                ElseIf Not IdListeDerLeistungsteile.Contains(ak.InterneVerschaltungsIndex) Then
                                     Anzahl = Anzahl + 1
-                                    IdListeDerLeistungsteile.Add(ak.ID)
+                                    IdListeDerLeistungsteile.Add(ak.InterneVerschaltungsIndex)
 
                                 End If
                             End If
@@ -378,22 +378,22 @@ Partial Public Class Verschaltung
 
         Dim temp_strnameid_vorhandener_vt_string As String
 
-        If Not MyWechselrichter Is Nothing Then
+        If Not Me.m_arrAnschlussklemmen Is Nothing Then
 
-            If Not MyWechselrichter.Children Is Nothing Then
+            If Not Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
 
-                If MyWechselrichter.Children.GetLength(0) >= 1 Then
+                If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
 
                     ListIntVerschaltungen = New List(Of Integer)
 
-                    ASK = CType(Me.MyWechselrichter.Children, Anschlussklemme.Data())
+                    ASK = Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
 
                     For Each ak In ASK
 
                         If Not ak Is Nothing Then
                             ' Each group appears once, however many terminals use it.
-                            If Not ListIntVerschaltungen.Contains(ak.IntVerschaltung) Then
-                                ListIntVerschaltungen.Add(ak.IntVerschaltung)
+                            If Not ListIntVerschaltungen.Contains(ak.InterneVerschaltungsIndex) Then
+                                ListIntVerschaltungen.Add(ak.InterneVerschaltungsIndex)
                             End If
                         End If
 
@@ -408,7 +408,7 @@ Partial Public Class Verschaltung
                     For indexStrang As Integer = 0 To ListIntVerschaltungen.Count - 1
 
                         If ListIntVerschaltungen.Count - 1 <> indexStrang Then
-                            temp_strnameid_vorhandener_vt_string = temp_strnameid_vorhandener_vt_string & ListIntVerschaltungen(indexStrang) & ""
+                            temp_strnameid_vorhandener_vt_string = temp_strnameid_vorhandener_vt_string & ListIntVerschaltungen(indexStrang) & ";"
                         Else
                             temp_strnameid_vorhandener_vt_string = temp_strnameid_vorhandener_vt_string & ListIntVerschaltungen(indexStrang)
                         End If

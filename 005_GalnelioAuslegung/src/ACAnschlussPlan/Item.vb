@@ -76,7 +76,7 @@ Public Class Item
     End Sub
 
     Public Overridable Sub WriteXml(ByVal writer As System.Xml.XmlWriter) Implements System.Xml.Serialization.IXmlSerializable.WriteXml
-        writer.WriteStartElement("")
+        writer.WriteStartElement(Constants.c_Item)
         writer.WriteElementString("ID", CStr(Xml.XmlConvert.ToString(Me.m_ID)))
         writer.WriteElementString("KabelLaenge_m", CStr(Xml.XmlConvert.ToString(Me.m_KabelLaenge_m)))
         writer.WriteElementString("KabelQuerschnitt_qmm", CStr(Xml.XmlConvert.ToString(Me.m_KabelQuerschnitt_qmm)))

@@ -1,3 +1,4 @@
+Imports Galnelio.Helper
 Imports System.Xml
 Imports System.Xml.Schema
 Imports System.Xml.Serialization

@@ -63,7 +63,7 @@ Namespace Controller
 		''' <returns>double</returns>
 		Public Shared Function getIscMax_A(ByVal p_IndexMPPTracker As Int32, ByVal p_Wechselrichter As Galnelio.Interface.Elektrik.IWechselrichter) As Double
 			Try
-				If (p_Wechselrichter.getIscMax_A(p_IndexMPPTracker) > 0) Then Return CDbl(p_Wechselrichter.getIscMax_A(p_IndexMPPTracker))
+				If (p_Wechselrichter.ListMPPTracker(p_IndexMPPTracker).IscMax_A > 0) Then Return CDbl(p_Wechselrichter.ListMPPTracker(p_IndexMPPTracker).IscMax_A)
 			Catch ex As Exception
 			End Try
 			' Falls back to IdcNenn_A when the tracker value is zero, negative or throws.
@@ -83,15 +83,14 @@ Namespace Controller
 
 		Public Shared Function getAnzahlAnschlussklemmen(ByRef p_Wechselrichter As Galnelio.Interface.Elektrik.IWechselrichter) As Int32
 			If (p_Wechselrichter.ListMPPTracker Is Nothing) Then Return 1
-			' A positive sum acts as a cache, so later tracker changes are not recounted. A sum of
-			' 0 is recomputed on every call.
-			If (p_Wechselrichter.AnzahlAnschlussklemmen_Summe > 0) Then Return CInt(p_Wechselrichter.AnzahlAnschlussklemmen_Summe)
+			' A positive sum from the inverter is taken as it is; otherwise the terminals of the
+			' trackers are added up.
+			If (p_Wechselrichter.getAnzahlAnschlussklemmen > 0) Then Return CInt(p_Wechselrichter.getAnzahlAnschlussklemmen)
 
 			Dim ret As Int32 = 0
 			For Each MPPTracker As Galnelio.Interface.Elektrik.IMPPTracker In p_Wechselrichter.ListMPPTracker
 				ret += CInt(MPPTracker.AnzahlAnschlussklemmen)
 			Next
-			p_Wechselrichter.AnzahlAnschlussklemmen_Summe = ret
 			Return ret
 		End Function 'getAnzahlAnschlussklemmen
 

@@ -66,8 +66,8 @@ Namespace Kombination
             Dim tmpKombinationsDaten As New Data
             ' Yield and cost go through their setters, unlike the other fields, which are assigned
             ' directly.
-            tmpKombinationsDaten.setGesamtErtrag_kWh(m_GesamtErtrag_kWh)
-            tmpKombinationsDaten.setStromKosten(m_StromGestehungskosten)
+            tmpKombinationsDaten.GesamtErtrag_kWh = m_GesamtErtrag_kWh
+            tmpKombinationsDaten.StromGestehungskosten = m_StromGestehungskosten
             tmpKombinationsDaten.m_ManuellBearbeitet = m_ManuellBearbeitet
             tmpKombinationsDaten.m_EingespeistNetz_kWh = m_EingespeistNetz_kWh
             tmpKombinationsDaten.m_BezogenNetz_kWh = m_BezogenNetz_kWh
@@ -180,15 +180,15 @@ Namespace Kombination
 
             ' A storage is compared only by its Bezeichnung. Two storages with the same name but
             ' other settings count as equal.
-            If Not tmpData0.getPVSpeicher() Is Nothing AndAlso Not tmpData1.getPVSpeicher() Is Nothing Then
-                If tmpData0.getPVSpeicher().Bezeichnung <> tmpData1.getPVSpeicher().Bezeichnung Then
+            If Not tmpData0.PVSpeicher Is Nothing AndAlso Not tmpData1.PVSpeicher Is Nothing Then
+                If tmpData0.PVSpeicher.Bezeichnung <> tmpData1.PVSpeicher.Bezeichnung Then
                     Return False
                 End If
             End If
-            If Not tmpData0.getPVSpeicher() Is Nothing AndAlso tmpData1.getPVSpeicher() Is Nothing Then
+            If Not tmpData0.PVSpeicher Is Nothing AndAlso tmpData1.PVSpeicher Is Nothing Then
                 Return False
             End If
-            If tmpData0.getPVSpeicher() Is Nothing AndAlso Not tmpData1.getPVSpeicher() Is Nothing Then
+            If tmpData0.PVSpeicher Is Nothing AndAlso Not tmpData1.PVSpeicher Is Nothing Then
                 Return False
             End If
 
@@ -204,11 +204,11 @@ Namespace Kombination
             ' entries in a different order still count as equal. Only the sorted copies are used;
             ' the stored lists keep their order.
             tmpList0 = (From eintrag In tmpData0.m_listVerschaltungen
-                            Order By eintrag.m_GruppenID, eintrag.m_dreheMODU_MPP_Feldrichtung, eintrag.m_WR_Bezeichnung
+                            Order By eintrag.getInterneVerschaltungenString(), eintrag.ToStringMehereDaecher(), eintrag.Wechselrichter.Typ
                             Select eintrag).ToList()
 
             tmpList1 = (From eintrag In tmpData1.m_listVerschaltungen
-                            Order By eintrag.m_GruppenID, eintrag.m_dreheMODU_MPP_Feldrichtung, eintrag.m_WR_Bezeichnung
+                            Order By eintrag.getInterneVerschaltungenString(), eintrag.ToStringMehereDaecher(), eintrag.Wechselrichter.Typ
                             Select eintrag).ToList()
 
             For i = 0 To tmpList0.Count - 1
@@ -261,11 +261,11 @@ Namespace Kombination
 
                 ' This sorts by inverter ID, not by name as Equals does.
                 Dim tmpAList = (From eintrag In p_objA.m_listVerschaltungen
-                                                Order By eintrag.m_GruppenID, eintrag.m_dreheMODU_MPP_Feldrichtung, eintrag.m_WR_ID
+                                                Order By eintrag.getInterneVerschaltungenString(), eintrag.ToStringMehereDaecher(), eintrag.Wechselrichter.Artikelnummer
                                                 Select eintrag).ToList()
 
                 Dim tmpBList = (From eintrag In p_objB.m_listVerschaltungen
-                                                Order By eintrag.m_GruppenID, eintrag.m_dreheMODU_MPP_Feldrichtung, eintrag.m_WR_ID
+                                                Order By eintrag.getInterneVerschaltungenString(), eintrag.ToStringMehereDaecher(), eintrag.Wechselrichter.Artikelnummer
                                                 Select eintrag).ToList()
 
                 For i = 0 To tmpAList.Count - 1
@@ -313,7 +313,7 @@ Namespace Kombination
             Dim tmpStringDoppelt As String = String.Empty
 
             For Each tmpVerschaltung In m_listVerschaltungen
-                tmpStringDoppelt = tmpVerschaltung.m_WR_Bezeichnung
+                tmpStringDoppelt = tmpVerschaltung.Wechselrichter.Typ
                 ' Duplicates are found by a case-sensitive substring search in the text built so
                 ' far. A name that already occurs inside an earlier one, such as "WR 5" after "WR
                 ' 50", is not added again.

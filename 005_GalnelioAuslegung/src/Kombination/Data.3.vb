@@ -21,8 +21,8 @@ Namespace Kombination
             ' returns Double.MaxValue.
             Dim _return As Double = Double.MaxValue
             For Each v As Verschaltung In m_listVerschaltungen
-                If _return > v.getLeistungsverhaeltnis(p_IstStrangWechsleichterBeachten, p_neuberechnen, p_VerschiebungsFaktor) Then
-                    _return = v.getLeistungsverhaeltnis(p_IstStrangWechsleichterBeachten, p_neuberechnen, p_VerschiebungsFaktor)
+                If _return > v.getLeistungsverhaeltnis_prozent(p_IstStrangWechsleichterBeachten, p_neuberechnen, p_VerschiebungsFaktor) Then
+                    _return = v.getLeistungsverhaeltnis_prozent(p_IstStrangWechsleichterBeachten, p_neuberechnen, p_VerschiebungsFaktor)
                 End If
             Next
             Return _return
@@ -33,8 +33,8 @@ Namespace Kombination
             ' The maximum starts at Double.MinValue, which an empty list returns unchanged.
             Dim _return As Double = Double.MinValue
             For Each v As Verschaltung In m_listVerschaltungen
-                If _return < v.getLeistungsverhaeltnis(p_IstStrangWechsleichterBeachten, p_neuberechnen, p_VerschiebungsFaktor) Then
-                    _return = v.getLeistungsverhaeltnis(p_IstStrangWechsleichterBeachten, p_neuberechnen, p_VerschiebungsFaktor)
+                If _return < v.getLeistungsverhaeltnis_prozent(p_IstStrangWechsleichterBeachten, p_neuberechnen, p_VerschiebungsFaktor) Then
+                    _return = v.getLeistungsverhaeltnis_prozent(p_IstStrangWechsleichterBeachten, p_neuberechnen, p_VerschiebungsFaktor)
                 End If
             Next
             Return _return
@@ -95,7 +95,7 @@ Namespace Kombination
             getAnzahlStraenge = 0
             For Each v As Verschaltung In m_listVerschaltungen
                 ' Every wiring must have Anschlussklemmen set.
-                getAnzahlStraenge += v.Anschlussklemmen.AnzahlStraenge
+                getAnzahlStraenge += v.ArrAnschlussklemmen.getAnzahlStraenge()
             Next
         End Function
         Public Function getAnzahlBeschalteterEingaenge() As Integer
@@ -105,7 +105,7 @@ Namespace Kombination
 
             getAnzahlBeschalteterEingaenge = 0
             For Each v As Verschaltung In m_listVerschaltungen
-                getAnzahlBeschalteterEingaenge += v.Anschlussklemmen.AnzahlBeschalteteEingaenge
+                getAnzahlBeschalteterEingaenge += v.ArrAnschlussklemmen.getAnzahlbeschalteterAnschlussklemmen()
             Next
         End Function
         Public Function getPVModul() As IPVModul
@@ -132,18 +132,18 @@ Namespace Kombination
                     ' Three-phase inverters load all phases equally and would not change the
                     ' max-min difference, so they are skipped. Every wiring must have a
                     ' Wechselrichter here.
-                    If v.Wechselrichter.AnzahlPhasen = 3 Then Continue For
+                    If v.Wechselrichter.AnzahlEinspeisePhasen = 3 Then Continue For
 
                     ' Each phase share goes to the phase with the lowest load, and ties go to A,
                     ' then B, then C. For example, a 6000 W two-phase inverter puts 3000 on A and
                     ' 3000 on B. A following 4600 W single-phase inverter then puts 4600 on C.
-                    For i As Integer = 1 To v.Wechselrichter.AnzahlPhasen
+                    For i As Integer = 1 To v.Wechselrichter.AnzahlEinspeisePhasen
                         If A <= B AndAlso A <= C Then
-                            A += v.Wechselrichter.Nennleistung_W / v.Wechselrichter.AnzahlPhasen
+                            A += v.Wechselrichter.PacNenn_VA / v.Wechselrichter.AnzahlEinspeisePhasen
                         ElseIf B <= A AndAlso B <= C Then
-                            B += v.Wechselrichter.Nennleistung_W / v.Wechselrichter.AnzahlPhasen
+                            B += v.Wechselrichter.PacNenn_VA / v.Wechselrichter.AnzahlEinspeisePhasen
                         ElseIf C <= A AndAlso C <= B Then
-                            C += v.Wechselrichter.Nennleistung_W / v.Wechselrichter.AnzahlPhasen
+                            C += v.Wechselrichter.PacNenn_VA / v.Wechselrichter.AnzahlEinspeisePhasen
                         End If
                     Next
                 Next
@@ -186,11 +186,11 @@ Namespace Kombination
 
             getAnzahlModulverteiler = 0
             For Each v As Verschaltung In m_listVerschaltungen
-                If Not v.PVModulverteiler_Anschlussklemme Is Nothing Then
-                    getAnzahlModulverteiler += v.PVModulverteiler_Anschlussklemme.Anzahl
+                If Not v.ModulverteilerStufe1 Is Nothing Then
+                    getAnzahlModulverteiler += v.ModulverteilerStufe1.Anzahl
                 End If
-                If Not v.PVModulverteiler_Anschlusskabel Is Nothing Then
-                    getAnzahlModulverteiler += v.PVModulverteiler_Anschlusskabel.Anzahl
+                If Not v.ModulverteilerStufe2 Is Nothing Then
+                    getAnzahlModulverteiler += v.ModulverteilerStufe2.Anzahl
                 End If
             Next
 
@@ -229,8 +229,8 @@ Namespace Kombination
 
                 ' Types are distinguished only by Name, so two inverters with the same name count
                 ' as one type.
-                If listenname.Contains(v.Wechselrichter.Name) = False Then
-                    listenname.Add(v.Wechselrichter.Name)
+                If listenname.Contains(v.Wechselrichter.Typ) = False Then
+                    listenname.Add(v.Wechselrichter.Typ)
                 End If
             Next
 

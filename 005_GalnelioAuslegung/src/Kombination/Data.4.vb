@@ -20,7 +20,7 @@ Namespace Kombination
 			For i As Integer = 0 To m_listVerschaltungen.Count - 1
 				' m_listVerschaltungenWieOft runs parallel to m_listVerschaltungen by index. It
 				' needs at least as many entries, or the lookup throws.
-				result += m_listVerschaltungen(i).Double_Strangmatrix(p_Index) * m_listVerschaltungenWieOft(i)
+				result += m_listVerschaltungen(i).getAnzahlModuleAufInternerVerschaltungen(p_Index) * m_listVerschaltungenWieOft(i)
 			Next
 
 			Return result
@@ -37,8 +37,8 @@ Namespace Kombination
 			End If
 
 			For i As Integer = 0 To m_listVerschaltungen.Count - 1
-				If result < m_listVerschaltungen(i).getAnzahlInternerVerschaltungen Then
-					result = m_listVerschaltungen(i).getAnzahlInternerVerschaltungen
+				If result < m_listVerschaltungen(i).getAnzahlUnterschiedlicherInternerVerschaltungen() Then
+					result = m_listVerschaltungen(i).getAnzahlUnterschiedlicherInternerVerschaltungen()
 				End If
 			Next
 
@@ -56,8 +56,8 @@ Namespace Kombination
 			End If
 
 			For i As Integer = 0 To m_listVerschaltungen.Count - 1
-				If result < CInt(m_listVerschaltungen(i).getStrangDifferenz) Then
-					result = CInt(m_listVerschaltungen(i).getStrangDifferenz)
+				If result < CInt(m_listVerschaltungen(i).ArrAnschlussklemmen.getDifferenzAnzahlModuleProStrang()) Then
+					result = CInt(m_listVerschaltungen(i).ArrAnschlussklemmen.getDifferenzAnzahlModuleProStrang())
 				End If
 			Next
 
@@ -84,7 +84,7 @@ Namespace Kombination
 				If Me.m_listVerschaltungen IsNot Nothing Then
 					For i As Integer = 0 To Me.m_listVerschaltungen.Count - 1
 						' Each wiring's module area counts as many times as that wiring is used.
-						result += (Me.m_listVerschaltungen(i).getModulflaeche_qm * m_listVerschaltungenWieOft(i))
+						result += (Me.m_listVerschaltungen(i).getGeneratorFlaeche_qm() * m_listVerschaltungenWieOft(i))
 					Next
 				End If
 
@@ -136,7 +136,7 @@ Namespace Kombination
 
 				For Each feld As Verschaltung In Me.m_listVerschaltungen
 
-					result += feld.WR1.Leistung
+					result += feld.Wechselrichter.PacNenn_VA
 
 				Next
 
@@ -162,7 +162,7 @@ Namespace Kombination
 
 				For Each feld As Verschaltung In Me.m_listVerschaltungen
 
-					result += feld.WR1.MaxLeistung
+					result += feld.Wechselrichter.PacMax_VA
 
 				Next
 
@@ -191,7 +191,7 @@ Namespace Kombination
 				result = 0.0
 
 				For Each feld In Me.m_listVerschaltungen
-					result += feld.getLeistungsverhaeltnis_prozent(p_VerschiebungsFaktor, p_IstStrangWechsleichterBeachten)
+					result += feld.getLeistungsverhaeltnis_prozent(p_IstStrangWechsleichterBeachten, p_Neuberechnen, p_VerschiebungsFaktor)
 				Next
 
 				' Rebuilding here also rebuilds the PV total, because p_Neuberechnen is passed on.
@@ -220,8 +220,8 @@ Namespace Kombination
 				result = 0.0
 
 				For Each feld In Me.m_listVerschaltungen
-					max += feld.getLeistungsverhaeltnis_prozent(p_VerschiebungsFaktor, p_IstStrangWechsleichterBeachten)
-					result += feld.getP_max_W
+					max += feld.getLeistungsverhaeltnis_prozent(p_IstStrangWechsleichterBeachten, p_Neuberechnen, p_VerschiebungsFaktor)
+					result += feld.getACBezugsleistungFuerLV(p_VerschiebungsFaktor, p_IstStrangWechsleichterBeachten)
 				Next
 
 				' The sum of the getP_max_W values is divided by the same summed ratios as the
@@ -258,7 +258,7 @@ Namespace Kombination
 
 					m_Information &= m_listVerschaltungenWieOft(i).ToString & " mal"
 
-					m_Information &= m_listVerschaltungen(i).getInformation(True, p_VerschiebungsFaktor)
+					m_Information &= m_listVerschaltungen(i).ToString(True, p_VerschiebungsFaktor)
 
 					m_Information &= vbCrLf
 
@@ -282,7 +282,7 @@ Namespace Kombination
 
 				For Each feld In Me.m_listVerschaltungen
 
-					result += feld.getAnnualenErtrag_kWh
+					result += feld.EnergieErtrag_kWh
 
 				Next
 
@@ -302,7 +302,7 @@ Namespace Kombination
 
 			For Each feld In getVerschaltungen(False)
 
-				result += (feld.getCellTemperaturDerating * feld.getGesamtPVLeistung_W(False))
+				result += ((feld.PerformanceRatio_prozent / 100) * feld.getGesamtPVLeistung_W(False))
 
 			Next
 

@@ -83,7 +83,7 @@ Namespace Kombination
         End Sub
 
         Public Sub addVerschaltung(ByVal p_neueVerschaltung As Verschaltung,
-                                   ByVal p_WieOft As Integer) Implements [Interface].Strangverschaltung.Kombination.IData.addVerschaltung
+                                   ByVal p_WieOft As Integer)
 
             ' A Nothing wiring is ignored, and no count is added for it, which keeps the two lists
             ' the same length.
@@ -92,7 +92,7 @@ Namespace Kombination
             End If
 
             If m_listVerschaltungen Is Nothing Then
-                m_listVerschaltungen = New List(Of Auslegung.Kombination.Verschaltung)
+                m_listVerschaltungen = New List(Of Auslegung.Verschaltung)
             End If
 
 
@@ -104,8 +104,8 @@ Namespace Kombination
             m_listVerschaltungenWieOft.Add(p_WieOft)
         End Sub
 
-        Public Sub addVerschaltungRange(ByVal p_neueVerschaltungen As List(Of Auslegung.Kombination.Verschaltung),
-                                        ByVal p_WieOft As List(Of Integer)) Implements [Interface].Strangverschaltung.Kombination.IData.addVerschaltungRange
+        Public Sub addVerschaltungRange(ByVal p_neueVerschaltungen As List(Of Auslegung.Verschaltung),
+                                        ByVal p_WieOft As List(Of Integer))
 
             If p_neueVerschaltungen Is Nothing OrElse
                 p_WieOft Is Nothing Then
@@ -114,7 +114,7 @@ Namespace Kombination
             End If
 
             If m_listVerschaltungen Is Nothing Then
-                m_listVerschaltungen = New List(Of Auslegung.Kombination.Verschaltung)
+                m_listVerschaltungen = New List(Of Auslegung.Verschaltung)
             End If
 
             ' Callers must pass two lists of equal length, or the wiring list and the count list
@@ -128,7 +128,7 @@ Namespace Kombination
             m_listVerschaltungenWieOft.AddRange(p_WieOft)
         End Sub
 
-        Public Sub AddVerschaltungAnBestimmteStelle(ByVal p_Index As Integer, ByVal p_verschaltung As Auslegung.Kombination.Verschaltung) Implements [Interface].Strangverschaltung.Kombination.IData.AddVerschaltungAnBestimmteStelle
+        Public Sub AddVerschaltungAnBestimmteStelle(ByVal p_Index As Integer, ByVal p_verschaltung As Auslegung.Verschaltung)
             If m_listVerschaltungen Is Nothing Then
                 Exit Sub
             End If
@@ -139,21 +139,21 @@ Namespace Kombination
                 Exit Sub
             End If
 
-            Dim neueliste As New List(Of Auslegung.Kombination.Verschaltung)
+            Dim neueliste As New List(Of Auslegung.Verschaltung)
 
-            For Each item As Auslegung.Kombination.Verschaltung In m_listVerschaltungen
+            For Each item As Auslegung.Verschaltung In m_listVerschaltungen
                 neueliste.Add(item)
             Next
 
             neueliste.Insert(p_Index, p_verschaltung)
 
-            m_listVerschaltungen = New List(Of Auslegung.Kombination.Verschaltung)
+            m_listVerschaltungen = New List(Of Auslegung.Verschaltung)
             m_listVerschaltungenWieOft = Nothing
 
 
             ' The lists are rebuilt through addVerschaltung with count 1, so any grouping is lost.
             ' A Nothing wiring is inserted here and then dropped by addVerschaltung.
-            For Each item As Auslegung.Kombination.Verschaltung In neueliste
+            For Each item As Auslegung.Verschaltung In neueliste
                 addVerschaltung(item, 1)
             Next
         End Sub
@@ -179,10 +179,10 @@ Namespace Kombination
                 Exit Sub
             End If
 
-            Dim neueliste As New List(Of Auslegung.Kombination.Verschaltung)
+            Dim neueliste As New List(Of Auslegung.Verschaltung)
 
             Dim zaehler As Integer = 0
-            For Each item As Auslegung.Kombination.Verschaltung In m_listVerschaltungen
+            For Each item As Auslegung.Verschaltung In m_listVerschaltungen
                 If zaehler = p_Index Then
                     'ok -> info dass bei index dieses verscahltung raus soll
                 Else
@@ -190,10 +190,10 @@ Namespace Kombination
                 End If
                 zaehler = zaehler + 1
             Next
-            m_listVerschaltungen = New List(Of Auslegung.Kombination.Verschaltung)
+            m_listVerschaltungen = New List(Of Auslegung.Verschaltung)
             m_listVerschaltungenWieOft = Nothing
 
-            For Each item As Auslegung.Kombination.Verschaltung In neueliste
+            For Each item As Auslegung.Verschaltung In neueliste
                 addVerschaltung(item, 1)
             Next
         End Sub
@@ -216,7 +216,7 @@ Namespace Kombination
             End If
 
             Dim newListWieoft As New List(Of Integer)
-            Dim newListVerschaltungen As New List(Of Auslegung.Kombination.Verschaltung)
+            Dim newListVerschaltungen As New List(Of Auslegung.Verschaltung)
 
             ' Each wiring is repeated as often as its count, each copy with count 1. Entries with
             ' count 0 drop out. Example: A, B, A with counts 2, 1, 0 becomes A, A, B.
@@ -236,7 +236,7 @@ Namespace Kombination
         End Function
 
         Public Function hatPvSpeicher() As Boolean Implements [Interface].Strangverschaltung.Kombination.IData.hatPvSpeicher
-            If Me.getPvSpeicher() IsNot Nothing Then
+            If Me.PVSpeicher IsNot Nothing Then
                 Return True
             End If
             Return False
@@ -273,11 +273,11 @@ Namespace Kombination
 
         Public Function HatKombinationWrMitIntegriertenSpeicher() As Boolean
             If Not Me.getVerschaltungen(False) Is Nothing Then
-                For Each item As Kombination.Verschaltung In Me.getVerschaltungen(False)
+                For Each item As Verschaltung In Me.getVerschaltungen(False)
                     If item.Wechselrichter.KombinierbarePvSpeicher IsNot Nothing Then
                         ' Any wiring whose inverter allows at least one storage unit per
                         ' combination counts.
-                        If item.Wechselrichter.KombinierbarePvSpeicher.AnzahlMaxProKombination > 0 Then
+                        If item.Wechselrichter.KombinierbarePvSpeicher.Count > 0 Then
                             Return True
                         End If
                     End If

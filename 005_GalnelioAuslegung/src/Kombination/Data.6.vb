@@ -16,18 +16,18 @@ Partial Public Class Data
         ' Without wirings nothing is set.
         If Me.getVerschaltungen(False) Is Nothing Then Exit Sub
 
-        Dim b As Boolean = Me.IstPvSpeicherAbhaengigVomWechselrichter
+        Dim b As Boolean = Me.HatKombinationWrMitIntegriertenSpeicher()
 
         ' The empty placeholder article counts as no storage, so every wiring is cleared.
         If Me.PVSpeicher Is Nothing OrElse Me.PVSpeicher.Artikelnummer = Typ.Allgemein.EmptyArtikel.Artikelnummer Then
             For Each v As Verschaltung In Me.getVerschaltungen(False)
-                v.PvSpeicher = String.Empty
+                v.ArtikelnummerPvSpeicher = String.Empty
             Next
         ElseIf Not b Then
             ' Storage that does not depend on the inverter goes into every wiring, whatever its
             ' inverter.
             For Each v As Verschaltung In Me.getVerschaltungen(False)
-                v.PvSpeicher = Me.PVSpeicher.Artikelnummer
+                v.ArtikelnummerPvSpeicher = Me.PVSpeicher.Artikelnummer
             Next
         Else
             For Each v As Verschaltung In Me.getVerschaltungen(False)
@@ -35,9 +35,9 @@ Partial Public Class Data
                 ' take the number; all other wirings are cleared.
                 If CType(v.Wechselrichter, [Interface].Elektrik.IWechselrichter).KombinierbarePvSpeicher IsNot Nothing AndAlso
                     CType(v.Wechselrichter, [Interface].Elektrik.IWechselrichter).KombinierbarePvSpeicher.Count > 0 Then
-                    v.PvSpeicher = Me.PVSpeicher.Artikelnummer
+                    v.ArtikelnummerPvSpeicher = Me.PVSpeicher.Artikelnummer
                 Else
-                    v.PvSpeicher = String.Empty
+                    v.ArtikelnummerPvSpeicher = String.Empty
                 End If
             Next
         End If

@@ -15,7 +15,7 @@ Namespace Kombination
         ''' </summary>
         <MethodImpl(MethodImplOptions.NoInlining)>
         Friend Shared Function VerschaltungToString(ByVal b As Object, ByVal p_zeigeWRTyp As Boolean, ByVal p_VerschiebungsFaktor As Double) As Object
-            Return DirectCast(b, Galnelio.Auslegung.Strangverschaltung.Verschaltung).ToString(p_zeigeWRTyp, p_VerschiebungsFaktor)
+            Return DirectCast(b, Galnelio.Auslegung.Verschaltung).ToString(p_zeigeWRTyp, p_VerschiebungsFaktor)
         End Function
 
         <MethodImpl(MethodImplOptions.NoInlining)>
@@ -27,12 +27,12 @@ Namespace Kombination
 
         <MethodImpl(MethodImplOptions.NoInlining)>
         Friend Shared Function GetEnergieErtrag_kWh(ByVal b As Object) As Double
-            Return DirectCast(b, Galnelio.Auslegung.Strangverschaltung.Verschaltung).EnergieErtrag_kWh
+            Return DirectCast(b, Galnelio.Auslegung.Verschaltung).EnergieErtrag_kWh
         End Function
 
         <MethodImpl(MethodImplOptions.NoInlining)>
         Friend Shared Function GetPerformanceRatio_prozent(ByVal b As Object) As Double
-            Return DirectCast(b, Galnelio.Auslegung.Strangverschaltung.Verschaltung).PerformanceRatio_prozent
+            Return DirectCast(b, Galnelio.Auslegung.Verschaltung).PerformanceRatio_prozent
         End Function
 
         ''' <summary>
@@ -41,7 +41,7 @@ Namespace Kombination
         ''' </summary>
         <MethodImpl(MethodImplOptions.NoInlining)>
         Friend Shared Sub EntferneVerschaltungAt(ByVal b As Object, ByVal o As Integer)
-            DirectCast(b, List(Of Galnelio.Auslegung.Strangverschaltung.Verschaltung)).RemoveAt(o)
+            DirectCast(b, List(Of Galnelio.Auslegung.Verschaltung)).RemoveAt(o)
         End Sub
 
         <MethodImpl(MethodImplOptions.NoInlining)>
@@ -72,12 +72,12 @@ Namespace Kombination
         <MethodImpl(MethodImplOptions.NoInlining)>
         Friend Shared Sub SetzeArtikelnummerPvSpeicher(ByVal b As Object, ByVal o As Object)
             ' A Nothing value passes through the cast and clears the article number.
-            DirectCast(b, Galnelio.Auslegung.Strangverschaltung.Verschaltung).ArtikelnummerPvSpeicher = DirectCast(o, String)
+            DirectCast(b, Galnelio.Auslegung.Verschaltung).ArtikelnummerPvSpeicher = DirectCast(o, String)
         End Sub
 
         <MethodImpl(MethodImplOptions.NoInlining)>
         Friend Shared Function GetInterneVerschaltungenString(ByVal b As Object) As Object
-            Return DirectCast(b, Galnelio.Auslegung.Strangverschaltung.Verschaltung).getInterneVerschaltungenString()
+            Return DirectCast(b, Galnelio.Auslegung.Verschaltung).getInterneVerschaltungenString()
         End Function
 
     End Class

@@ -1,3 +1,4 @@
+Imports Galnelio.Helper
 Imports System.Xml
 Imports System.Xml.Schema
 Imports System.Xml.Serialization
@@ -130,6 +131,97 @@ Namespace Kombination
             End With
 
         End Sub
+
+        ''' <summary>
+        ''' Liest ein Objekt der Klasse Data aus dem XML Stream, so wie WriteXml es geschrieben hat.
+        ''' </summary>
+        ''' <param name="reader">Der Leser, der auf dem Element der Kombination steht.</param>
+        Public Sub ReadXml(ByVal reader As XmlReader) Implements IXmlSerializable.ReadXml
+            Dim sElementName As String
+
+            If reader.IsEmptyElement Then
+                Call reader.Read()
+                Exit Sub
+            End If
+
+            sElementName = reader.LocalName
+            Call reader.ReadStartElement()
+
+            Do Until reader.NodeType = XmlNodeType.EndElement AndAlso reader.LocalName = sElementName
+                If reader.NodeType <> XmlNodeType.Element Then
+                    If reader.Read() = False Then Exit Sub
+                    Continue Do
+                End If
+
+                Select Case reader.LocalName
+                    Case My.Resources.CXMLKombination_Verschaltungen
+                        Call Me.ReadVerschaltungen(reader)
+                    Case My.Resources.CXMLKombination_VerschaltungWieOft
+                        Me.m_listVerschaltungenWieOft = New List(Of Integer)(Galnelio.Helper.XML.ReadIntegerArray(reader))
+                    Case My.Resources.CXMLKombination_PVSpeicher
+                        Dim l_Typ As Type = Type.GetType(reader.GetAttribute(My.Resources.CXMLAttribut_Typ))
+                        If l_Typ IsNot Nothing Then
+                            Me.m_PVSpeicher = CType(Activator.CreateInstance(l_Typ), Galnelio.Interface.Elektrik.IPvSpeicher)
+                            Call Me.m_PVSpeicher.ReadXml(reader)
+                        Else
+                            Call reader.Skip()
+                        End If
+                    Case My.Resources.CXMLKombination_Information
+                        Me.m_Information = reader.ReadElementString()
+                    Case My.Resources.CXMLKombination_Leistungsverhaeltnis_Prozent
+                        Me.m_Leistungsverhaeltnis_prozent = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_GesamtPVLeistung_W
+                        Me.m_GesamtPVLeistung_W = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_AnzahlModule
+                        Me.m_AnzahlModule = XmlConvert.ToInt32(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_AnzahlWechselrichterTypen
+                        Me.m_AnzahlWechselrichterTypen = XmlConvert.ToInt32(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_AnzahllModulverteiler
+                        Me.m_AnzahlModulverteiler = XmlConvert.ToInt32(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_Phaseanschiefstlast_W
+                        Me.m_Phasenschieflast_W = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_GesamtErtrag_kWh
+                        Me.m_GesamtErtrag_kWh = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_Stromgestehungskosten
+                        Me.m_StromGestehungskosten = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_ManuellBearbeitet
+                        Me.m_ManuellBearbeitet = XmlConvert.ToBoolean(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_EingespeistNetz_kW
+                        Me.m_EingespeistNetz_kWh = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_BezogenNetz_kWh
+                        Me.m_BezogenNetz_kWh = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_DirektverbrauchkWh
+                        Me.m_DirektVerbrauch_kWh = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_AutarkieGradAbsolut
+                        Me.m_AutakieGrad_Absolut = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_EigenverbrauchsquoteAbsolut
+                        Me.m_EigenverbrauchsQuote_Absolut = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_EingespeistNetzOhneSpeicherkWh
+                        Me.m_EingespeisstNetzOhnePVSpeicher_kWh = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_BezogenNetzOhneSpeicherkWh
+                        Me.m_BezogenNetzOhnePVSpeicher_kWh = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_DirektverbrauchOhneSpeicherkWh
+                        Me.m_DirektVerbrauchOhnePVSpeicher_kWh = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_TeilZyklen
+                        Me.m_TeilZyklen = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_GesamtZyklen
+                        Me.m_GesamtZyklen = XmlConvert.ToInt32(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_AutarkieGradOhneSpeicherAbsolut
+                        Me.m_AutakieGradOhnePVSpeicher_Absolut = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_EigenverbrauchsquoteOhneSpeicherAbsolut
+                        Me.m_EigenverbrauchsQuoteOhnePVSpeicher_Absolut = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_SpeicherVerlustekWh
+                        Me.m_SpeicherVerluste_kWh = XmlConvert.ToDouble(reader.ReadElementString())
+                    Case My.Resources.CXMLKombination_ModuleVariationDurchgeführt
+                        Me.m_ModulVariationDurchgefuert = XmlConvert.ToBoolean(reader.ReadElementString())
+                    Case Else
+                        Call reader.Skip()
+                End Select
+            Loop
+
+            Call reader.ReadEndElement()
+        End Sub
+
 
         ''' <summary>
         ''' Liest alle zur Klasse gehörenden Verschaltungen ein.
@@ -276,7 +368,7 @@ Namespace Kombination
         ''' <summary>
         ''' Gibt einen Zeiger auf die Liste mit allen Verschaltungen zurück.
         ''' </summary>
-        Public ReadOnly Property Verschaltungen() As List(Of Galnelio.Interface.Strangverschaltung.IVerschaltung)
+        Public ReadOnly Property Verschaltungen() As List(Of Galnelio.Interface.Strangverschaltung.IVerschaltung) Implements Galnelio.Interface.Strangverschaltung.Kombination.IData.Verschaltungen
             Get
                 ' Builds a new list on every call. Adding to or removing from it does not change
                 ' the combination, but the items are the same objects. Throws if no wirings are
@@ -295,7 +387,7 @@ Namespace Kombination
         ''' </summary>
         Public ReadOnly Property AnzahlStraenge As Integer Implements Galnelio.Interface.Strangverschaltung.Kombination.IData.AnzahlStraenge
             Get
-                Return VerschaltungenCount(Me)
+                Return Me.getAnzahlStraenge()
             End Get
         End Property
 
@@ -320,10 +412,10 @@ Namespace Kombination
                 Return Me.m_PVSpeicher
             End Get
             Set(value As Galnelio.Interface.Elektrik.IPvSpeicher)
-                ' Every assignment runs berechneEigenverbrauch on this instance, including Nothing
+                ' Every assignment passes the unit's article number on to the wirings, including Nothing
                 ' or the unit already set.
                 Me.m_PVSpeicher = value
-                Call berechneEigenverbrauch(Me)
+                Call Me.SetzePvSpeicherArtikelnummerInVerschaltung()
             End Set
         End Property
 

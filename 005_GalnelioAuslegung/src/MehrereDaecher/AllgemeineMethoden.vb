@@ -489,6 +489,36 @@ Public Class AllgemeineMethoden
     End Function
 
     ''' <summary>
+    ''' Prüft je MPP-Tracker, ob die MPP-Spannung der Stränge bei der minimalen Temperatur unter der maximalen MPP-Spannung
+    ''' des Wechselrichters bleibt. Tracker ohne Module werden übersprungen.
+    ''' </summary>
+    Public Function CheckMppSpannung(p_Verschaltung As Verschaltung, p_MinTemperaturGrad As Double, p_EinstrahlungWProQm As Double, p_AuslegungsVariante As Auslegung.[Enum].AuslegungsVariante) As Boolean
+        Dim l_Modul As Galnelio.Interface.Elektrik.IPVModul
+        Dim l_StrangUmpp As Double
+
+        If p_Verschaltung Is Nothing OrElse p_Verschaltung.Wechselrichter Is Nothing Then Return False
+
+        For l_MPPT As Integer = 0 To p_Verschaltung.Wechselrichter.AnzahlMppTracker - 1
+            l_Modul = p_Verschaltung.getPVModulAnMPPT(l_MPPT)
+            If l_Modul Is Nothing Then Continue For
+            l_StrangUmpp = CDbl(l_Modul.getUmpp_V(CDec(p_MinTemperaturGrad), CDec(p_EinstrahlungWProQm))) * p_Verschaltung.getAnzahlModuleProStrangAnMPPT(l_MPPT)
+            If l_StrangUmpp > CDbl(p_Verschaltung.Wechselrichter.UmppMax_V) Then Return False
+        Next
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' True, wenn der Wechselrichter der Verschaltung ein SMA Sunny Highpower ist; dessen Tracker werden gegen den
+    ''' Kurzschlussstrom statt gegen den maximalen Eingangsstrom geprüft.
+    ''' </summary>
+    Public Function IstVerschaltungFuerSMAsunnyHighPowerZulaessig(p_Verschaltung As Verschaltung) As Boolean
+        If p_Verschaltung Is Nothing OrElse p_Verschaltung.Wechselrichter Is Nothing Then Return False
+        Dim l_Hersteller As String = If(p_Verschaltung.Wechselrichter.Hersteller, String.Empty).ToUpperInvariant
+        Dim l_Familie As String = (If(p_Verschaltung.Wechselrichter.ProductFamilyName, String.Empty) & " " & If(p_Verschaltung.Wechselrichter.Typ, String.Empty)).ToUpperInvariant.Replace(" ", String.Empty)
+        Return l_Hersteller.Contains("SMA") AndAlso l_Familie.Contains("HIGHPOWER")
+    End Function
+
+    ''' <summary>
     ''' [06.08.2020] Gibt die Auslegungsvariante für übergebenen Artikelnummer zurück
     ''' </summary>
     Public Function getAuselgungsVariante(p_AuslegungsVariantenDic As Dictionary(Of String, Auslegung.[Enum].AuslegungsVariante), p_Artikelnummer As String) As Auslegung.[Enum].AuslegungsVariante

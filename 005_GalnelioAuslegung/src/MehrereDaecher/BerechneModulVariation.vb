@@ -274,7 +274,7 @@ Public Class BerechneModulVariation
     Private Function GetModulAnzahlListeMitModulVarianz(ByVal p_ListePVGeneratoren As List(Of UebergabeParameter.DachInfo)) As Tuple(Of List(Of Integer), List(Of Integer))
         Dim liNegativeVariatonen As New List(Of Integer)
         Dim liPositiveVariatonen As New List(Of Integer)
-        For Each pv In p_ListePVGeneratoren
+        For Each pv As UebergabeParameter.DachInfo In p_ListePVGeneratoren
             liNegativeVariatonen.Add(pv.ModulAnzahlVariationNegativ)
             liPositiveVariatonen.Add(pv.ModulAnzahlVariationPositiv)
         Next

@@ -135,11 +135,11 @@ Namespace MehrereDaecher
                 ' A calculation with no result or with no combinations adds nothing.
                 If aThreadAufgabe.Ergebnis() IsNot Nothing AndAlso aThreadAufgabe.Ergebnis().getKombinationen IsNot Nothing AndAlso aThreadAufgabe.Ergebnis.getKombinationen.Count > 0 Then
 
-                    For Each aErgebnisDaten As Data In aThreadAufgabe.Ergebnis.getKombinationen()
+                    For Each aErgebnisDaten As Kombination.Data In aThreadAufgabe.Ergebnis.getKombinationen()
                         ' Sets the flag on the calculation's own Data object before it is added to
                         ' the result.
                         aErgebnisDaten.ModulVariationDurchgefuert = m_ModulVariationDurchgefuert
-                        m_Ergebnis.addKombination(aErgebnisDaten, aErgebnisDaten.getAnzahlPVModule(False), True)
+                        m_Ergebnis.addKombination(aErgebnisDaten, aErgebnisDaten.getAnzahlPVModule(False), True, 0, True, Nothing)
                     Next
 
                 End If

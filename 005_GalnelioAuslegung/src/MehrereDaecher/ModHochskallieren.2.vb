@@ -21,21 +21,20 @@ Namespace MehrereDaecher
                 With p_UebergabeParameter_getKombinationen
                     ' A missing cancel object counts as a cancel, so nothing is computed without
                     ' one. Every cancel path returns Nothing and discards any partial results.
-                    If .m_Cancel Is Nothing OrElse .m_Cancel.CancelAllCalculations Then
+                    If .m_AuslegungCancel Is Nothing OrElse .m_AuslegungCancel.Cancel() Then
                         Return Nothing
                     End If
                 End With
 
                 With p_UebergabeParameter_getKombinationen
-                    ' The DirectCast requires the parameter object to be an
-                    ' UebergabeParameter_getVerschaltungen. If it is not, an InvalidCastException
-                    ' ends in the Catch and the function returns Nothing.
-                    Dim m_Verschaltungen As List(Of Verschaltung) = getVerschaltungen(DirectCast(p_UebergabeParameter_getKombinationen, Galnelio.Auslegung.MehrereDaecher.UebergabeParameter.UebergabeParameter_getVerschaltungen), .m_MultiThreadHochskallieren)
+                    ' The wiring part of the parameters is the inner UebergabeParameter_getVerschaltungen
+                    ' that UebergabeParameter_getKombinationen forwards to.
+                    Dim m_Verschaltungen As List(Of Verschaltung) = getVerschaltungen(p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen, .m_MultiThreadHochskallieren)
 
                     With p_UebergabeParameter_getKombinationen
                         ' Cancel is checked again after the wirings are built and before grouping
                         ' starts.
-                        If .m_Cancel Is Nothing OrElse .m_Cancel.CancelAllCalculations Then
+                        If .m_AuslegungCancel Is Nothing OrElse .m_AuslegungCancel.Cancel() Then
                             Return Nothing
                         End If
                     End With
@@ -77,7 +76,7 @@ Namespace MehrereDaecher
 
 
                         For Each verschaltung As Verschaltung In m_Verschaltungen
-                            If Not p_UebergabeParameter_getKombinationen.m_Cancel Is Nothing AndAlso p_UebergabeParameter_getKombinationen.m_Cancel.CancelAllCalculations Then
+                            If Not p_UebergabeParameter_getKombinationen.m_AuslegungCancel Is Nothing AndAlso p_UebergabeParameter_getKombinationen.m_AuslegungCancel.Cancel() Then
                                 getKombinationen = Nothing
                                 Exit Function
                             End If
@@ -109,7 +108,7 @@ Namespace MehrereDaecher
                         ' options filled for one maker never reach another maker's threads.
                         Dim m_Hashtable_Verschattungsoptionen As Hashtable = Nothing
                         ' Cancel is checked once per maker group before its table is filled.
-                        If p_UebergabeParameter_getKombinationen.m_Cancel Is Nothing OrElse p_UebergabeParameter_getKombinationen.m_Cancel.CancelAllCalculations Then
+                        If p_UebergabeParameter_getKombinationen.m_AuslegungCancel Is Nothing OrElse p_UebergabeParameter_getKombinationen.m_AuslegungCancel.Cancel() Then
                             getKombinationen = Nothing
                             Exit Function
                         End If
@@ -131,10 +130,10 @@ Namespace MehrereDaecher
                                               .m_MaxAnzahlGleicherModulanzahlenInFlacherTabelle,
                                               m_Hashtable_Verschattungsoptionen,
                                               p_UebergabeParameter_getKombinationen.m_ListeDachInfo,
-                                              DirectCast(p_UebergabeParameter_getKombinationen, Galnelio.Auslegung.MehrereDaecher.UebergabeParameter.UebergabeParameter_getVerschaltungen).m_VerschiebungsFaktor,
+                                              p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen.m_VerschiebungsFaktor,
                                               einVerschaltungenAnDachgruppeKey,
-                                              DirectCast(p_UebergabeParameter_getKombinationen, Galnelio.Auslegung.MehrereDaecher.UebergabeParameter.UebergabeParameter_getVerschaltungen).m_AuselgungsVariante,
-                                              p_UebergabeParameter_getKombinationen.m_Cancel)
+                                              p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen.m_AuselgungsVariante,
+                                              p_UebergabeParameter_getKombinationen.m_AuslegungCancel)
 
                             Next einVerschaltungenAnDachgruppeKey
 
@@ -147,7 +146,7 @@ Namespace MehrereDaecher
                                 Galnelio.Auslegung.Module.Debug.schreibeFlacheTabelleMehereDaecherInString(m_Hashtable_Verschattungsoptionen,
                                                                                                                 p_UebergabeParameter_getKombinationen.m_ListeDachInfo,
                                                                                                                 .m_DebugstringVerschaltungenInFlacherTabelle,
-                                                                                                                DirectCast(p_UebergabeParameter_getKombinationen, Galnelio.Auslegung.MehrereDaecher.UebergabeParameter.UebergabeParameter_getVerschaltungen).m_VerschiebungsFaktor)
+                                                                                                                p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen.m_VerschiebungsFaktor)
                             End If
 
                             Dim BerechneKombination As Galnelio.Auslegung.Kombination.DataList = Nothing
@@ -157,9 +156,9 @@ Namespace MehrereDaecher
                             ' same roof variations, which are recomputed for each group.
                             Dim m_Berechne_Modulvariation As New BerechneModulVariation(.m_ListeDachInfo,
                                                                                         .m_ZuerstNegativeVariation,
-                                                                                        .m_Cancel)
+                                                                                        .m_AuslegungCancel)
 
-                            m_Berechne_Modulvariation.VariationBerechnen()
+                            m_Berechne_Modulvariation.Berechne()
 
 
                             Dim multiThreadScope As Boolean = False
@@ -175,7 +174,7 @@ Namespace MehrereDaecher
                                 ' All thread objects are built before any task starts. A cancel
                                 ' while building them returns before any work is scheduled.
                                 For Each liste_Dach As List(Of UebergabeParameter.DachInfo) In m_Berechne_Modulvariation.Ergebnis()
-                                    If p_UebergabeParameter_getKombinationen.m_Cancel Is Nothing OrElse p_UebergabeParameter_getKombinationen.m_Cancel.CancelAllCalculations Then
+                                    If p_UebergabeParameter_getKombinationen.m_AuslegungCancel Is Nothing OrElse p_UebergabeParameter_getKombinationen.m_AuslegungCancel.Cancel() Then
                                         getKombinationen = Nothing
                                         Exit Function
                                     End If
@@ -191,16 +190,16 @@ Namespace MehrereDaecher
                                                                                             .m_wieVieleLeistungsverhaeltinsseSchlechter,
                                                                                             .m_MaxAnzahlErgebnisse,
                                                                                             .m_BeachteMaxAnzahlBeiHochskallieren,
-                                                                                            DirectCast(p_UebergabeParameter_getKombinationen, Galnelio.Auslegung.MehrereDaecher.UebergabeParameter.UebergabeParameter_getVerschaltungen).m_VerschiebungsFaktor,
+                                                                                            p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen.m_VerschiebungsFaktor,
                                                                                             .m_MaxAnzahlErgebnisseProFunktion,
                                                                                             .m_ProzentualeAbweichungEinzelnerVerschaltungen,
                                                                                             .m_MaxAnazahlSchleifendurchlaeufe,
                                                                                             .m_MaxAnzahlVonDreiUnterschiedlichenVerschaltungenUeberschreiten,
                                                                                             .m_DachUebergreifendVerschalten,
-                                                                                            .m_Cancel,
+                                                                                            .m_AuslegungCancel,
                                                                                             .m_MultiThreadHochskallieren,
                                                                                             multiThreadScope,
-                                                                                            DirectCast(p_UebergabeParameter_getKombinationen, Galnelio.Auslegung.MehrereDaecher.UebergabeParameter.UebergabeParameter_getVerschaltungen).m_AuselgungsVariante)
+                                                                                            p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen.m_AuselgungsVariante)
 
                                     ' Only the first HochskallierenThread gets multiThreadScope =
                                     ' False; every later one gets True. In the sequential branch
@@ -231,14 +230,14 @@ Namespace MehrereDaecher
 
                                     ' A cancel that arrives while the tasks are running is only
                                     ' noticed here, after all of them have finished.
-                                    If p_UebergabeParameter_getKombinationen.m_Cancel Is Nothing OrElse p_UebergabeParameter_getKombinationen.m_Cancel.CancelAllCalculations Then
+                                    If p_UebergabeParameter_getKombinationen.m_AuslegungCancel Is Nothing OrElse p_UebergabeParameter_getKombinationen.m_AuslegungCancel.Cancel() Then
                                         getKombinationen = Nothing
                                         Exit Function
                                     End If
 
-                                    If Not m_HochskallierenThread.CalculationResult Is Nothing AndAlso
-                                           Not m_HochskallierenThread.CalculationResult.getKombinationen Is Nothing AndAlso
-                                           m_HochskallierenThread.CalculationResult.getKombinationen.Count > 0 Then
+                                    If Not m_HochskallierenThread.Ergebnis() Is Nothing AndAlso
+                                           Not m_HochskallierenThread.Ergebnis().getKombinationen Is Nothing AndAlso
+                                           m_HochskallierenThread.Ergebnis().getKombinationen.Count > 0 Then
 
                                         ' BerechneKombination is created only when some variation
                                         ' produced combinations. A group with no results leaves it
@@ -246,8 +245,8 @@ Namespace MehrereDaecher
                                         If BerechneKombination Is Nothing Then BerechneKombination = New Galnelio.Auslegung.Kombination.DataList
 
                                         ' Hochskallierung
-                                        For Each tmpKombination As Galnelio.Auslegung.Kombination.Data In m_HochskallierenThread.CalculationResult.getKombinationen
-                                            If p_UebergabeParameter_getKombinationen.m_Cancel Is Nothing OrElse p_UebergabeParameter_getKombinationen.m_Cancel.CancelAllCalculations Then
+                                        For Each tmpKombination As Galnelio.Auslegung.Kombination.Data In m_HochskallierenThread.Ergebnis().getKombinationen
+                                            If p_UebergabeParameter_getKombinationen.m_AuslegungCancel Is Nothing OrElse p_UebergabeParameter_getKombinationen.m_AuslegungCancel.Cancel() Then
                                                 getKombinationen = Nothing
                                                 Exit Function
                                             End If
@@ -261,7 +260,7 @@ Namespace MehrereDaecher
 
                                 For Each liste_Dach As List(Of UebergabeParameter.DachInfo) In m_Berechne_Modulvariation.Ergebnis
 
-                                    If p_UebergabeParameter_getKombinationen.m_Cancel Is Nothing OrElse p_UebergabeParameter_getKombinationen.m_Cancel.CancelAllCalculations Then
+                                    If p_UebergabeParameter_getKombinationen.m_AuslegungCancel Is Nothing OrElse p_UebergabeParameter_getKombinationen.m_AuslegungCancel.Cancel() Then
                                         getKombinationen = Nothing
                                         Exit Function
                                     End If
@@ -275,16 +274,16 @@ Namespace MehrereDaecher
                                                                                             .m_wieVieleLeistungsverhaeltinsseSchlechter,
                                                                                             .m_MaxAnzahlErgebnisse,
                                                                                             .m_BeachteMaxAnzahlBeiHochskallieren,
-                                                                                            DirectCast(p_UebergabeParameter_getKombinationen, Galnelio.Auslegung.MehrereDaecher.UebergabeParameter.UebergabeParameter_getVerschaltungen).m_VerschiebungsFaktor,
+                                                                                            p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen.m_VerschiebungsFaktor,
                                                                                             .m_MaxAnzahlErgebnisseProFunktion,
                                                                                             .m_ProzentualeAbweichungEinzelnerVerschaltungen,
                                                                                             .m_MaxAnazahlSchleifendurchlaeufe,
                                                                                             .m_MaxAnzahlVonDreiUnterschiedlichenVerschaltungenUeberschreiten,
                                                                                             .m_DachUebergreifendVerschalten,
-                                                                                            .m_Cancel,
+                                                                                            .m_AuslegungCancel,
                                                                                             .m_MultiThreadHochskallieren,
                                                                                             multiThreadScope,
-                                                                                            DirectCast(p_UebergabeParameter_getKombinationen, Galnelio.Auslegung.MehrereDaecher.UebergabeParameter.UebergabeParameter_getVerschaltungen).m_AuselgungsVariante)
+                                                                                            p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen.m_AuselgungsVariante)
 
                                     ' In this branch each variation is scaled on the calling
                                     ' thread, one after another.
@@ -296,7 +295,7 @@ Namespace MehrereDaecher
                                     ' BerechneKombination keeps the last variation's empty or
                                     ' Nothing result.
                                     If .m_ModulVariationAbbrechenNachErstenFund Then
-                                        BerechneKombination = m_HochskallierenThread.CalculationResult
+                                        BerechneKombination = m_HochskallierenThread.Ergebnis()
                                         If Not BerechneKombination Is Nothing AndAlso
                                        Not BerechneKombination.getKombinationen Is Nothing AndAlso
                                        BerechneKombination.getKombinationen.Count > 0 Then
@@ -307,16 +306,16 @@ Namespace MehrereDaecher
                                         Continue For
                                     End If
 
-                                    If Not m_HochskallierenThread.CalculationResult Is Nothing AndAlso
-                                           Not m_HochskallierenThread.CalculationResult Is Nothing AndAlso
-                                           Not m_HochskallierenThread.CalculationResult.getKombinationen Is Nothing AndAlso
-                                           m_HochskallierenThread.CalculationResult.getKombinationen.Count > 0 Then
+                                    If Not m_HochskallierenThread.Ergebnis() Is Nothing AndAlso
+                                           Not m_HochskallierenThread.Ergebnis() Is Nothing AndAlso
+                                           Not m_HochskallierenThread.Ergebnis().getKombinationen Is Nothing AndAlso
+                                           m_HochskallierenThread.Ergebnis().getKombinationen.Count > 0 Then
 
                                         If BerechneKombination Is Nothing Then BerechneKombination = New Galnelio.Auslegung.Kombination.DataList
 
                                         ' Hochskallierung
-                                        For Each tmpKombination As Galnelio.Auslegung.Kombination.Data In m_HochskallierenThread.CalculationResult.getKombinationen
-                                            If p_UebergabeParameter_getKombinationen.m_Cancel Is Nothing OrElse p_UebergabeParameter_getKombinationen.m_Cancel.CancelAllCalculations Then
+                                        For Each tmpKombination As Galnelio.Auslegung.Kombination.Data In m_HochskallierenThread.Ergebnis().getKombinationen
+                                            If p_UebergabeParameter_getKombinationen.m_AuslegungCancel Is Nothing OrElse p_UebergabeParameter_getKombinationen.m_AuslegungCancel.Cancel() Then
                                                 getKombinationen = Nothing
                                                 Exit Function
                                             End If
@@ -365,20 +364,20 @@ Namespace MehrereDaecher
                                         ' it is added. When capping, only the kept first entries
                                         ' are changed.
                                         If .m_KombinationExpandieren Then
-                                            BerechneKombination.getKombination(i_Kombination).SpringeWeiterEnde()
+                                            BerechneKombination.getKombination(i_Kombination).ExpandiereVerschaltungsliste()
                                         End If
                                         m_Kombinationen.addKombination(BerechneKombination.getKombination(i_Kombination), 0, .m_PhasenSchieflastACseitigignorieren, .m_MaximaleSchwelleACSchieflast_kVA, True, Nothing)
                                     Next i_Kombination
                                 Else
                                     ' alle neuen Kombinationen werden einzelen geprüft
                                     For Each kombination As Galnelio.Auslegung.Kombination.Data In BerechneKombination.getKombinationen
-                                        If p_UebergabeParameter_getKombinationen.m_Cancel Is Nothing OrElse p_UebergabeParameter_getKombinationen.m_Cancel.CancelAllCalculations Then
+                                        If p_UebergabeParameter_getKombinationen.m_AuslegungCancel Is Nothing OrElse p_UebergabeParameter_getKombinationen.m_AuslegungCancel.Cancel() Then
                                             getKombinationen = Nothing
                                             Exit Function
                                         End If
 
                                         If .m_KombinationExpandieren Then
-                                            kombination.SpringeWeiterEnde()
+                                            kombination.ExpandiereVerschaltungsliste()
                                         End If
 
                                         m_Kombinationen.addKombination(kombination, 0, .m_PhasenSchieflastACseitigignorieren, .m_MaximaleSchwelleACSchieflast_kVA, True, Nothing)
@@ -421,11 +420,11 @@ Namespace MehrereDaecher
             ' A larger tmp_Pac_max sorts first. For example, x = 5000 and y = 3000 gives -1, so x
             ' comes first. Arguments that are not Verschaltung throw an InvalidCastException in
             ' CType.
-            If CType(x, Verschaltung).Wechselrichter.tmp_Pac_max < CType(y, Verschaltung).Wechselrichter.tmp_Pac_max Then
+            If CType(x, Verschaltung).Wechselrichter.PacMax_VA < CType(y, Verschaltung).Wechselrichter.PacMax_VA Then
                 Return 1
-            ElseIf CType(x, Verschaltung).Wechselrichter.tmp_Pac_max = CType(y, Verschaltung).Wechselrichter.tmp_Pac_max Then
+            ElseIf CType(x, Verschaltung).Wechselrichter.PacMax_VA = CType(y, Verschaltung).Wechselrichter.PacMax_VA Then
                 Return 0
-            ElseIf CType(x, Verschaltung).Wechselrichter.tmp_Pac_max > CType(y, Verschaltung).Wechselrichter.tmp_Pac_max Then
+            ElseIf CType(x, Verschaltung).Wechselrichter.PacMax_VA > CType(y, Verschaltung).Wechselrichter.PacMax_VA Then
                 Return -1
             End If
         End Function

@@ -53,10 +53,10 @@ Partial Public Module ModHochskallieren
 			' The family name and the optimizer article number are appended with no separator.
 			' Keys stay distinct only as far as these strings do not run together.
 			Key = Key & CType(p_ver, Verschaltung).Wechselrichter.ProductFamilyName
-			' Without an optimizer, or one with no Jg, the key ends at the family name.
-			If CType(p_ver, Verschaltung).DCOptimierer Is Nothing OrElse CType(p_ver, Verschaltung).DCOptimierer.Jg Is Nothing Then
+			' Without an optimizer, or one with no Optimierer, the key ends at the family name.
+			If CType(p_ver, Verschaltung).DCOptimierer Is Nothing OrElse CType(p_ver, Verschaltung).DCOptimierer.Optimierer Is Nothing Then
 			Else
-				Key = Key & CType(p_ver, Verschaltung).DCOptimierer.Jg.Artikelnummer
+				Key = Key & CType(p_ver, Verschaltung).DCOptimierer.Optimierer.Artikelnummer
 			End If
 
 			' An existing key means the stored wiring and the current one compete for the slot.
@@ -84,8 +84,8 @@ Partial Public Module ModHochskallieren
 					' Wirings that cover every module on every roof are ranked by string count and
 					' spread here, and never by power ratio.
 					If SindAlleModuleVerschalten(p_DachInfo, p_ver) Then
-						If getAuselgungsVariante(p_AuslegungsVariantenDic, CType(p_ver, Verschaltung).Wechselrichter.Artikelnummer) = KostalStandard And _
-						   getAuselgungsVariante(p_AuslegungsVariantenDic, CType(p_ver, Verschaltung).Wechselrichter.Artikelnummer) = KostalEPC And _
+						If getAuselgungsVariante(p_AuslegungsVariantenDic, CType(p_ver, Verschaltung).Wechselrichter.Artikelnummer) = KostalStandard OrElse _
+						   getAuselgungsVariante(p_AuslegungsVariantenDic, CType(p_ver, Verschaltung).Wechselrichter.Artikelnummer) = KostalEPC OrElse _
 						   getAuselgungsVariante(p_AuslegungsVariantenDic, CType(p_ver, Verschaltung).Wechselrichter.Artikelnummer) = KostalEPCmitMischen Then
 
 						Else

@@ -23,7 +23,7 @@ Partial Public Module ModHochskallieren
                 ' eight are empty it stays Nothing.
                 If reKombiList Is Nothing Then reKombiList = New Kombination.DataList()
                 For Each KO As Kombination.Data In reKombiList1.getKombinationen
-                    KombinationHinzufuegen(reKombiList, KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
+                    reKombiList.addKombination(KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
                 Next
                 ' Clearing the partial list after merging keeps a later call from adding its
                 ' combinations a second time.
@@ -32,49 +32,49 @@ Partial Public Module ModHochskallieren
             If reKombiList2 IsNot Nothing AndAlso reKombiList2.getKombinationen IsNot Nothing AndAlso reKombiList2.getKombinationen().Count > 0 Then
                 If reKombiList Is Nothing Then reKombiList = New Kombination.DataList()
                 For Each KO As Kombination.Data In reKombiList2.getKombinationen
-                    KombinationHinzufuegen(reKombiList, KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
+                    reKombiList.addKombination(KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
                 Next
                 reKombiList2 = Nothing
             End If
             If reKombiList3 IsNot Nothing AndAlso reKombiList3.getKombinationen IsNot Nothing AndAlso reKombiList3.getKombinationen().Count > 0 Then
                 If reKombiList Is Nothing Then reKombiList = New Kombination.DataList()
                 For Each KO As Kombination.Data In reKombiList3.getKombinationen
-                    KombinationHinzufuegen(reKombiList, KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
+                    reKombiList.addKombination(KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
                 Next
                 reKombiList3 = Nothing
             End If
             If reKombiList4 IsNot Nothing AndAlso reKombiList4.getKombinationen IsNot Nothing AndAlso reKombiList4.getKombinationen().Count > 0 Then
                 If reKombiList Is Nothing Then reKombiList = New Kombination.DataList()
                 For Each KO As Kombination.Data In reKombiList4.getKombinationen()
-                    KombinationHinzufuegen(reKombiList, KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
+                    reKombiList.addKombination(KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
                 Next
                 reKombiList4 = Nothing
             End If
             If reKombiList5 IsNot Nothing AndAlso reKombiList5.getKombinationen IsNot Nothing AndAlso reKombiList5.getKombinationen().Count > 0 Then
                 If reKombiList Is Nothing Then reKombiList = New Kombination.DataList()
                 For Each KO As Kombination.Data In reKombiList5.getKombinationen()
-                    KombinationHinzufuegen(reKombiList, KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
+                    reKombiList.addKombination(KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
                 Next
                 reKombiList5 = Nothing
             End If
             If reKombiList6 IsNot Nothing AndAlso reKombiList6.getKombinationen IsNot Nothing AndAlso reKombiList6.getKombinationen().Count > 0 Then
                 If reKombiList Is Nothing Then reKombiList = New Kombination.DataList()
                 For Each KO As Kombination.Data In reKombiList6.getKombinationen
-                    KombinationHinzufuegen(reKombiList, KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
+                    reKombiList.addKombination(KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
                 Next
                 reKombiList6 = Nothing
             End If
             If reKombiList7 IsNot Nothing AndAlso reKombiList7.getKombinationen IsNot Nothing AndAlso reKombiList7.getKombinationen().Count > 0 Then
                 If reKombiList Is Nothing Then reKombiList = New Kombination.DataList()
                 For Each KO As Kombination.Data In reKombiList7.getKombinationen()
-                    KombinationHinzufuegen(reKombiList, KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
+                    reKombiList.addKombination(KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
                 Next
                 reKombiList7 = Nothing
             End If
             If reKombiList8 IsNot Nothing AndAlso reKombiList8.getKombinationen IsNot Nothing AndAlso reKombiList8.getKombinationen().Count > 0 Then
                 If reKombiList Is Nothing Then reKombiList = New Kombination.DataList()
                 For Each KO As Kombination.Data In reKombiList8.getKombinationen
-                    KombinationHinzufuegen(reKombiList, KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
+                    reKombiList.addKombination(KO, KO.getAnzahlPVModule(False), True, 0, False, Nothing)
                 Next
                 reKombiList8 = Nothing
             End If

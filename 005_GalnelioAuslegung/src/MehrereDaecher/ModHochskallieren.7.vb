@@ -356,7 +356,7 @@ Namespace MehrereDaecher
 
                 verDataNew.addVerschaltung(newVer, 1)
                 ' r_KombiList must already exist; this method adds to it and never replaces it.
-                r_KombiList.addKombination(verDataNew, ver.ArrAnschlussklemmen.getAnzahlModule(False), p_PhasenSchieflastACseitigignorieren, p_MaximaleSchwelleACSchieflast_kVA, , CType(p_AuslegungCancel, UebergabeParameter.AuslegungCancel))
+                r_KombiList.addKombination(verDataNew, ver.ArrAnschlussklemmen.getAnzahlModule(False), p_PhasenSchieflastACseitigignorieren, p_MaximaleSchwelleACSchieflast_kVA, True, CType(p_AuslegungCancel, UebergabeParameter.AuslegungCancel))
 
                 ' The cap counts both passes together.
                 If anzahlGefundenerKombinationen >= p_AnzahlKombinationenProFunktion Then
@@ -415,7 +415,7 @@ Namespace MehrereDaecher
 
 
                     verDataNew.addVerschaltung(newVer, anzParallelgeschaltet)
-                    r_KombiList.addKombination(verDataNew, ver.ArrAnschlussklemmen.getAnzahlModule(False), p_PhasenSchieflastACseitigignorieren, p_MaximaleSchwelleACSchieflast_kVA, , CType(p_AuslegungCancel, UebergabeParameter.AuslegungCancel))
+                    r_KombiList.addKombination(verDataNew, ver.ArrAnschlussklemmen.getAnzahlModule(False), p_PhasenSchieflastACseitigignorieren, p_MaximaleSchwelleACSchieflast_kVA, True, CType(p_AuslegungCancel, UebergabeParameter.AuslegungCancel))
 
                     ' Unlike the first pass, the counter goes up only after a combination is
                     ' added.
@@ -594,7 +594,7 @@ Namespace MehrereDaecher
                         d1.addVerschaltung(v1, i2)
                         d1.addVerschaltung(v2, wieoftPassendesverhältnis_AnzahlGleichgeschaltete)
 
-                        r_KombiList.addKombination(d1, d1.getAnzahlPVModule(False), p_PhasenSchieflastACseitigignorieren, p_MaximaleSchwelleACSchieflast_kVA, , CType(p_AuslegungCancel, UebergabeParameter.AuslegungCancel))
+                        r_KombiList.addKombination(d1, d1.getAnzahlPVModule(False), p_PhasenSchieflastACseitigignorieren, p_MaximaleSchwelleACSchieflast_kVA, True, CType(p_AuslegungCancel, UebergabeParameter.AuslegungCancel))
 
                         anzahlGefundenerKombinationen += 1
                         'Auf Anzahl Durchläufe beschränken. Die Kombinationen machen nach hinten hin einfach keinen sinn
@@ -793,7 +793,7 @@ Namespace MehrereDaecher
                                         d1.addVerschaltung(v1, i2)
                                         d1.addVerschaltung(v2, wieoftPassendesverhältnis_AnzahlGleichgeschaltete)
 
-                                        r_KombiList.addKombination(d1, d1.getAnzahlPVModule(False), p_PhasenSchieflastACseitigignorieren, p_MaximaleSchwelleACSchieflast_kVA, , CType(p_AuslegungCancel, UebergabeParameter.AuslegungCancel))
+                                        r_KombiList.addKombination(d1, d1.getAnzahlPVModule(False), p_PhasenSchieflastACseitigignorieren, p_MaximaleSchwelleACSchieflast_kVA, True, CType(p_AuslegungCancel, UebergabeParameter.AuslegungCancel))
 
                                         anzahlGefundenerKombinationen += 1
                                         'Auf Anzahl Durchläufe beschränken. Die Kombinationen machen nach hinten hin einfach keinen sinn

@@ -525,7 +525,7 @@ Public Class TechnischMoeglicheVerschaltungThread
                                         ' For KostalEPC and KostalEPCmitMischen, only options that
                                         ' pass the symmetry check become candidates. All other
                                         ' variants take every complete option.
-                                        If m_AuselgungsVariante(c_NewVerschaltung.Wechselrichter.Artikelnummer) <> AuslegungsVariante.KostalEPC AndAlso m_AuselgungsVariante(c_NewVerschaltung.Wechselrichter.Artikelnummer) <> AuslegungsVariante.KostalEPCmitMischen Then
+                                        If getVariante(c_NewVerschaltung.Wechselrichter.Artikelnummer) <> AuslegungsVariante.KostalEPC AndAlso getVariante(c_NewVerschaltung.Wechselrichter.Artikelnummer) <> AuslegungsVariante.KostalEPCmitMischen Then
                                             c_Prefix.Add(c_NewVerschaltung)
                                         ElseIf Me.sindEingaengeSymmetrischBeschalten(c_NewVerschaltung) Then
                                             c_Prefix.Add(c_NewVerschaltung)
@@ -605,6 +605,16 @@ Public Class TechnischMoeglicheVerschaltungThread
         End If
     End Sub
     ''' <summary>
+    ''' Auslegungsvariante eines Wechselrichters; ohne Verzeichnis oder ohne Eintrag gilt Standard (wie in SetVerschaltungsGrenzen).
+    ''' </summary>
+    Private Function getVariante(ByVal p_Artikelnummer As String) As AuslegungsVariante
+        If m_AuselgungsVariante IsNot Nothing AndAlso p_Artikelnummer IsNot Nothing AndAlso m_AuselgungsVariante.ContainsKey(p_Artikelnummer) Then
+            Return m_AuselgungsVariante(p_Artikelnummer)
+        End If
+        Return AuslegungsVariante.Standard
+    End Function
+
+    ''' <summary>
     ''' Fuegt eine Verschaltung zu dem Ergebnis hinzu, sofern bei Kostal keine gespiegelte Verschaltung bereits enthalten ist
     ''' </summary>
     ''' <param name="pItem"></param>
@@ -612,11 +622,11 @@ Public Class TechnischMoeglicheVerschaltungThread
         Dim c_Hinzufuegen As Boolean = True
         ' Only Kostal variants on inverters with more than one tracker are checked for mirrored
         ' duplicates. Every other option is added directly.
-        If m_AuselgungsVariante(pItem.Wechselrichter.Artikelnummer) = AuslegungsVariante.KostalEPC OrElse _
-           m_AuselgungsVariante(pItem.Wechselrichter.Artikelnummer) = AuslegungsVariante.KostalEPCmitMischen OrElse _
-           m_AuselgungsVariante(pItem.Wechselrichter.Artikelnummer) = AuslegungsVariante.KostalBA OrElse _
-           m_AuselgungsVariante(pItem.Wechselrichter.Artikelnummer) = AuslegungsVariante.KOSTALNeueGeneration OrElse _
-           m_AuselgungsVariante(pItem.Wechselrichter.Artikelnummer) = AuslegungsVariante.KostalStandard Then
+        If getVariante(pItem.Wechselrichter.Artikelnummer) = AuslegungsVariante.KostalEPC OrElse _
+           getVariante(pItem.Wechselrichter.Artikelnummer) = AuslegungsVariante.KostalEPCmitMischen OrElse _
+           getVariante(pItem.Wechselrichter.Artikelnummer) = AuslegungsVariante.KostalBA OrElse _
+           getVariante(pItem.Wechselrichter.Artikelnummer) = AuslegungsVariante.KOSTALNeueGeneration OrElse _
+           getVariante(pItem.Wechselrichter.Artikelnummer) = AuslegungsVariante.KostalStandard Then
             If pItem.Wechselrichter.AnzahlMppTracker > 1 Then
                 If m_Ergebnis.Count > 0 Then
                     For Each MppStringposItem In m_Ergebnis
@@ -633,7 +643,7 @@ Public Class TechnischMoeglicheVerschaltungThread
                                 If MppStringposItem.getAnzahlModuleProStrangAnMPPT(0) = pItem.getAnzahlModuleProStrangAnMPPT(2) AndAlso _
                                    MppStringposItem.getAnzahlStraengeAnMPPT(0) = pItem.getAnzahlStraengeAnMPPT(2) AndAlso _
                                    MppStringposItem.getAnzahlStraengeAnMPPT(1) = pItem.getAnzahlStraengeAnMPPT(1) AndAlso _
-                                   MppStringposItem.getAnzahlStraengeAnMPPT(1) = pItem.getAnzahlStraengeAnMPPT(1) AndAlso _
+                                   MppStringposItem.getAnzahlModuleProStrangAnMPPT(1) = pItem.getAnzahlModuleProStrangAnMPPT(1) AndAlso _
                                    MppStringposItem.getDachVonMPPT(1) = pItem.getDachVonMPPT(1) AndAlso _
                                    MppStringposItem.getDachVonMPPT(0) = pItem.getDachVonMPPT(2) Then
                                     c_Hinzufuegen = False
@@ -672,7 +682,7 @@ Public Class TechnischMoeglicheVerschaltungThread
                     End If
                     ' Unless the variant is KostalEPCmitMischen, every pair of trackers must share
                     ' a roof, and empty trackers are included in this comparison.
-                    If m_AuselgungsVariante(p_Verschaltung.Wechselrichter.Artikelnummer) <> AuslegungsVariante.KostalEPCmitMischen AndAlso _
+                    If getVariante(p_Verschaltung.Wechselrichter.Artikelnummer) <> AuslegungsVariante.KostalEPCmitMischen AndAlso _
                        p_Verschaltung.getDachVonMPPT(c_MPPT) <> p_Verschaltung.getDachVonMPPT(c_Vergleich) Then
                         Return False
                     End If

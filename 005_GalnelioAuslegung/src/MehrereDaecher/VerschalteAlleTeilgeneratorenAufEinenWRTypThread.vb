@@ -57,7 +57,7 @@ Namespace MehrereDaecher
                 If Me.m_ListeDachInfo.Count - 1 = dachid Then
                     dachkombination = dachkombination & Me.m_ListeDachInfo(dachid).DachID
                 Else
-                    dachkombination = dachkombination & Me.m_ListeDachInfo(dachid).DachID & ""
+                    dachkombination = dachkombination & Me.m_ListeDachInfo(dachid).DachID & ";"
                 End If
             Next
 

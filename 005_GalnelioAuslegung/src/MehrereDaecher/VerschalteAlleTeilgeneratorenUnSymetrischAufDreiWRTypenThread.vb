@@ -425,7 +425,7 @@ Namespace MehrereDaecher
                                                         Dim lv_VerschaltungKopie As Verschaltung = lv_verschaltung.copy()
                                                         Dim lv_PasserKopie As Verschaltung = passendeVerschaltung.copy()
 
-                                                        Dim lv_PlatzhalterDataKombination As Data = New Data()
+                                                        Dim lv_PlatzhalterDataKombination As Kombination.Data = New Kombination.Data()
 
                                                         ' Each wiring is stored with its own repeat count: i
                                                         ' for the rest wiring, hochskalierungsCounter for

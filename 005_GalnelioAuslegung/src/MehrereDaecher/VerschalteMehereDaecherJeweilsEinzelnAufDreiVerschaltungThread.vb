@@ -96,12 +96,12 @@ Namespace MehrereDaecher
                 ' current roof, one whose power ratio lies within the allowed percent gap.
                 ' Combinations without a partner are dropped, so the list never grows beyond the
                 ' first roof's count.
-                For Each minData As Data In res.getKombinationen
-                    Dim maxData As Data = Nothing
+                For Each minData As Kombination.Data In res.getKombinationen
+                    Dim maxData As Kombination.Data = Nothing
 
-                    For Each kandidat As Data In liste_gefunden.getKombinationen
+                    For Each kandidat As Kombination.Data In liste_gefunden.getKombinationen
                         ' Gleiche Kombination kann nicht übernommen werden!
-                        If Data.Equals(minData, kandidat) Then Continue For
+                        If Kombination.Data.Equals(minData, kandidat) Then Continue For
 
                         ' zusammensuchen, wo das Leistungsverhältnis am wenigsten weit weg ist von dem Leistungsverhältnis des Minimums
                         deltaMin = System.Math.Abs(minData.getLeistungsverhaeltnis_prozent(True, True) - kandidat.getLeistungsverhaeltnis_prozent(True, True))
@@ -117,7 +117,7 @@ Namespace MehrereDaecher
                         End If
                     Next
                     If Not maxData Is Nothing Then
-                        Dim hd As New Data()
+                        Dim hd As New Kombination.Data()
                         ' The merged Data holds the wirings of both sides with their counts. Its
                         ' power ratio is what the next roof is compared against.
                         hd.addVerschaltungRange(minData.getVerschaltungen, minData.m_listVerschaltungenWieOft)
@@ -179,7 +179,7 @@ Namespace MehrereDaecher
                     vVerschaltungenHergenommen = 0
 
                     If istModulanzahlVerschaltbarAufZweiVerschaltungen(REstModulanzahl, p_Verschaltungsliste, vVerschaltungenHergenommen, vFoundB, vFoundC, p_MaxAnzahlWechselrichterDesZweitenTypes, p_VerschiebungsFaktor, p_AuslegungCancel, vFoundA.Wechselrichter.Typ, vFoundA.Wechselrichter.Hersteller) Then
-                        Dim dat As Data = New Data
+                        Dim dat As Kombination.Data = New Kombination.Data
                         dat.addVerschaltung(vFoundA, AnzahlWirklichFehlenderModule)
 
                         If p_AuslegungCancel.Cancel() Then Return kombination
@@ -327,7 +327,7 @@ Namespace MehrereDaecher
             If m_Ergebnis Is Nothing Then Return Nothing
 
             Dim res As DataList = Nothing
-            For Each kombi As Data In m_Ergebnis.getKombinationen
+            For Each kombi As Kombination.Data In m_Ergebnis.getKombinationen
                 ' Combinations with more than one variant of the checked AuslegungsVariante are
                 ' left out. If none remain, the result is Nothing, not an empty list.
                 If kombi.GetAnzahlAuslegunsvariantenInKombination(m_AuslegungsVariantenDic, m_AllgemeineMethoden, AuslegungsVariante.KostalBA) > 1 Then Continue For

@@ -205,6 +205,32 @@ Namespace [Module]
         End Sub
 
         ''' <summary>
+        ''' This writes the article data and the electrical limits of an inverter, per MPP tracker where the inverter gives
+        ''' them. A Nothing inverter writes nothing.
+        ''' </summary>
+        Friend Sub SchreibeWechselrichterInString(ByVal p_Wechselrichter As IWechselrichter, ByRef p_Debugstring As StringBuilder)
+            If p_Wechselrichter Is Nothing OrElse p_Debugstring Is Nothing Then Exit Sub
+
+            p_Debugstring.Append(vbNewLine)
+            p_Debugstring.Append("Hersteller: " & p_Wechselrichter.Hersteller & vbNewLine)
+            p_Debugstring.Append("Typ: " & p_Wechselrichter.Typ & vbNewLine)
+            p_Debugstring.Append("Artikelnummer: " & p_Wechselrichter.Artikelnummer & vbNewLine)
+            p_Debugstring.Append("PacNenn (VA): " & p_Wechselrichter.PacNenn_VA & vbNewLine)
+            p_Debugstring.Append("PacMax (VA): " & p_Wechselrichter.PacMax_VA & vbNewLine)
+            p_Debugstring.Append("PdcNenn (W): " & p_Wechselrichter.PdcNenn_W & vbNewLine)
+            p_Debugstring.Append("UdcMax (V): " & p_Wechselrichter.UdcMax_V & vbNewLine)
+            p_Debugstring.Append("UmppMin (V): " & p_Wechselrichter.UmppMin_V & vbNewLine)
+            p_Debugstring.Append("UmppMax (V): " & p_Wechselrichter.UmppMax_V & vbNewLine)
+            p_Debugstring.Append("Einspeisephasen: " & p_Wechselrichter.AnzahlEinspeisePhasen & vbNewLine)
+            For i_MPPT As Integer = 0 To p_Wechselrichter.AnzahlMppTracker - 1
+                p_Debugstring.Append("MPPT " & i_MPPT & ": Anschlussklemmen " & p_Wechselrichter.getAnzahlAnschlussklemmen(i_MPPT) &
+                                     ", IdcMax (A) " & p_Wechselrichter.getIdcMax_A(i_MPPT) &
+                                     ", PdcMax (W) " & p_Wechselrichter.getPdcMax_W(i_MPPT) & vbNewLine)
+            Next
+            p_Debugstring.Append(vbNewLine)
+        End Sub
+
+        ''' <summary>
         ''' This is the single-roof form of the block above. It lists modules per tracker of the
         ''' wiring's inverter instead of per roof, and adds a second ratio line labelled "alle".
         ''' </summary>

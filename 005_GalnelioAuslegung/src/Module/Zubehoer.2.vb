@@ -37,37 +37,36 @@ Partial Public Class Zubehoer
         End If
 
         ' With zero trackers neither branch runs and nothing is added.
-        If CType(p_TechnischMoeglicheVerschaltung.Geraet, IWechselrichter).ListMPPTracker.Count = 1 Then
+        If p_TechnischMoeglicheVerschaltung.Wechselrichter.ListMPPTracker.Count = 1 Then
             'Es wurde nur ein Tracker gefunden, es wird kein Zubehör benötigt.
-            If p_TechnischMoeglicheVerschaltung.Anschlussklemmen.Count <= WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Geraet) Then
+            If p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemmen().Length <= WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Wechselrichter) Then
 
                 ' This is reached only when the input holds no more terminal entries than the
                 ' inverter has terminals; otherwise nothing is added. A new wiring is built
                 ' instead of changing the one passed in. The other fields are taken from the
                 ' input, and the terminal data are rebuilt below.
                 z_TechnischMoeglicheVerschaltung = New Verschaltung
-                z_TechnischMoeglicheVerschaltung.ListeWR = p_TechnischMoeglicheVerschaltung.ListeWR
-                z_TechnischMoeglicheVerschaltung.Nummer = p_TechnischMoeglicheVerschaltung.Nummer
-                z_TechnischMoeglicheVerschaltung.Geraet = p_TechnischMoeglicheVerschaltung.Geraet
-                z_TechnischMoeglicheVerschaltung.Dach = p_TechnischMoeglicheVerschaltung.Dach
-                z_TechnischMoeglicheVerschaltung.ListeModule = p_TechnischMoeglicheVerschaltung.ListeModule
+                z_TechnischMoeglicheVerschaltung.IsSymetrisch = p_TechnischMoeglicheVerschaltung.IsSymetrisch
+                z_TechnischMoeglicheVerschaltung.CosPhi_Eingestellt = p_TechnischMoeglicheVerschaltung.CosPhi_Eingestellt
+                z_TechnischMoeglicheVerschaltung.Wechselrichter = p_TechnischMoeglicheVerschaltung.Wechselrichter
+                z_TechnischMoeglicheVerschaltung.PVModul = p_TechnischMoeglicheVerschaltung.PVModul
 
                 ' The terminals are written through Anschlussklemmen in the loop, so it must exist
                 ' first.
-                If z_TechnischMoeglicheVerschaltung.Anschlussklemmen Is Nothing Then
-                    z_TechnischMoeglicheVerschaltung.Anschlussklemmen = New DataList
+                If z_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen Is Nothing Then
+                    z_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen = New DataList
                 End If
 
                 ''---------------------------------------------------------------
                 '' Neue Klemmeninformationen vergeben und in neue Verschaltung eintragen
                 ''---------------------------------------------------------------
-                i_AnzahlStrings = p_TechnischMoeglicheVerschaltung.Anschlussklemmen(0).AnzahlStrings
+                i_AnzahlStrings = p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(0).AnzahlStrings
 
                 ' Every terminal of the inverter is written, not only the used ones. The first
                 ' i_AnzahlStrings terminals take the configuration of entry 0 and are marked
                 ' occupied, and the others get 0. With 3 strings and 5 terminals, terminals 0–2
                 ' are occupied and 3–4 are empty. The tracker index is always 0 here.
-                For i_Klemme = 0 To WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Geraet) - 1
+                For i_Klemme = 0 To WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Wechselrichter) - 1
 
                     ' Cancel is checked before and after each terminal. The wiring is added only
                     ' after the loop, so a cancelled run never leaves a partly filled wiring in
@@ -77,26 +76,26 @@ Partial Public Class Zubehoer
                     End If
 
                     If i_AnzahlStrings > 0 Then
-                        z_TechnischMoeglicheVerschaltung.Anschlussklemmen.setAnschlussklemme(
-                            WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Geraet),
+                        z_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(
+                            WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Wechselrichter),
                             i_Klemme,
-                            CInt(p_TechnischMoeglicheVerschaltung.Anschlussklemmen.Anschlusskonfiguration(0)),
+                            p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(0).AnzahlModuleProString,
                             1, 0,
-                            p_TechnischMoeglicheVerschaltung.Anschlussklemmen(0).AnzahlParallelStrings,
-                            p_TechnischMoeglicheVerschaltung.Anschlussklemmen(0).AnzahlModuleSerie,
-                            p_TechnischMoeglicheVerschaltung.Anschlussklemmen(0).ModulSpannung,
-                            p_TechnischMoeglicheVerschaltung.Anschlussklemmen(0).PVModul)
+                            p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(0).InterneVerschaltungsIndex,
+                            p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(0).Neigung,
+                            p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(0).Ausrichtung,
+                            p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(0).PVModul)
 
                         i_AnzahlStrings = i_AnzahlStrings - 1
                     Else
-                        z_TechnischMoeglicheVerschaltung.Anschlussklemmen.setAnschlussklemme(
-                            WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Geraet),
+                        z_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(
+                            WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Wechselrichter),
                             i_Klemme,
                             0, 0, 0,
-                            p_TechnischMoeglicheVerschaltung.Anschlussklemmen(0).AnzahlParallelStrings,
-                            p_TechnischMoeglicheVerschaltung.Anschlussklemmen(0).AnzahlModuleSerie,
-                            p_TechnischMoeglicheVerschaltung.Anschlussklemmen(0).ModulSpannung,
-                            p_TechnischMoeglicheVerschaltung.Anschlussklemmen(0).PVModul)
+                            p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(0).InterneVerschaltungsIndex,
+                            p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(0).Neigung,
+                            p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(0).Ausrichtung,
+                            p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(0).PVModul)
                     End If
 
                     If p_AuslegungCancel.Cancel = True Then
@@ -112,9 +111,9 @@ Partial Public Class Zubehoer
                 p_ListeVerschaltungenMitZubehoer.Add(z_TechnischMoeglicheVerschaltung)
             End If
 
-        ElseIf CType(p_TechnischMoeglicheVerschaltung.Geraet, IWechselrichter).ListMPPTracker.Count > 1 Then
+        ElseIf p_TechnischMoeglicheVerschaltung.Wechselrichter.ListMPPTracker.Count > 1 Then
             'Es sind mehrere Tracker im WR. Befinden sich in allen Trackern die gleiche Anzahl von Verschaltungen
-            arrAnzahlVerschaltungenProTracker = GetAnzahlVerschaltungProTracker(p_TechnischMoeglicheVerschaltung.Geraet, p_AuslegungsVariante)
+            arrAnzahlVerschaltungenProTracker = getAnschlussklemmenProMPPTVerteilung(p_TechnischMoeglicheVerschaltung.Wechselrichter, p_AuslegungsVariante)
 
             b_Stringgleich = True
 
@@ -128,7 +127,7 @@ Partial Public Class Zubehoer
                 ' wiring: the sub returns and nothing is added to the list. Entry i of the
                 ' terminal list is read as the data of tracker i, so the list needs at least as
                 ' many entries as the array has trackers.
-                If p_TechnischMoeglicheVerschaltung.Anschlussklemmen(i_VariabelK1).AnzahlStrings > arrAnzahlVerschaltungenProTracker(i_VariabelK1) Then
+                If p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(i_VariabelK1).AnzahlStrings > arrAnzahlVerschaltungenProTracker(i_VariabelK1) Then
                     b_Stringgleich = False
                     Exit Sub
                 End If
@@ -141,14 +140,13 @@ Partial Public Class Zubehoer
             If b_Stringgleich = True Then
 
                 t_TechnischMoeglicheVerschaltung = New Verschaltung
-                t_TechnischMoeglicheVerschaltung.Nummer = p_TechnischMoeglicheVerschaltung.Nummer
-                t_TechnischMoeglicheVerschaltung.Geraet = p_TechnischMoeglicheVerschaltung.Geraet
-                t_TechnischMoeglicheVerschaltung.ListeWR = p_TechnischMoeglicheVerschaltung.ListeWR
-                t_TechnischMoeglicheVerschaltung.Dach = p_TechnischMoeglicheVerschaltung.Dach
-                t_TechnischMoeglicheVerschaltung.ListeModule = p_TechnischMoeglicheVerschaltung.ListeModule
+                t_TechnischMoeglicheVerschaltung.CosPhi_Eingestellt = p_TechnischMoeglicheVerschaltung.CosPhi_Eingestellt
+                t_TechnischMoeglicheVerschaltung.Wechselrichter = p_TechnischMoeglicheVerschaltung.Wechselrichter
+                t_TechnischMoeglicheVerschaltung.IsSymetrisch = p_TechnischMoeglicheVerschaltung.IsSymetrisch
+                t_TechnischMoeglicheVerschaltung.PVModul = p_TechnischMoeglicheVerschaltung.PVModul
 
-                If t_TechnischMoeglicheVerschaltung.Anschlussklemmen Is Nothing Then
-                    t_TechnischMoeglicheVerschaltung.Anschlussklemmen = New DataList
+                If t_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen Is Nothing Then
+                    t_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen = New DataList
                 End If
 
                 ''---------------------------------------------------------------
@@ -163,7 +161,7 @@ Partial Public Class Zubehoer
                         Exit Sub
                     End If
 
-                    i_anzahlstringgleich = p_TechnischMoeglicheVerschaltung.Anschlussklemmen(i_positiontracker).AnzahlStrings
+                    i_anzahlstringgleich = p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(i_positiontracker).AnzahlStrings
 
                     For i_positionstring = 0 To arrAnzahlVerschaltungenProTracker(i_positiontracker) - 1
 
@@ -176,26 +174,26 @@ Partial Public Class Zubehoer
                         ' tracker's module data. With 2 strings on a block of 3, terminals 0 and 1
                         ' are occupied and terminal 2 is empty.
                         If i_anzahlstringgleich > 0 Then
-                            t_TechnischMoeglicheVerschaltung.Anschlussklemmen.setAnschlussklemme(
-                                WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Geraet),
+                            t_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(
+                                WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Wechselrichter),
                                 i_positionklemme,
-                                CInt(p_TechnischMoeglicheVerschaltung.Anschlussklemmen.Anschlusskonfiguration(i_positiontracker)),
+                                p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(i_positiontracker).AnzahlModuleProString,
                                 1, i_positiontracker,
-                                p_TechnischMoeglicheVerschaltung.Anschlussklemmen(i_positiontracker).AnzahlParallelStrings,
-                                p_TechnischMoeglicheVerschaltung.Anschlussklemmen(i_positiontracker).AnzahlModuleSerie,
-                                p_TechnischMoeglicheVerschaltung.Anschlussklemmen(i_positiontracker).ModulSpannung,
-                                p_TechnischMoeglicheVerschaltung.Anschlussklemmen(i_positiontracker).PVModul)
+                                p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(i_positiontracker).InterneVerschaltungsIndex,
+                                p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(i_positiontracker).Neigung,
+                                p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(i_positiontracker).Ausrichtung,
+                                p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(i_positiontracker).PVModul)
 
                             i_anzahlstringgleich = i_anzahlstringgleich - 1
                         Else
-                            t_TechnischMoeglicheVerschaltung.Anschlussklemmen.setAnschlussklemme(
-                                WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Geraet),
+                            t_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(
+                                WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Wechselrichter),
                                 i_positionklemme,
                                 0, 0, i_positiontracker,
-                                p_TechnischMoeglicheVerschaltung.Anschlussklemmen(i_positiontracker).AnzahlParallelStrings,
-                                p_TechnischMoeglicheVerschaltung.Anschlussklemmen(i_positiontracker).AnzahlModuleSerie,
-                                p_TechnischMoeglicheVerschaltung.Anschlussklemmen(i_positiontracker).ModulSpannung,
-                                p_TechnischMoeglicheVerschaltung.Anschlussklemmen(i_positiontracker).PVModul)
+                                p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(i_positiontracker).InterneVerschaltungsIndex,
+                                p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(i_positiontracker).Neigung,
+                                p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(i_positiontracker).Ausrichtung,
+                                p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(i_positiontracker).PVModul)
                         End If
 
                         ' The terminal index runs on across trackers, so each tracker owns one

@@ -417,5 +417,26 @@ Namespace [Module]
 
             Return l_ArrAnschlussklemmenProMPPT
         End Function
+
+        ''' <summary>
+        ''' Liefert für jeden MPP-Tracker des Wechselrichters die Anzahl seiner Anschlussklemmen, wie der Wechselrichter sie
+        ''' angibt. Gibt der Wechselrichter keine Klemmen je Tracker an, werden seine Klemmen gleichmäßig verteilt (siehe oben).
+        ''' </summary>
+        Public Function getAnschlussklemmenProMPPTVerteilung(p_Wechselrichter As IWechselrichter, p_AuslegungsVariante As Galnelio.Auslegung.Enum.AuslegungsVariante) As Integer()
+            Dim l_AnzahlMPPT As Integer = p_Wechselrichter.AnzahlMppTracker
+            Dim l_ArrAnschlussklemmenProMPPT As Integer()
+
+            If l_AnzahlMPPT <= 0 Then l_AnzahlMPPT = 1
+            ReDim l_ArrAnschlussklemmenProMPPT(l_AnzahlMPPT - 1)
+            For l_MPPTracker As Integer = 0 To l_AnzahlMPPT - 1
+                l_ArrAnschlussklemmenProMPPT(l_MPPTracker) = p_Wechselrichter.getAnzahlAnschlussklemmen(l_MPPTracker)
+                If l_ArrAnschlussklemmenProMPPT(l_MPPTracker) <= 0 Then
+#Disable Warning BC40008
+                    Return getAnschlussklemmenProMPPTVerteilung(p_Wechselrichter.getAnzahlAnschlussklemmen(), l_AnzahlMPPT, p_AuslegungsVariante)
+#Enable Warning BC40008
+                End If
+            Next
+            Return l_ArrAnschlussklemmenProMPPT
+        End Function
     End Class
 End Namespace

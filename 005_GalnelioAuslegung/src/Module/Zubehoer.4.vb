@@ -24,7 +24,7 @@ Partial Public Class Zubehoer
                               p_AuslegungsVariante As AuslegungsVariante, _
                               p_getYStecker As YSteckerSuche, _
                               p_Chance As Integer, _
-                              p_AuslegungCancel As UebergabeParameter.AuslegungCancel)
+                              p_AuslegungCancel As MehrereDaecher.UebergabeParameter.AuslegungCancel)
         If p_ListeVonVerbindern Is Nothing Then Exit Sub
 
         If p_AuslegungCancel.Cancel Then Exit Sub

@@ -102,7 +102,7 @@ Namespace [Module]
                             ' Each takes up to the box size, the next takes the remainder and the
                             ' rest stay empty. For example, 7 strings, 4 per box and 3 terminals
                             ' give 4, 3, 0 and ListeStufenStrings 1, 1, 0.
-                            For Anschlussklemme = 0 To AnzahlAnschlussklemmen - 1
+                            For Anschlussklemme As Integer = 0 To AnzahlAnschlussklemmen - 1
                                 If AnzahlStrings >= AnschlussklemmenProModulverteiler Then
                                     NeueTechnischMoeglicheVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(AnzahlAnschlussklemmen, Anschlussklemme, AnschlussklemmenProMPPT, AnschlussklemmenProModulverteiler, 0, InterneVerschaltungsIndex, Neigung, Ausrichtung, Modul)
                                     AnzahlStrings = AnzahlStrings - AnschlussklemmenProModulverteiler
@@ -171,7 +171,7 @@ Namespace [Module]
                         Dim MaxModuleProString As Integer = Integer.MinValue
                         Dim MaxStrings As Integer = Integer.MinValue
                         Dim MaxMPPTProAnschlussklemme As Integer = Integer.MinValue
-                        For Anschlussklemme = 0 To ArrMPPTProAnschlussklemmen.GetLength(0) - 1
+                        For Anschlussklemme As Integer = 0 To ArrMPPTProAnschlussklemmen.GetLength(0) - 1
                             If p_AuslegungCancel.Cancel Then
                                 Exit Sub
                             End If

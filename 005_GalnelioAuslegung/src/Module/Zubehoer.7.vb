@@ -217,7 +217,7 @@ Partial Public Class Zubehoer
                     Dim lNeigungsIndex As Double
                     Dim lAusrichtungsIndex As Double
                     Dim lVerschaltungsIndex As Integer
-                    Dim lpvModul As [Interface].Elektrik.IPVModul
+                    ' lpvModul: the method's lPvModul declared above is used here as well
                     ' The source wiring is read with the MPPT index, so its terminal list is
                     ' expected to hold one entry per tracker.
                     lAnzahlStraengeProAnschlussklemme = p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(iMPPT).AnzahlStrings

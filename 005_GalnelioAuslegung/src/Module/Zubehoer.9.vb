@@ -13,8 +13,8 @@ Namespace [Module]
         ''' appended to p_ListeVerschaltungenMitZubehoer only when every string fits. With zero
         ''' strings, or a limit of zero or less, nothing is added.
         ''' </summary>
-        Public Sub SetzteStrangkoppelleitung(ByRef p_ListeVerschaltungenMitZubehoer As List(Of [Module].Verschaltung), _
-                                             p_TechnischMoeglicheVerschaltung As [Module].Verschaltung, _
+        Public Sub SetzteStrangkoppelleitung(ByRef p_ListeVerschaltungenMitZubehoer As List(Of Verschaltung), _
+                                             p_TechnischMoeglicheVerschaltung As Verschaltung, _
                                              p_ListeVonStrangkoppelleitung As List(Of [Interface].Elektrik.IStrangkoppelleitung), _
                                              p_MaxAnzahlVonKnotenpunkten As Integer, _
                                              p_AuslegungsVariante As [Enum].AuslegungsVariante, _
@@ -55,7 +55,7 @@ Namespace [Module]
 
                         ' Terminals are written only on this new wiring, which copies the listed
                         ' fields from the input.
-                        Dim l_VerschaltungMitZabehoer As New [Module].Verschaltung
+                        Dim l_VerschaltungMitZabehoer As New Verschaltung
                         l_VerschaltungMitZabehoer.IsSymetrisch = p_TechnischMoeglicheVerschaltung.IsSymetrisch
                         l_VerschaltungMitZabehoer.PVModul = p_TechnischMoeglicheVerschaltung.PVModul
                         l_VerschaltungMitZabehoer.Wechselrichter = p_TechnischMoeglicheVerschaltung.Wechselrichter
@@ -196,7 +196,7 @@ Namespace [Module]
                                 ' A list passed in as Nothing is created on the first added wiring
                                 ' and stays Nothing if none is added.
                                 If p_ListeVerschaltungenMitZubehoer Is Nothing Then
-                                    p_ListeVerschaltungenMitZubehoer = New List(Of [Module].Verschaltung)
+                                    p_ListeVerschaltungenMitZubehoer = New List(Of Verschaltung)
                                 End If
                                 ' Adding is the last step, so a cancellation anywhere above never
                                 ' leaves a partial wiring in the list.
@@ -214,7 +214,7 @@ Namespace [Module]
                         ' describes the tracker.
                         l_AnzahlAnschlussklemmen = getAnschlussklemmenProMPPTVerteilung(p_TechnischMoeglicheVerschaltung.Wechselrichter, p_AuslegungsVariante)
 
-                        Dim l_VerschaltungMitZabehoer As New [Module].Verschaltung
+                        Dim l_VerschaltungMitZabehoer As New Verschaltung
                         l_VerschaltungMitZabehoer.IsSymetrisch = p_TechnischMoeglicheVerschaltung.IsSymetrisch
                         l_VerschaltungMitZabehoer.Wechselrichter = p_TechnischMoeglicheVerschaltung.Wechselrichter
                         l_VerschaltungMitZabehoer.PVModul = p_TechnischMoeglicheVerschaltung.PVModul
@@ -420,7 +420,7 @@ Namespace [Module]
 
 
                                     If p_ListeVerschaltungenMitZubehoer Is Nothing Then
-                                        p_ListeVerschaltungenMitZubehoer = New List(Of [Module].Verschaltung)
+                                        p_ListeVerschaltungenMitZubehoer = New List(Of Verschaltung)
                                     End If
                                     p_ListeVerschaltungenMitZubehoer.Add(l_VerschaltungMitZabehoer)
                                 End If
@@ -439,7 +439,7 @@ Namespace [Module]
         ''' strings onto its first terminal. If a disconnect is built in, or none is found, the
         ''' wiring is left unchanged.
         ''' </summary>
-        Public Sub SetzteFreischalter(ByRef p_TechnischVerschaltungenMitZubehoer As [Module].Verschaltung, _
+        Public Sub SetzteFreischalter(ByRef p_TechnischVerschaltungenMitZubehoer As Verschaltung, _
                                       ByVal p_ListeVonFreischaltern As List(Of [Interface].Elektrik.IFreischalter), _
                                       ByVal p_getFreischalter As Suche.DCFSuche)
             Dim l_AnzahlModuleProString As New List(Of Integer)

@@ -39,6 +39,30 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        ''' <summary>Faktor auf die maximale Systemspannung des PV-Moduls (1 = keine Änderung).</summary>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("1")> _
+        Public ReadOnly Property FaktorMaxSystemspannung() As Double
+            Get
+                Return CType(Me("FaktorMaxSystemspannung"), Double)
+            End Get
+        End Property
+
+        ''' <summary>Vorgegebene Bezugsleistung des Wechselrichters in W (0 = aus dem Wechselrichter).</summary>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("0")> _
+        Public ReadOnly Property Bezugsleistung_W() As Decimal
+            Get
+                Return CType(Me("Bezugsleistung_W"), Decimal)
+            End Get
+        End Property
+
+        ''' <summary>Spannungsabfall auf der DC-Leitung in mV, der zur minimalen MPP-Spannung addiert wird.</summary>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("0")> _
+        Public ReadOnly Property Spannungsabfall_mV() As Decimal
+            Get
+                Return CType(Me("Spannungsabfall_mV"), Decimal)
+            End Get
+        End Property
     End Class
 End Namespace
 

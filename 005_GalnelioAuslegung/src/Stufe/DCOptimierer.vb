@@ -107,16 +107,16 @@ Partial Public Class DCOptimierer
         If (objA Is Nothing And objB Is Nothing) Then
             Return True
         End If
-        If (objA.jg Is Nothing And Not objB.jg Is Nothing) Then
+        If (objA.Optimierer Is Nothing And Not objB.Optimierer Is Nothing) Then
             Return False
         End If
-        If (Not objA.jg Is Nothing And objB.jg Is Nothing) Then
+        If (Not objA.Optimierer Is Nothing And objB.Optimierer Is Nothing) Then
             Return False
         End If
-        If (objA.jg Is Nothing And objB.jg Is Nothing) Then
+        If (objA.Optimierer Is Nothing And objB.Optimierer Is Nothing) Then
             Return True
         End If
-        If Not objA.jg.Equals(objB.jg) Then
+        If Not objA.Optimierer.Equals(objB.Optimierer) Then
             Return False
         End If
         If (Not objA.Anzahl = objB.Anzahl) Then
@@ -138,7 +138,7 @@ Partial Public Class DCOptimierer
     Public Shadows Function Copy() As DCOptimierer
         Try
             If Me Is Nothing Then Return Nothing
-            Return New DCOptimierer(Me.jg, Me.Anzahl)
+            Return New DCOptimierer(Me.Optimierer, Me.Anzahl)
 
         Catch ex As Exception
             ' Im Moment: Ausgabe einer Warnung in der Konsole
@@ -149,7 +149,7 @@ Partial Public Class DCOptimierer
 
 #End Region
 
-    Public Property jg() As Galnelio.Interface.Elektrik.IDCOptimierer
+    Public Property Optimierer() As Galnelio.Interface.Elektrik.IDCOptimierer
         Get
             Return Me.m_DCOptimierer
         End Get

@@ -136,10 +136,10 @@ Partial Public Class Freischalter
         ' Check each of the member variables for equality, returning 
         '  False if one of the comparisons is not equal. 
         '
-        If objA.jh Is Nothing And objB.jh Is Nothing Then Return True
-        If objA.jh Is Nothing Then Return False
-        If objB.jh Is Nothing Then Return False
-        If Not objA.jh.Equals(objB.jh) Then Return False
+        If objA.Freischalter Is Nothing And objB.Freischalter Is Nothing Then Return True
+        If objA.Freischalter Is Nothing Then Return False
+        If objB.Freischalter Is Nothing Then Return False
+        If Not objA.Freischalter.Equals(objB.Freischalter) Then Return False
         If Not objA.Anzahl = objB.Anzahl Then Return False
         ' If here, the two objects are equal 
         Return True
@@ -186,7 +186,7 @@ Partial Public Class Freischalter
             If Me Is Nothing Then
                 Return Nothing
             End If
-            Return New Freischalter(Me.jh, Me.Anzahl)
+            Return New Freischalter(Me.Freischalter, Me.Anzahl)
         Catch ex As Exception
             Console.WriteLine(ex.Message & "; " & ex.StackTrace)
             Return Nothing
@@ -196,7 +196,7 @@ Partial Public Class Freischalter
     ''' <summary>
     ''' Get/Set Freischalter
     ''' </summary>
-    Public Property jh() As [Interface].Elektrik.IFreischalter
+    Public Property Freischalter() As [Interface].Elektrik.IFreischalter
         Get
             Return m_Freischalter
         End Get

@@ -99,16 +99,16 @@ Namespace Stufe
             If objA Is Nothing And objB Is Nothing Then
                 Return True
             End If
-            If objA.ji Is Nothing And Not objB.ji Is Nothing Then
+            If objA.Modulverteiler Is Nothing And Not objB.Modulverteiler Is Nothing Then
                 Return False
             End If
-            If Not objA.ji Is Nothing And objB.ji Is Nothing Then
+            If Not objA.Modulverteiler Is Nothing And objB.Modulverteiler Is Nothing Then
                 Return False
             End If
-            If objA.ji Is Nothing And objB.ji Is Nothing Then
+            If objA.Modulverteiler Is Nothing And objB.Modulverteiler Is Nothing Then
                 Return True
             End If
-            If Not objA.ji.Equals(objB.ji) Then
+            If Not objA.Modulverteiler.Equals(objB.Modulverteiler) Then
                 Return False
             End If
             'Basisklasse
@@ -123,11 +123,11 @@ Namespace Stufe
         ''' exception.
         ''' </summary>
         Public Shared Operator =(objA As Modulverteiler, objB As Modulverteiler) As Boolean
-            Return Modulverteiler.Equals(objA, objB)
+            Return Stufe.Modulverteiler.Equals(objA, objB)
         End Operator
 
         Public Shared Operator <>(objA As Modulverteiler, objB As Modulverteiler) As Boolean
-            Return Not Modulverteiler.Equals(objA, objB)
+            Return Not Stufe.Modulverteiler.Equals(objA, objB)
         End Operator
 #End Region
 
@@ -135,7 +135,7 @@ Namespace Stufe
             Try
                 If Me Is Nothing Then Return Nothing
 
-                Dim p As New Modulverteiler(Me.ji, Me.Anzahl)
+                Dim p As New Modulverteiler(Me.Modulverteiler, Me.Anzahl)
 
                 Return p
             Catch ex As Exception
@@ -145,7 +145,7 @@ Namespace Stufe
         End Function
 
 #Region "Properties"
-        Public Property ji() As Galnelio.[Interface].Elektrik.IModulverteiler
+        Public Property Modulverteiler() As Galnelio.[Interface].Elektrik.IModulverteiler
             Get
                 Return Me.m_Modulverteiler
             End Get

@@ -134,7 +134,7 @@ Namespace Stufe
 
 #Region "ReadonlyMember"
 
-        Public Property jj As IFreischalter
+        Public Property Freischalter As IFreischalter
             Get
                 Return m_Reduzierer
             End Get
@@ -159,15 +159,15 @@ Namespace Stufe
                 Return True
             End If
 
-            If (p_objA.jj Is Nothing And Not p_objB.jj Is Nothing) Or
-               (Not p_objA.jj Is Nothing And p_objB.jj Is Nothing) Then
+            If (p_objA.Freischalter Is Nothing And Not p_objB.Freischalter Is Nothing) Or
+               (Not p_objA.Freischalter Is Nothing And p_objB.Freischalter Is Nothing) Then
                 Return False
             End If
 
-            If (p_objA.jj Is Nothing And p_objB.jj Is Nothing) Then
+            If (p_objA.Freischalter Is Nothing And p_objB.Freischalter Is Nothing) Then
                 Return True
             Else
-                If (p_objA.jj.Equals(p_objB.jj) = False) Then Return False
+                If (p_objA.Freischalter.Equals(p_objB.Freischalter) = False) Then Return False
             End If
 
             If (p_objA.Anzahl <> p_objB.Anzahl) Then Return False
@@ -201,7 +201,7 @@ Namespace Stufe
                     Return Nothing
                 End If
 
-                Return New Galnelio.Auslegung.Stufe.Reduzierer(Me.jj, Me.Anzahl)
+                Return New Galnelio.Auslegung.Stufe.Reduzierer(Me.Freischalter, Me.Anzahl)
 
             Catch ex As Exception
                 ' Any failure while building the copy gives Nothing instead of an exception.

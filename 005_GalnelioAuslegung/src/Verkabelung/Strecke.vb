@@ -79,7 +79,7 @@ Namespace Verkabelung
         ''' Returns True when the element belonged to this run and was handled, and False so that
         ''' ReadXml moves the reader on by one node.
         ''' </summary>
-        Public Function ReadXmlSelect(ByVal reader As System.Xml.XmlReader) As Boolean
+        Public Function ReadXmlSelect(ByVal reader As System.Xml.XmlReader) As Boolean Implements [Interface].Object.IObject.ReadXmlSelect
 
             Dim objType As Type
             Dim strTyp As String
@@ -296,7 +296,7 @@ Namespace Verkabelung
             Return CStr(Me.Kabel.Typ)
         End Function
 
-        Public Function gettyp() As System.Type Implements [Interface].Object.IObject.gettyp
+        Public Function gettyp() As System.Type Implements [Interface].Elektrik.IStrecke.gettyp
             Return Me.GetType()
         End Function
 

@@ -17,6 +17,15 @@ Namespace Verkabelung
 Public Class StreckeList
     Implements IXmlSerializable
 
+
+    ' Namen der XML-Elemente und -Attribute einer Streckenliste (ReadXml/WriteXml).
+    Private Const c_ItemsString As String = "Items"
+    Private Const c_countString As String = "Count"
+    Private Const c_typString As String = "Strecke"
+    Private Const c_Name As String = "Typ"
+    Private Const c_end As String = "EndIndex"
+    Private Const c_start As String = "StartIndex"
+
     Public m_arrVerkableungStreckeListe()   As IStrecke
 
     Private m_startIndex As Integer

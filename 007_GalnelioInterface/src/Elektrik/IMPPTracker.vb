@@ -12,6 +12,10 @@ Namespace Elektrik
         ''' The efficiency points are Single-precision PointF values, while the current, voltage and
         ''' power limits above are Decimal.
         ''' </summary>
+        ''' <summary>
+        ''' Mindestanzahl Straenge am Tracker; 0 oder weniger = keine.
+        ''' </summary>
+        Property MinAnzahlStrings As Integer
         Property SpannungsAbhaenigerWirkungsgrad As System.Collections.Generic.List(Of System.Drawing.PointF)
 
     End Interface

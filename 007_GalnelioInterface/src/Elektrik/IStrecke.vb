@@ -26,6 +26,11 @@ Namespace Elektrik
 
         Property Kabel As IKabel
 
+        ''' <summary>
+        ''' Das Dach (Teilgenerator), zu dem die Strecke gehoert.
+        ''' </summary>
+        Property DachID As Integer
+
 
         Function gettyp() As Type
 

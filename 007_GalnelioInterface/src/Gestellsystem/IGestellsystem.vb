@@ -1,4 +1,4 @@
-Imports Galnelio.Interface.BillOfMaterials.IBillOfMaterialsItem
+Imports Galnelio.Interface.BillOfMaterials
 Imports System.Reflection
 
 Namespace Gestellsystem
