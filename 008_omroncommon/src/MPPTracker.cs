@@ -27,5 +27,13 @@ namespace omron.common
             get { return m_PdcMax_W; }
             set { m_PdcMax_W = value; }
         }
+
+        public decimal IscMax_A { get; set; }
+        public decimal UmppMinSymetrisch_V { get; set; }
+        public decimal UmppMinAssymetrisch_V { get; set; }
+        public decimal ImppMaxSymetrisch_A { get; set; }
+        public decimal ImppMaxAssymetrisch_A { get; set; }
+        public System.Collections.Generic.List<System.Drawing.PointF> SpannungsAbhaenigerWirkungsgrad { get; set; }
+        public int MinAnzahlStrings { get; set; }
     }
 }

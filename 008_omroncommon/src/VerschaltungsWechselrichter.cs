@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Xml.Serialization;
 using System.Xml;
 using System.Xml.Schema;
-using Galnelio.Berechnung.Elektrik.Objekt;
 using Galnelio.Interface.Elektrik;
 using Sol = Galnelio;
 using Galnelio.Artikel.WR.Data;
@@ -765,6 +764,16 @@ namespace omron.common
         }
 
         public decimal UStartMin { get { return 0; } set { } }
+
+        /// <summary>
+        /// The catalogue record holds no line "power ratio -> max. string Umpp" and no combinable
+        /// storage units: 0 means no line, the list is empty.
+        /// </summary>
+        public double LvUmppMaxX1 { get { return 0; } }
+        public double LvUmppMaxY1 { get { return 0; } }
+        public double LvUmppMaxX2 { get { return 0; } }
+        public double LvUmppMaxY2 { get { return 0; } }
+        public List<string> KombinierbarePvSpeicher { get { return new List<string>(); } }
 
         /// <summary>
         /// Always null. Callers must handle a missing cos phi to active power table.

@@ -1,6 +1,6 @@
 using Microsoft.Practices.Unity;
 
-namespace Omron.Verwaltung
+namespace omron.verwaltung
 {
     /// <summary>
     /// Hält den Container.

@@ -1,8 +1,8 @@
 using Microsoft.Practices.Prism.Logging;
-using Omron.Contracts.Antwort;
+using omron.contracts.antwort;
 using System;
 
-namespace Omron.Verwaltung.Antwort
+namespace omron.verwaltung.antwort
 {
     /// <summary>
     /// Klasse zum Erzeugen von IAntwortObjekt

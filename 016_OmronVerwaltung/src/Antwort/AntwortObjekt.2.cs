@@ -1,6 +1,6 @@
-using Omron.Contracts.Antwort;
+using omron.contracts.antwort;
 
-namespace Omron.Verwaltung.Antwort
+namespace omron.verwaltung.antwort
 {
     /// <summary>
     /// Klasse zum Halten von Informationen über das Ergebnis einer Operation.

@@ -1,7 +1,7 @@
-using Omron.Contracts.Antwort;
+using omron.contracts.antwort;
 using System.Collections.Generic;
 
-namespace Omron.Verwaltung.Antwort
+namespace omron.verwaltung.antwort
 {
     /// <summary>
     /// Klasse zum Halten von Informationen über das Ergebnis einer Operation.

@@ -1,6 +1,6 @@
 using Microsoft.Practices.Unity;
-using Omron.Contracts;
-using Omron.Contracts.Data;
+using omron.contracts;
+using omron.contracts.data;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -8,7 +8,7 @@ using System.Xml;
 using System.Xml.Schema;
 using System.Xml.Serialization;
 
-namespace Omron.Verwaltung.Data
+namespace omron.verwaltung.data
 {
     /// <summary>
     /// Klasse für Generatordaten.

@@ -2,10 +2,10 @@ using System;
 using System.Xml;
 using System.Xml.Schema;
 using System.Xml.Serialization;
-using Omron.Contracts.Data;
-using Omron.Contracts.Enums;
+using omron.contracts.data;
+using omron.contracts.enums;
 
-namespace Omron.Verwaltung.Data
+namespace omron.verwaltung.data
 {
     /// <summary>
     /// Anlagendaten welche Teil des Generatorstandorts sind.

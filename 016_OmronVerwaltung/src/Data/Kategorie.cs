@@ -1,13 +1,13 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Omron.Contracts.Data;
+using omron.contracts.data;
 using System.Xml.Schema;
 using System.Xml.Serialization;
 using System.Xml;
 using System.Globalization;
 
-namespace Omron.Verwaltung.Data
+namespace omron.verwaltung.data
 {
     /// <summary>
     /// Kategorie der Module

@@ -5,15 +5,11 @@ using System.Windows.Threading;
 using System.Xml;
 using System.Xml.Serialization;
 using Microsoft.Practices.Unity;
-using Omron.Controls;
-using Omron.Controls.ViewModels;
 using omron.contracts.data;
 using omron.contracts.models;
 using Galnelio.Auslegung.Kombination;
 using Galnelio.Common.Memory;
 using Galnelio.Common.Ressource;
-using Galnelio.Typ.Projekt;
-using Galnelio.Typ.Projekt.Auslegung;
 
 
 namespace omron.verwaltung.data

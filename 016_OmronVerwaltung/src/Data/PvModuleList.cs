@@ -1,12 +1,12 @@
 using Microsoft.Practices.Unity;
-using Omron.Contracts.Models;
+using omron.contracts.models;
 using System;
 using System.Collections.Generic;
 using System.Xml;
 using System.Xml.Schema;
 using System.Xml.Serialization;
 
-namespace Omron.Verwaltung.Data
+namespace omron.verwaltung.data
 {
     /// <summary>
     /// Klasse mit Auflistung aller steuerbaren PVModule
@@ -66,9 +66,11 @@ namespace Omron.Verwaltung.Data
         {
             // Clearing first makes a read replace the list rather than append to it.
             List.Clear();
+            // An empty list (all own modules deleted) is written as an empty element.
             if (p_Reader.IsEmptyElement)
             {
                 p_Reader.ReadElementString();
+                return;
             }
 
             string element = p_Reader.LocalName;

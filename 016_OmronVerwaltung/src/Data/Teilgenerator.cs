@@ -2,10 +2,8 @@ using System;
 using System.Xml;
 using System.Xml.Serialization;
 using Microsoft.Practices.Unity;
-using Omron.Controls.ViewModels;
 using omron.contracts.data;
 using omron.contracts.models;
-using Galnelio.Auslegung.Schaeden;
 using Galnelio.Common.Ressource;
 
 namespace omron.verwaltung.data

@@ -1,11 +1,11 @@
-using Omron.Contracts.ViewModels;
+using omron.contracts.viewmodels;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
 using System.Windows.Controls;
 
-namespace Omron.Verwaltung.attached
+namespace omron.verwaltung.attached
 {
     /// <summary>
     /// Verwaltet gruppierte Menüelemente

@@ -228,7 +228,11 @@ namespace omron.verwaltung.services
             {
                 // Published before serializing, so subscribers act before the file is written.
                 m_EventAggregator.GetEvent<ProjektSpeichernEvent>().Publish(null);
-                m_FileAccessService.Serialize(m_Projekt, m_AktuellerFilename.FullName);
+                IAntwortObjekt antwort = m_FileAccessService.Serialize(m_Projekt, m_AktuellerFilename.FullName);
+                if (!antwort.Erfolgreich)
+                {
+                    return false;
+                }
                 CopyProjekt();
                 return true;
             }
@@ -271,6 +275,10 @@ namespace omron.verwaltung.services
                 m_EventAggregator.GetEvent<ProjektnameChangedEvent>().Publish(m_AktuellerFilename.Name);
 
                 IAntwortObjekt antwort = m_FileAccessService.Serialize(m_Projekt, dialog.FileName);
+                if (!antwort.Erfolgreich)
+                {
+                    return false;
+                }
                 CopyProjekt();
             }
 
@@ -355,12 +363,12 @@ namespace omron.verwaltung.services
                 return;
             }
 
-            m_AktuellerFilename = new FileInfo(p_FileName);
+            FileInfo datei = new FileInfo(p_FileName);
 
             // Resolved only for its runtime type, which tells Deserialize what to build.
             IProjekt dummy = m_UnityContainer.Resolve<IProjekt>();
             // Laden des Projektes
-            IAntwortObjekt<object> antwort = m_FileAccessService.Deserialize(m_AktuellerFilename.FullName, dummy.GetType());
+            IAntwortObjekt<object> antwort = m_FileAccessService.Deserialize(datei.FullName, dummy.GetType());
 
             if (antwort.Erfolgreich == true)
             {
@@ -368,6 +376,9 @@ namespace omron.verwaltung.services
 
                 if (m_Projekt != null)
                 {
+                    // The file name is taken only once the project has loaded, so a failed open
+                    // never makes the next save overwrite that file.
+                    m_AktuellerFilename = datei;
                     // The snapshot is taken right after loading, so a freshly opened project
                     // counts as unchanged.
                     CopyProjekt();
@@ -412,7 +423,10 @@ namespace omron.verwaltung.services
                                 // so only article numbers that parse as integers count. Example:
                                 // user numbers "8000", "8003" and "abc" give 8004.
                                 List<int> nrs = artNrs.Where(num => Int32.TryParse(num, out i)).Select(num => i).ToList();
-                                tempNr = nrs.Max() + 1;
+                                if (nrs.Any())
+                                {
+                                    tempNr = nrs.Max() + 1;
+                                }
                             }
                             // Overwrites the article number on the sub-array's own module object,
                             // so the project now carries the new number for that module. The user
@@ -549,7 +563,7 @@ namespace omron.verwaltung.services
             {
                 // This one error code is reported as the key NoBrowserFoundError; any other Win32
                 // error keeps its message.
-                if (win32Exception.ErrorCode == 2147467259)
+                if (win32Exception.ErrorCode == -2147467259)
                 {
                     error = "NoBrowserFoundError";
                 }
@@ -648,9 +662,9 @@ namespace omron.verwaltung.services
 
             try
             {
-                // A non-empty cached list is returned as is. Only an empty or null cache is read
-                // from the file.
-                if (m_BenutzerModule == null || m_BenutzerModule.Count == 0)
+                // A non-empty cached list is returned as is unless p_Force asks to reread the
+                // file; an empty or null cache is always read from the file.
+                if (p_Force || m_BenutzerModule == null || m_BenutzerModule.Count == 0)
                 {
                     string pfad = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), Properties.Resources.PfadEigenePvModulDB);
                     if (!File.Exists(pfad))
@@ -799,8 +813,7 @@ namespace omron.verwaltung.services
         /// <summary>
         /// Takes a snapshot of the current project by writing it to XML in memory and reading it
         /// into m_AltesProjekt. SpeichernNachfrage compares against this snapshot with Equals to
-        /// decide whether there are unsaved changes. An existing snapshot object is reused and read
-        /// into again.
+        /// decide whether there are unsaved changes. Each call reads into a fresh snapshot object.
         /// </summary>
         private void CopyProjekt()
         {
@@ -822,10 +835,8 @@ namespace omron.verwaltung.services
                 // nothing.
                 ms.Seek(0, SeekOrigin.Begin);
 
-                if (m_AltesProjekt == null)
-                {
-                    m_AltesProjekt = m_UnityContainer.Resolve<IProjekt>();
-                }
+                // A fresh snapshot each time, so a section now null does not keep its old value.
+                m_AltesProjekt = m_UnityContainer.Resolve<IProjekt>();
 
                 using (XmlReader reader = XmlReader.Create(ms))
                 {

@@ -64,14 +64,14 @@ namespace omron.verwaltung.validation
          bool l_Valid = double.TryParse(l_StringToCheck.ToString(), NumberStyles.Number, Thread.CurrentThread.CurrentUICulture.NumberFormat, out l_Value);
          if (l_Valid && Math.Abs(MinValue - double.MinValue) > double.Epsilon)
          {
-            l_Valid = l_Value <= MinValue;
+            l_Valid = l_Value >= MinValue;
          }
          if (l_Valid && Math.Abs(MaxValue - double.MaxValue) > double.Epsilon)
          {
-            l_Valid = l_Value >= MaxValue;
+            l_Valid = l_Value <= MaxValue;
          }
          p_ErrorMessage = l_Valid ? string.Empty : localization.Resources.ResourceManager.GetString(ErrorKey);
-         return !l_Valid;
+         return l_Valid;
       }
 
       #endregion Methods 

@@ -149,7 +149,7 @@ namespace omron.verwaltung.viewmodels
          {
             case "de-DE":
                // The path resource is a format string; the language code fills its placeholder.
-               l_AgbPfad = string.Format(l_AgbPfad, "en");
+               l_AgbPfad = string.Format(l_AgbPfad, "de");
                break;
             case "en-GB":
                l_AgbPfad = string.Format(l_AgbPfad, "en");

@@ -168,15 +168,15 @@ namespace omron.verwaltung.viewmodels
                 // Unlike the other fields, this hides only values between 0 and Epsilon. Negative
                 // and NaN values are still shown.
                 if (m_Model != null && (!(m_Model.MppLeistungW < Double.Epsilon) || !(m_Model.MppLeistungW >= 0)))
-                    return m_Model.MppLeistungW.ToString();
+                    return m_Model.MppLeistungW.ToString(Thread.CurrentThread.CurrentUICulture.NumberFormat);
                 return String.Empty;
             }
             set
             {
                 double wert;
-                // Parses with CurrentCulture. Text that does not parse, including an empty field,
-                // is ignored and the model keeps its old value.
-                if (!Double.TryParse(value, out wert)) return;
+                // Parses with the UI culture like the other fields. Text that does not parse,
+                // including an empty field, is ignored and the model keeps its old value.
+                if (!Double.TryParse(value, NumberStyles.Number, Thread.CurrentThread.CurrentUICulture.NumberFormat, out wert)) return;
                 if (m_Model.MppLeistungW == wert) return;
                 m_Model.MppLeistungW = wert;
                 RaisePropertyChanged(() => MppLeistungW);

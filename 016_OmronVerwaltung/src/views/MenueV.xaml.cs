@@ -1,6 +1,5 @@
 using System.Windows.Controls;
 using omron.contracts.viewmodels;
-using omron.contracts.views;
 
 namespace omron.verwaltung.views
 {

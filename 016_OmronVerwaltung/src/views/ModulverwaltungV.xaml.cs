@@ -1,7 +1,6 @@
 using System.Windows.Controls;
 using Microsoft.Practices.Unity;
 using omron.contracts.viewmodels;
-using omron.contracts.views;
 
 namespace omron.verwaltung.views
 {

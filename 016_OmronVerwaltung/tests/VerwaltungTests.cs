@@ -1,0 +1,267 @@
+using System;
+using System.Collections.Generic;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Xml;
+using System.Xml.Linq;
+using System.Xml.Schema;
+using System.Xml.Serialization;
+using Galnelio.Auslegung.Kombination;
+using Microsoft.Practices.Prism.Events;
+using Microsoft.Practices.Prism.Regions;
+using Microsoft.Practices.Unity;
+using omron.contracts.data;
+using omron.contracts.events;
+using omron.contracts.models;
+using omron.contracts.services;
+using omron.contracts.viewmodels;
+using omron.generator.models;
+using omron.verwaltung.data;
+using omron.verwaltung.localization;
+using Xunit;
+
+namespace omron.verwaltung.Tests
+{
+    public class VerwaltungTests
+    {
+        // Ein Programmstart: Prism-Dienste, das PV-Modul-Modell (013) und die Registrierungen des Moduls,
+        // %APPDATA% in einem eigenen Ordner (die mitgelieferten Datenbanken werden dort angelegt).
+        private static IUnityContainer Starte(string p_AppData)
+        {
+            Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", p_AppData);
+            var container = new UnityContainer();
+            container.RegisterType<IEventAggregator, EventAggregator>(new ContainerControlledLifetimeManager());
+            container.RegisterInstance<IRegionManager>(new RegionManager(container));
+            container.RegisterType<IPvModulM, PvModulM>();
+            container.RegisterType<IWechselrichterM, WechselrichterM>();
+            container.RegisterType<IAuslegungsService, Auslegung>(new ContainerControlledLifetimeManager());
+            new ModuleInit(container, container.Resolve<IRegionManager>(), container.Resolve<IEventAggregator>()).RegistriereDienste();
+            return container;
+        }
+
+        private static string NeuerOrdner()
+        {
+            string ordner = Path.Combine(Path.GetTempPath(), "v016_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(ordner);
+            return ordner;
+        }
+
+        private static IPvModulM Modul(string p_ArtNr, string p_Name)
+        {
+            return new PvModulM { ArtNr = p_ArtNr, Hersteller = "Eigen", Name = p_Name, MppLeistungW = 250, MppSpannungStcV = 30, MppStromStcA = 8.33,
+                                  LeerlaufspannungStcV = 37.5, KurzschlussstromStcA = 8.9, TkLeerlaufspannungMvProK = -120, Hoehe = 1650, Breite = 990, Tiefe = 40, MaxSystemspannungV = 1000 };
+        }
+
+        // Ein Projekt mit Dateinamen (leer gespeichert und geöffnet), dann über den Dienst zwei Dächer, zwei
+        // Wechselrichter, Name, Standort und eine (leere) Auslegung gesetzt und gespeichert.
+        private static IVerwaltungsService SpeichereProjekt(IUnityContainer p_Container, string p_Datei)
+        {
+            p_Container.Resolve<IFileAccessService>().Serialize(p_Container.Resolve<IProjekt>(), p_Datei);
+            var service = p_Container.Resolve<IVerwaltungsService>();
+            service.OeffneProjekt(p_Datei);
+            service.SpeichereProjektnamen("Halle 4");
+            service.SpeichereStandort("501");
+            service.SpeicherTeilgenerator(1, "A", "PV-A60M-320", 20, 30, 180, Modul("PV-A60M-320", "A 320"));
+            service.SpeicherTeilgenerator(2, "Eigen", "E-1", 12, 15, 90, Modul("E-1", "Eigen 250"));
+            service.SpeichereWechselrichter(new List<IWechselrichterM> { new WechselrichterM { Artikelnummer = "WR-1" }, new WechselrichterM { Artikelnummer = "WR-2" } });
+            service.SpeicherAuslegung(new Data());
+            Assert.True(service.SpeichereProjekt());
+            return service;
+        }
+
+        // V1: das neue Projekt, wie Unity es dem Dienst gibt (NeuesProjekt selbst fragt per MessageBox, WPF).
+        [Fact]
+        public void V1_NeuesProjekt()
+        {
+            var service = Starte(NeuerOrdner()).Resolve<IVerwaltungsService>();
+
+            Assert.Equal(string.Empty, service.LadeProjektnamen());
+            Assert.Equal("141", service.LadeStandort());
+            Assert.Empty(service.GetTeilgeneratoren());
+            Assert.Empty(service.LadeWechselrichter());
+        }
+
+        [Fact]
+        public void V2_SpeichernAlsXml()
+        {
+            string ordner = NeuerOrdner();
+            string datei = Path.Combine(ordner, "halle.pvp");
+            SpeichereProjekt(Starte(ordner), datei);
+
+            XElement projekt = XDocument.Load(datei).Descendants("Projekt").Last();
+            Assert.Equal("Halle 4", projekt.Element("Projektdaten").Element("Projektname").Value);
+            Assert.Equal(new[] { "1", "2" }, projekt.Descendants("TeilGeneratorListe").Elements("Value").Select(p_V => (string)p_V.Attribute("Key")));
+            Assert.Equal("15", projekt.Descendants("Teilgenerator").Last().Element("Neigung").Value);
+            Assert.Equal(2, projekt.Element("WechselrichterListe").Elements().Count());
+        }
+
+        [Fact]
+        public void V3_ProjektOeffnen()
+        {
+            string ordner = NeuerOrdner();
+            string datei = Path.Combine(ordner, "halle.pvp");
+            SpeichereProjekt(Starte(ordner), datei);
+
+            var container = Starte(ordner);
+            var geaendert = new List<int>();
+            container.Resolve<IEventAggregator>().GetEvent<GeneratorChangedEvent>().Subscribe(p_T => geaendert.Add(p_T.Item1));
+            var service = container.Resolve<IVerwaltungsService>();
+            service.OeffneProjekt(datei);
+
+            Assert.Equal("Halle 4", service.LadeProjektnamen());
+            Assert.Equal("501", service.LadeStandort());
+            Assert.Equal(12, service.LadeTeilgenerator(2).Modulanzahl);
+            Assert.Equal(new[] { "WR-1", "WR-2" }, service.LadeWechselrichter().Select(p_W => p_W.Artikelnummer));
+            // Das Katalogmodul meldet sein Dach, das fremde Modul wird zum eigenen Modul 8000
+            Assert.Equal(new[] { 1 }, geaendert);
+            Assert.Equal("8000", service.LadeTeilgenerator(2).Modul.ArtNr);
+            Assert.Contains(service.GetBenutzerPvModulDatenbank().Daten, p_M => p_M.Name == "Eigen 250");
+            Assert.False(container.Resolve<Auslegung>().Loading);
+            Assert.NotNull(service.LadeAuslegung());
+        }
+
+        [Fact]
+        public void V5_StandortMitWetterdaten()
+        {
+            var standorte = Starte(NeuerOrdner()).Resolve<IStandortService>();
+
+            var laender = standorte.GetLaender().Daten;
+            Assert.Contains(laender, p_L => p_L.Names["de-DE"] == "Deutschland");
+            var italien = laender.Single(p_L => p_L.Names["en-GB"] == "Italy");
+            // Die Standorte eines Landes schließen seine Regionen ein
+            var orte = standorte.GetStandorte(new StandortFilter { KategorieId = italien.Id }).Daten;
+            Assert.Equal(new[] { "Milan", "Rome", "Palermo" }, orte.Select(p_S => p_S.Names["en-GB"]));
+            var mailand = standorte.GetStandortById(orte[0].Id).Daten;
+            Assert.Equal(italien.Id, standorte.GetLandByKategorieId(mailand.KategorieId).Daten.Id);
+            var wetter = standorte.GetRohdaten(mailand.RohdatenId).Daten;
+            Assert.Equal(12, wetter.Einstrahlungen.Count);
+            Assert.Equal(24, wetter.Temperaturen[7]);
+            Assert.False(standorte.GetStandortById("nicht da").Erfolgreich);
+        }
+
+        [Fact]
+        public void V6_EigenePvModule()
+        {
+            string ordner = NeuerOrdner();
+            var container = Starte(ordner);
+            var uebersicht = container.Resolve<IPvModulUebersichtService>();
+            var module = uebersicht.GetModel().Module;
+            int anfang = module.Count;
+            int gemeldet = 0;
+            container.Resolve<IEventAggregator>().GetEvent<DatenbankNeugeladenEvent>().Subscribe(p_O => gemeldet++);
+
+            uebersicht.SetBearbeitetesModel(Modul("8001", "Neu 250"), true);
+            var bearbeitet = Modul("8001", "Neu 260");
+            bearbeitet.MppLeistungW = 260;
+            uebersicht.SetBearbeitetesModel(bearbeitet, true);
+            Assert.Equal(anfang + 1, module.Count);
+            Assert.Equal(2, gemeldet);
+
+            // Eine neue Sitzung liest die gespeicherte Liste
+            var gespeichert = Starte(ordner).Resolve<IVerwaltungsService>().GetBenutzerPvModulDatenbank(true).Daten;
+            Assert.Equal(260, gespeichert.Single(p_M => p_M.ArtNr == "8001").MppLeistungW);
+
+            module.Remove(module.Single(p_M => p_M.ArtNr == "8001"));
+            Assert.DoesNotContain(Starte(ordner).Resolve<IVerwaltungsService>().GetBenutzerPvModulDatenbank(true).Daten, p_M => p_M.ArtNr == "8001");
+        }
+
+        [Fact]
+        public void V6_ModulPruefungWeistLeereUndUngueltigeFelderAb()
+        {
+            var uebersicht = Starte(NeuerOrdner()).Resolve<IPvModulUebersichtService>();
+            Assert.True(uebersicht.UeberpruefeEigenesModul(Modul("8001", "Gut")));
+            var ohneHersteller = Modul("8001", "Ohne");
+            ohneHersteller.Hersteller = string.Empty;
+            Assert.False(uebersicht.UeberpruefeEigenesModul(ohneHersteller));
+            var ohneBreite = Modul("8001", "Ohne");
+            ohneBreite.Breite = 0;
+            Assert.False(uebersicht.UeberpruefeEigenesModul(ohneBreite));
+            var positiverTk = Modul("8001", "TK");
+            positiverTk.TkLeerlaufspannungMvProK = 50;
+            Assert.False(uebersicht.UeberpruefeEigenesModul(positiverTk));
+        }
+
+        [Fact]
+        public void V7_Sprachwechsel()
+        {
+            var container = Starte(NeuerOrdner());
+            var menue = container.Resolve<IMenueService>();
+            var sprachen = menue.GetCultures();
+            Assert.Equal(new[] { "de-DE", "en-GB" }, sprachen.Select(p_C => p_C.IetfLanguageTag));
+            Assert.Equal(@"..\resources\en-GB.png", menue.GetCultureVm(sprachen[1]).Flag);
+
+            var titel = new TranslationData("ProjektSpeichernTitel");
+            int geaendert = 0;
+            titel.PropertyChanged += (p_S, p_E) => geaendert++;
+            TranslationManager.Instance.CurrentCulture = sprachen[0];
+            Assert.Equal("Projekt speichern", titel.Value);
+            TranslationManager.Instance.CurrentCulture = sprachen[1];
+            Assert.Equal("Save project", titel.Value);
+            Assert.Equal(2, geaendert);
+        }
+
+        [Fact]
+        public void V8_InfoVersionUndNutzungsbedingungen()
+        {
+            var info = Starte(NeuerOrdner()).Resolve<IAboutVm>();
+            Assert.Equal(Assembly.GetEntryAssembly().GetName().Version.ToString(), info.Version);
+
+            string ordner = Path.GetDirectoryName(typeof(ModuleInit).Assembly.Location);
+            string deutsch = File.ReadAllText(Path.Combine(ordner, string.Format(Properties.Resources.NutzungsbedingungPfad, "de")));
+            string englisch = File.ReadAllText(Path.Combine(ordner, string.Format(Properties.Resources.NutzungsbedingungPfad, "en")));
+            Assert.Contains("Nutzungsbedingungen", deutsch);
+            Assert.Contains("Terms of use", englisch);
+        }
+
+        // Fehlerpfade: ein misslungenes Öffnen lässt Projekt und Dateinamen stehen, und ein misslungenes
+        // Speichern meldet false.
+        [Fact]
+        public void Fehler_OeffnenUndSpeichern()
+        {
+            string ordner = NeuerOrdner();
+            string datei = Path.Combine(ordner, "halle.pvp");
+            var service = SpeichereProjekt(Starte(ordner), datei);
+            string kaputt = Path.Combine(ordner, "kaputt.pvp");
+            File.WriteAllText(kaputt, "<Projekt><Projektdaten>");
+
+            service.OeffneProjekt(kaputt);
+            Assert.Equal("Halle 4", service.LadeProjektnamen());
+            service.SpeichereProjektnamen("Halle 5");
+            Assert.True(service.SpeichereProjekt());
+            Assert.Equal("<Projekt><Projektdaten>", File.ReadAllText(kaputt));
+            Assert.Contains("Halle 5", File.ReadAllText(datei));
+
+            File.Delete(datei);
+            Directory.CreateDirectory(datei);
+            Assert.False(service.SpeichereProjekt());
+        }
+    }
+
+    // Stand-in fuer das Wechselrichter-Modell (017 hat noch keines): nur die Artikelnummer geht in die Datei.
+    public class WechselrichterM : IWechselrichterM
+    {
+        public bool Checked { get; set; } public string Name { get; set; } public string Artikelnummer { get; set; }
+        public double Nennleistung { get; set; } public double WirkungsgradMax { get; set; } public double Nennspannung { get; set; }
+        public double PvGeneratorLeistungMax { get; set; } public double MppSpannungMin { get; set; } public double StartSpannung { get; set; }
+        public double MppSpannungMax { get; set; } public double LeerlaufspannungMax { get; set; } public double DcStromMax { get; set; }
+        public double Einspeisephasen { get; set; } public double WirkungsgradEurop { get; set; } public int Schutzart { get; set; }
+        public bool GalvanischeTrennung { get; set; } public int AnzahlMppt { get; set; } public bool HatDcFreischalter { get; set; }
+        public XmlSchema GetSchema() { return null; }
+        public void ReadXml(XmlReader p_Reader) { Artikelnummer = p_Reader.GetAttribute("Artikelnummer"); p_Reader.Skip(); }
+        public void WriteXml(XmlWriter p_Writer) { p_Writer.WriteAttributeString("Artikelnummer", Artikelnummer); }
+    }
+
+    // Stand-in fuer den Auslegungsdienst (012): merkt sich nur das Laden.
+    public class Auslegung : IAuslegungsService
+    {
+        public bool Loading { get; private set; }
+        public DataList StarteAuslegung() { return null; }
+        public IVerschaltungM VerschalteNach(IVerschaltungM p_VerschaltungM) { return p_VerschaltungM; }
+        public void SetLoading(bool p_Loading) { Loading = p_Loading; }
+        public DataList GetKombination() { return null; }
+        public void SetKombination(DataList p_Kombination) { }
+        public void SetVerschaltungInKombination(IVerschaltungM p_VerschaltungM) { }
+    }
+}
