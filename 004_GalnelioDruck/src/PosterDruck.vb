@@ -59,6 +59,14 @@ Partial Public Class PosterDruck
         Me.SeitenAnzahlY = 1
     End Sub
 
+    ''' <summary>
+    ''' Poster aus p_SeitenAnzahlX Blättern nebeneinander und p_SeitenAnzahlY Blättern untereinander.
+    ''' </summary>
+    Public Sub New(p_SeitenAnzahlX As Integer, p_SeitenAnzahlY As Integer)
+        Me.SeitenAnzahlX = p_SeitenAnzahlX
+        Me.SeitenAnzahlY = p_SeitenAnzahlY
+    End Sub
+
 #Region " Properties "
     Public Property SeitenAnzahlX() As Integer
         Get

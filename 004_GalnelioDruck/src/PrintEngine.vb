@@ -402,7 +402,7 @@ Public Class PrintEngine
         ' Only the version is checked, because getDefaultInformationOnLeftBottom calls ToString on
         ' it. The name may be Nothing.
         If p_ProduktVersion Is Nothing Then
-            Throw New ArgumentNullException("ProduktName")
+            Throw New ArgumentNullException("p_ProduktVersion")
         Else
             m_ProduktName = p_ProduktName
         End If
@@ -473,7 +473,7 @@ Public Class PrintEngine
 
     ''' <summary>
     ''' Each job starts here: no Graphics yet, the counting pass is pending, and the counters and
-    ''' ranges are reset. m_countPages is not cleared here.
+    ''' ranges are reset. m_countPages is cleared by the counting pass on the first page.
     ''' </summary>
     Private Sub BeginPrint(ByVal sender As Object, ByVal ev As System.Drawing.Printing.PrintEventArgs)
         m_g = Nothing
@@ -550,7 +550,8 @@ Public Class PrintEngine
             ' on the sheet. m_g has to be set first, because the draw calls raise
             ' ArgumentNullException when it is Nothing.
             If Not m_PrintInProgess Then
-                ' Seitenanzahl aller Druckbereiche bestimmen
+                ' Seitenanzahl aller Druckbereiche bestimmen; die Summe gilt nur für diesen Druckauftrag
+                Call Me.resetCountPages()
                 For Each oPrintRange In m_listPageRages
                     ' Page-in-range is set to 1 before each init(), so
                     ' isCurrentPageFirstPageInRage is True while a range counts its pages.
@@ -558,8 +559,6 @@ Public Class PrintEngine
                     Call Me.incrementCurrentPageInRange()
                     If Not oPrintRange Is Nothing Then
                         oPrintRange.setTotalPages(oPrintRange.init())
-                        ' m_countPages is only added to here; resetCountPages is the only place
-                        ' that sets it back to zero.
                         m_countPages += oPrintRange.TotalPages
                         ' init() moves the range through its content, so it is reset to make the
                         ' real pass start at its first page.
@@ -588,7 +587,7 @@ Public Class PrintEngine
 
                     ' Global is needed because the property PrintToImage hides the type of the
                     ' same name inside this class.
-                    If Global.PrintToImage.IstPrintToImageAktiv(m_PrintToImage) Then
+                    If Global.Galnelio.Druck.PrintToImage.IstPrintToImageAktiv(m_PrintToImage) Then
                         ' Bestimmung des Bilderbereiches
                         imageSize = New System.Drawing.Size(CInt(m_real_maxX / MM_PER_INCH * 96), CInt(m_real_maxY / MM_PER_INCH * 96))
                         If Me.Landscape Then
@@ -616,7 +615,7 @@ Public Class PrintEngine
                     'die Einzelnen Seiten der Bereiche drucken
                     If oPrintRange.print() Then
 
-                        If Global.PrintToImage.IstPrintToImageAktiv(m_PrintToImage) Then
+                        If Global.Galnelio.Druck.PrintToImage.IstPrintToImageAktiv(m_PrintToImage) Then
                             m_PrintToImage.BilderListe.Add(imageBitmap)
                             If m_PrintToImage.BilderAufFestplatteSpeichern Then
                                 ' The parts are joined with no separator added, so OutputPath must
@@ -668,12 +667,11 @@ Public Class PrintEngine
         If Not dlgPrintPreviewPDF Is Nothing Then
             dlgPrintPreviewPDF.Close()
             Call dlgPrintPreviewPDF.Dispose()
+            dlgPrintPreviewPDF = Nothing
         End If
     End Sub
     '
     Public Sub resetCountPages()
-        ' Must be called between jobs if page totals should not add up, because the counting pass
-        ' only adds to m_countPages.
         m_countPages = 0
     End Sub
     Private Sub resetPageCounter()
@@ -769,8 +767,7 @@ Public Class PrintEngine
             If Not m_PrintInProgess Then Exit Sub
         End If
         If String.IsNullOrEmpty(p_text) Then Exit Sub
-        ' Every literal "{0}" in the text is printed as "PrintPage".
-        m_g.DrawString(p_text.Replace("{0}", "PrintPage"), p_font, p_brush, p_layoutRectangle, p_format)
+        m_g.DrawString(p_text, p_font, p_brush, p_layoutRectangle, p_format)
     End Sub
 
     Public Overridable Function doPrintTextAndMeasure(ByVal p_text As String, ByVal p_font As System.Drawing.Font, ByVal p_layoutRectangle As System.Drawing.RectangleF, ByVal p_format As StringFormat) As SizeF

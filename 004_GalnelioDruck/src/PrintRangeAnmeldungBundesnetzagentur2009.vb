@@ -70,6 +70,56 @@ Public Class PrintRangeAnmeldungBundesnetzagentur2009
 	End Property						
 #End Region
 	
+#Region " Konstruktor "
+	''' <summary>
+	''' Nimmt die Daten beider Seiten auf. p_EEGAntrag ist die Vorgabe, ob das Formular gedruckt wird.
+	''' </summary>
+	Public Sub New(ByVal p_EEGAntrag As Boolean, _
+	               ByVal p_Bundesland As String, _
+	               ByVal p_ProjektStrasse As String, _
+	               ByVal p_ProjektPLZ As String, _
+	               ByVal p_ProjektOrt As String, _
+	               ByVal p_PdcNennAllerPVModule_kWp As Decimal, _
+	               ByVal p_PdcNennAllerPVModuleAnzeigen As Boolean, _
+	               ByVal p_InbetriebnameDatumDrucken As Boolean, _
+	               ByVal p_InbetriebnameDatum As Date, _
+	               ByVal p_ErstmaligeMeldung As Boolean, _
+	               ByVal p_BetreiberVorName As String, _
+	               ByVal p_BetreiberNachName As String, _
+	               ByVal p_BetreiberStrasse As String, _
+	               ByVal p_BetreiberPLZ As String, _
+	               ByVal p_BetreiberOrt As String, _
+	               ByVal p_BetreiberLand As String, _
+	               ByVal p_BetreiberTelefon As String, _
+	               ByVal p_BetreiberEmail As String)
+		MyBase.New()
+		Me.m_EEGAntragDruckenVorgabe = p_EEGAntrag
+		
+		'initiiere Zeichenobjekte - Farbe, Schrift, Pen
+		Me.initBrushes()
+		Me.initPens()
+		Me.initFonts()
+		
+		Me.m_Bundesland = p_Bundesland
+		Me.m_ProjektStrasse = p_ProjektStrasse
+		Me.m_ProjektPLZ = p_ProjektPLZ
+		Me.m_ProjektOrt = p_ProjektOrt
+		Me.m_PdcNennAllerPVModule_kWp = p_PdcNennAllerPVModule_kWp
+		Me.m_PdcNennAllerPVModuleAnzeigen = p_PdcNennAllerPVModuleAnzeigen
+		Me.m_InbetriebnameDatumDrucken = p_InbetriebnameDatumDrucken
+		Me.m_InbetriebnameDatum = p_InbetriebnameDatum
+		Me.m_ErstmaligeMeldung = p_ErstmaligeMeldung
+		Me.m_BetreiberVorName = p_BetreiberVorName
+		Me.m_BetreiberNachName = p_BetreiberNachName
+		Me.m_BetreiberStrasse = p_BetreiberStrasse
+		Me.m_BetreiberPLZ = p_BetreiberPLZ
+		Me.m_BetreiberOrt = p_BetreiberOrt
+		Me.m_BetreiberLand = p_BetreiberLand
+		Me.m_BetreiberTelefon = p_BetreiberTelefon
+		Me.m_BetreiberEmail = p_BetreiberEmail
+	End Sub
+#End Region
+	
 #Region " Standardfunktionen "
 	''' <summary>
 	''' True while either page flag is still set. This has to agree with the flags that print

@@ -14,6 +14,15 @@ Public Class PrintRangeBrushes
     Private m_aktualGradient As Integer
     Private m_font As System.Drawing.Font
 
+    ''' <summary>
+    ''' Schrift der Beschriftungen und die beiden Farben der Muster (Vorder-/Hintergrund, Verlauf von/bis)
+    ''' </summary>
+    Public Sub New()
+        m_font = New System.Drawing.Font("Arial", 6)
+        m_color1 = System.Drawing.Color.Black
+        m_color2 = System.Drawing.Color.White
+    End Sub
+
     Public ReadOnly Property PrintEngine() As PrintEngine
         Get
             Return m_PrintEngine

@@ -533,6 +533,9 @@ Public MustInherit Class PrintRangeDachzeichnung
             ' item's lowest drawing Y and rectf.Bottom its highest.
             For Each item As GraphicsPath In p_arrItempunkte
                 If (item Is Nothing) Then
+                    ' Platzhalter, damit lstXitems/lstYitems im Takt mit p_arrItempunkte bleiben
+                    lstXitems.Add(0)
+                    lstYitems.Add(0)
                     Continue For
                 End If
 

@@ -120,13 +120,7 @@ namespace omron.update.services {
             }
 
             if (m_UpdateModel.UpdateDatenbank && !dbAbgebrochen) {
-                // heruntergeladene Datenbanken übernehmen
-                if (Directory.Exists(dbUpdatePath)) {
-                    foreach (var file in Directory.GetFiles(dbUpdatePath)) {
-                        var fileInfo = new FileInfo(file);
-                        fileInfo.CopyTo(Path.Combine(getDBPath(), fileInfo.Name), true);
-                    }
-                }
+                DatenbankenUebernehmen(dbUpdatePath);
                 using (CustomCursor.DoWaitCursor) {
                     var verwaltungsService = m_Container.Resolve<IVerwaltungsService>();
                     verwaltungsService.DatenbankenNeuladen();
@@ -165,6 +159,16 @@ namespace omron.update.services {
                 }
             }
             m_UpdateModel = m_Container.Resolve<IUpdateM>();
+        }
+
+        // heruntergeladene Datenbanken übernehmen
+        internal void DatenbankenUebernehmen(string dbUpdatePath) {
+            if (Directory.Exists(dbUpdatePath)) {
+                foreach (var file in Directory.GetFiles(dbUpdatePath)) {
+                    var fileInfo = new FileInfo(file);
+                    fileInfo.CopyTo(Path.Combine(getDBPath(), fileInfo.Name), true);
+                }
+            }
         }
 
         public void ShowProxyDialog() {
@@ -370,7 +374,8 @@ namespace omron.update.services {
                 var returnvalue = InternetGetConnectedState(out Description, 0);
                 return returnvalue;
             } catch {
-                return false;
+                // ohne wininet.dll (nicht Windows): verbunden über einen eingestellten Proxy oder ein aktives Netzwerk
+                return (m_ProxyModel != null && m_ProxyModel.UseProxy) || NetworkInterface.GetIsNetworkAvailable();
             }
         }
 

@@ -9,6 +9,18 @@ Public Class PrintPreviewDialog
         Me.StartPosition = FormStartPosition.CenterParent
     End Sub
 
+    ''' <summary>
+    ''' Vorschaudialog mit Icon, Titel (Produktname) und dem zu druckenden Dokument
+    ''' </summary>
+    Public Sub New(ByVal p_icon As System.Drawing.Icon, ByVal p_Titel As String, ByVal p_Document As System.Drawing.Printing.PrintDocument)
+        Me.New()
+        If p_icon IsNot Nothing Then
+            Me.Icon = p_icon
+        End If
+        Me.Text = p_Titel
+        Me.Document = p_Document
+    End Sub
+
     Public Sub initGUI()
         ' Exit-Button (Feld closeButton) verbreitern
         Dim closeButton As Button = GetCloseButton()
@@ -179,7 +191,11 @@ Public Class PrintPreviewDialog
             Return GetCloseButtonOnToolStrip.Visible
         End Get
         Set(ByVal value As Boolean)
-            GetCloseButtonOnToolStrip.Visible = value
+            ' Ohne gefundenen Button (z.B. andere Steuerelemente des Frameworks) bleibt alles wie es ist.
+            Dim closeButton As ToolStripButton = GetCloseButtonOnToolStrip()
+            If closeButton IsNot Nothing Then
+                closeButton.Visible = value
+            End If
         End Set
     End Property
 
