@@ -5,7 +5,7 @@ Imports Galnelio.Interface.Elektrik
 
 Public Class AuslegungTests
 
-    Private Shared Function Modul() As TestPVModul
+    Friend Shared Function Modul() As TestPVModul
         ' Crystalline 60-cell module, 300 Wp.
         Return New TestPVModul With {.Artikelnummer = "PVM-300", .Hersteller = "Test", .TypText = "300",
             .Pmpp_W = 300D, .Uoc_V = 39.5D, .Umpp_V = 32.5D, .Isc_A = 9.8D, .Impp_A = 9.25D,
@@ -18,7 +18,7 @@ Public Class AuslegungTests
         Return New TestMPPTracker With {.AnzahlAnschlussklemmen = 2, .IdcMax_A = 20D, .IscMax_A = 25D, .PdcMax_W = 6000D}
     End Function
 
-    Private Shared Function Wechselrichter(ByVal p_Artikelnummer As String, ByVal p_AnzahlTracker As Integer, ByVal p_PacNenn_VA As Decimal) As TestWechselrichter
+    Friend Shared Function Wechselrichter(ByVal p_Artikelnummer As String, ByVal p_AnzahlTracker As Integer, ByVal p_PacNenn_VA As Decimal) As TestWechselrichter
         Dim l_WR As New TestWechselrichter With {.Artikelnummer = p_Artikelnummer, .Hersteller = "Test", .TypText = p_Artikelnummer,
             .UdcMax_V = 1000D, .UmppMin_V = 200D, .UmppMax_V = 800D, .UStartMin = 150D,
             .PacNenn_VA = p_PacNenn_VA, .PacMax_VA = p_PacNenn_VA, .PdcNenn_W = p_PacNenn_VA * 1.03D, .AnzahlEinspeisePhasen = 3}
@@ -116,6 +116,19 @@ Public Class AuslegungTests
         ' Three modules stay below the MPP window at any string length.
         Dim l_Daecher As New List(Of DachInfo) From {Dach(0, 3, 30, 0)}
         Dim l_Ergebnis = ModHochskallieren.getKombinationen(Parameter(l_Daecher, Wechselrichter("WR-5000-1", 1, 5000D)))
+        Assert.True(l_Ergebnis Is Nothing OrElse l_Ergebnis.getKombinationen() Is Nothing OrElse l_Ergebnis.getKombinationen().Count = 0)
+    End Sub
+
+    <Fact>
+    Public Sub DachOhneEigeneVerschaltungErhaeltKeineVerschaltungEinesAnderenDaches()
+        ' 16 modules of 270 W on roof 2 stay below 80 % of the 6000 VA inverter; roof 1 (320 W) has its own wirings of 16 modules.
+        Dim l_Modul2 As TestPVModul = Modul()
+        l_Modul2.Artikelnummer = "PVM-270"
+        l_Modul2.Pmpp_W = 270D
+        Dim l_Daecher As New List(Of DachInfo) From {Dach(1, 20, 30, 180), Dach(2, 16, 20, 225)}
+        l_Daecher(1).IPVModul = l_Modul2
+        DirectCast(l_Daecher(0).IPVModul, TestPVModul).Pmpp_W = 320D
+        Dim l_Ergebnis = ModHochskallieren.getKombinationen(Parameter(l_Daecher, Wechselrichter("WR-6000-1", 1, 6000D)))
         Assert.True(l_Ergebnis Is Nothing OrElse l_Ergebnis.getKombinationen() Is Nothing OrElse l_Ergebnis.getKombinationen().Count = 0)
     End Sub
 

@@ -137,9 +137,12 @@ Public Class TestWechselrichter
         Return Nothing
     End Function
     Public Sub ReadXml(ByVal reader As XmlReader) Implements IXmlSerializable.ReadXml
-        reader.Skip()
+        reader.ReadStartElement()
+        Artikelnummer = reader.ReadElementString("Artikelnummer")
+        reader.ReadEndElement()
     End Sub
     Public Sub WriteXml(ByVal writer As XmlWriter) Implements IXmlSerializable.WriteXml
+        writer.WriteElementString("Artikelnummer", Artikelnummer)
     End Sub
 
     Public Function Clone() As IWechselrichter Implements ICloneable(Of IWechselrichter).Clone
@@ -253,12 +256,105 @@ Public Class TestPVModul
         Return Nothing
     End Function
     Public Sub ReadXml(ByVal reader As XmlReader) Implements IXmlSerializable.ReadXml
-        reader.Skip()
+        reader.ReadStartElement()
+        Artikelnummer = reader.ReadElementString("Artikelnummer")
+        reader.ReadEndElement()
     End Sub
     Public Sub WriteXml(ByVal writer As XmlWriter) Implements IXmlSerializable.WriteXml
+        writer.WriteElementString("Artikelnummer", Artikelnummer)
     End Sub
 
     Public Function Clone() As IPVModul Implements ICloneable(Of IPVModul).Clone
         Return DirectCast(Me.MemberwiseClone(), IPVModul)
     End Function
+End Class
+
+''' <summary>A plug or socket article; it keeps its article number in the project file.</summary>
+Public Class TestVerbinder
+    Implements IVerbindung
+    Public Property DCAnschluss As Galnelio.Typ.Anschluss Implements IVerbindung.DCAnschluss
+    Public Property BuchseStecker As Galnelio.Typ.Stecker Implements IVerbindung.BuchseStecker
+    Public Property minQuerschnitt_qmm As Single Implements IVerbindung.minQuerschnitt_qmm
+    Public Property maxQuerschnitt_qmm As Single Implements IVerbindung.maxQuerschnitt_qmm
+    Public Property Artikelnummer As String Implements IArtikel.Artikelnummer
+    Public Property Hersteller As String Implements IArtikel.Hersteller
+    Public ReadOnly Property Typ As String Implements IArtikel.Typ
+        Get
+            Return Artikelnummer
+        End Get
+    End Property
+    Public Property Einheit As Unit Implements IArtikel.Einheit
+    Public Function gettyp() As Type Implements IArtikel.gettyp
+        Return Me.GetType()
+    End Function
+    Public Function ReadXmlSelect(ByVal p_Reader As XmlReader) As Boolean Implements IObject.ReadXmlSelect
+        Return False
+    End Function
+    Public Function Copy() As Object Implements IObject.Copy
+        Return Me.MemberwiseClone()
+    End Function
+    Public Function GetSchema() As System.Xml.Schema.XmlSchema Implements IXmlSerializable.GetSchema
+        Return Nothing
+    End Function
+    Public Sub ReadXml(ByVal reader As XmlReader) Implements IXmlSerializable.ReadXml
+        reader.ReadStartElement()
+        Artikelnummer = reader.ReadElementString("Artikelnummer")
+        reader.ReadEndElement()
+    End Sub
+    Public Sub WriteXml(ByVal writer As XmlWriter) Implements IXmlSerializable.WriteXml
+        writer.WriteElementString("Artikelnummer", Artikelnummer)
+    End Sub
+    Public Overrides Function Equals(ByVal obj As Object) As Boolean
+        Return TypeOf obj Is TestVerbinder AndAlso DirectCast(obj, TestVerbinder).Artikelnummer = Artikelnummer
+    End Function
+    Public Overrides Function GetHashCode() As Integer
+        Return If(Artikelnummer, "").GetHashCode()
+    End Function
+End Class
+
+''' <summary>A PV storage (battery) with datasheet-like values.</summary>
+Public Class TestSpeicher
+    Implements IPvSpeicher
+    Public ReadOnly Property Bezeichnung As String Implements IPvSpeicher.Bezeichnung
+        Get
+            Return Artikelnummer
+        End Get
+    End Property
+    Public Property Kapatzitaet_Wh As Double Implements IPvSpeicher.Kapatzitaet_Wh
+    Public Property Entladung_bis_Wh As Double Implements IPvSpeicher.Entladung_bis_Wh
+    Public Property WirkungsgradLadenAbsolut As Double = 0.95 Implements IPvSpeicher.WirkungsgradLadenAbsolut
+    Public Property WirkungsgradEntLadenAbsolut As Double = 0.95 Implements IPvSpeicher.WirkungsgradEntLadenAbsolut
+    Public Property LeistungLadenDauer_W As Double = 3000 Implements IPvSpeicher.LeistungLadenDauer_W
+    Public Property LeistungEntLadenDauer_W As Double = 3000 Implements IPvSpeicher.LeistungEntLadenDauer_W
+    Public Property EntladeSchwelle_W As Double Implements IPvSpeicher.EntladeSchwelle_W
+    Public Property TeilZyklenBisZwangsladung As Integer Implements IPvSpeicher.TeilZyklenBisZwangsladung
+    Public Property TageBisZwangsladung As Integer Implements IPvSpeicher.TageBisZwangsladung
+    Public Property VorladungMoeglich As Boolean Implements IPvSpeicher.VorladungMoeglich
+    Public Property Netzparallel As Boolean = True Implements IPvSpeicher.Netzparallel
+    Public Property Berechnungssystem As Integer Implements IPvSpeicher.Berechnungssystem
+    Public Property Artikelnummer As String Implements IArtikel.Artikelnummer
+    Public Property Hersteller As String Implements IArtikel.Hersteller
+    Public ReadOnly Property Typ As String Implements IArtikel.Typ
+        Get
+            Return Artikelnummer
+        End Get
+    End Property
+    Public Property Einheit As Unit Implements IArtikel.Einheit
+    Public Function gettyp() As Type Implements IArtikel.gettyp
+        Return Me.GetType()
+    End Function
+    Public Function ReadXmlSelect(ByVal p_Reader As XmlReader) As Boolean Implements IObject.ReadXmlSelect
+        Return False
+    End Function
+    Public Function Copy() As Object Implements IObject.Copy
+        Return Me.MemberwiseClone()
+    End Function
+    Public Function GetSchema() As System.Xml.Schema.XmlSchema Implements IXmlSerializable.GetSchema
+        Return Nothing
+    End Function
+    Public Sub ReadXml(ByVal reader As XmlReader) Implements IXmlSerializable.ReadXml
+        reader.Skip()
+    End Sub
+    Public Sub WriteXml(ByVal writer As XmlWriter) Implements IXmlSerializable.WriteXml
+    End Sub
 End Class

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Verlegeart eines Kabels mit ihrer Referenzverlegeart (DIN VDE 0298-4).
+''' Verlegeart eines Kabels (bestimmt seine Strombelastbarkeit).
 ''' Typklasse: gleich sind zwei Werte mit gleichem TextKey (KABELVERLEGEART_...).
 ''' </summary>
 <Serializable()>
@@ -35,26 +35,6 @@ Public Class KabelVerlegeart
     Public Shared ReadOnly Property INLUFT As KabelVerlegeart
         Get
             Return New KabelVerlegeart("KABELVERLEGEART_INLUFT")
-        End Get
-    End Property
-
-    ''' <summary>
-    ''' Referenzverlegeart nach DIN VDE 0298-4 (A1, B2, C, E); Nothing fuer einen unbekannten TextKey.
-    ''' </summary>
-    Public ReadOnly Property Referenzverlegeart As String
-        Get
-            Select Case Me.TextKey
-                Case INWAERMEGEDAEMMTERWAND.TextKey
-                    Return "A1"
-                Case AUFPUTZIMROHRODERKANAL.TextKey
-                    Return "B2"
-                Case AUFPUTZ.TextKey
-                    Return "C"
-                Case INLUFT.TextKey
-                    Return "E"
-                Case Else
-                    Return Nothing
-            End Select
         End Get
     End Property
 

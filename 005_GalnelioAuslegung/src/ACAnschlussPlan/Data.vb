@@ -460,14 +460,16 @@ Public Class Data
         Next
 
         ' When the whole plant's rating is within the permitted unbalance, any split is
-        ' acceptable. Three-phase inverters get all phases, and every other inverter, two-phase
-        ' ones included, goes on the single least-loaded phase.
+        ' acceptable. Three-phase inverters get all phases, two-phase ones the two least-loaded
+        ' phases, and single-phase ones the least-loaded phase.
         If gesamtLeistung_W <= p_Maximaleschieflast_VA Then
             For Each acWR As ItemWechselrichter In Me.m_arrACAnschlussplanWechselrichterItem
                 If acWR.Wechselrichter.AnzahlEinspeisePhasen = 3 Then
                     acWR.AnPhase1 = True
                     acWR.AnPhase2 = True
                     acWR.AnPhase3 = True
+                ElseIf acWR.Wechselrichter.AnzahlEinspeisePhasen = 2 Then
+                    Me.addZweiPhasigeWechselricheraufPhaseMitGeringsterLast(acWR)
                 Else
                     Me.addEinphasigenWechselricheraufPhaseMitGeringsterLast(acWR)
                 End If

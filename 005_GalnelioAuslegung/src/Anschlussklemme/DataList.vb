@@ -88,8 +88,8 @@ Namespace Anschlussklemme
                     If Not _objAnschlussklemme Is Nothing Then
                         _objAnschlussklemme.WriteXml(writer)
                     Else
-                        writer.WriteAttributeString("", "")
-                        writer.WriteAttributeString("", "")
+                        writer.WriteAttributeString(r3a7Jn5eyWbdTV7cy4.EF1Gv3qoSdtl92ZOCB.U8IPZoo1I(1288), XmlConvert.ToString(0))
+                        writer.WriteAttributeString(r3a7Jn5eyWbdTV7cy4.EF1Gv3qoSdtl92ZOCB.U8IPZoo1I(1312), XmlConvert.ToString(0))
                     End If
                     writer.WriteEndElement()
                 Next

@@ -83,7 +83,7 @@ Public Class AbschaetzungDachFlaecheZwischenErgebnis
             ' charging and multiplied for discharging; e.g. 10000 Wh, 1000 Wh floor, 0.9 gives
             ' 10000 Wh and 8100 Wh.
             klein_genug_laden = BerechneAkku.GetErgebnisListeAkkuSimulation.Item(index).GetErgebnis.PVSpeicherKleinGenugFuerMaxLadbareEnergie((akku_gefunden.Kapatzitaet_Wh - akku_gefunden.Entladung_bis_Wh) / akku_gefunden.WirkungsgradLadenAbsolut)
-            klein_genug_entladen = BerechneAkku.GetErgebnisListeAkkuSimulation.Item(index).GetErgebnis.PVSpeicherKleinGenugFuerMaxEntLadbareEnergie((akku_gefunden.Kapatzitaet_Wh - akku_gefunden.Entladung_bis_Wh) * akku_gefunden.WirkungsgradLadenAbsolut)
+            klein_genug_entladen = BerechneAkku.GetErgebnisListeAkkuSimulation.Item(index).GetErgebnis.PVSpeicherKleinGenugFuerMaxEntLadbareEnergie((akku_gefunden.Kapatzitaet_Wh - akku_gefunden.Entladung_bis_Wh) * akku_gefunden.WirkungsgradEntLadenAbsolut)
 
             ' A storage unit is kept only if both the charge and discharge checks pass.
             If klein_genug_laden Then

@@ -54,13 +54,13 @@ Namespace MehrereDaecher
 
             If Me.m_VerschaltungsDicti.ContainsKey(p_Key) Then Return Me.m_VerschaltungsDicti.Item(p_Key)
 
-            ' Otherwise each stored key is reduced to its distinct values in ascending order, e.g.
+            ' Otherwise the requested key is reduced to its distinct values in ascending order, e.g.
             ' "3;1;3" to "1;3". The list stored under that reduced form is returned if present.
             ' Each part must convert to an integer or the conversion throws.
             For Each lokalerVerschaltungsKey As String In Me.m_VerschaltungsDicti.Keys
                 Dim t_WertListe As New List(Of Integer)
 
-                For Each lokalerWert As String In lokalerVerschaltungsKey.Split(";"c)
+                For Each lokalerWert As String In p_Key.Split(";"c)
                     If Not t_WertListe.Contains(lokalerWert) Then t_WertListe.Add(lokalerWert)
                 Next
 

@@ -65,10 +65,10 @@ Namespace MehrereDaecher
 
       For l_Loop = 0 To m_ListeDachInfo.Count - 1
 
-        ' Lookup key: roof IDs in list order joined by "D", with no trailing "D". IDs 3 and 7 give
-        ' "3D7".
+        ' Lookup key: roof IDs in list order joined by ";", with no trailing ";". IDs 3 and 7 give
+        ' "3;7".
         If (l_Loop <> m_ListeDachInfo.Count - 1) Then
-          l_TeilProblem = l_TeilProblem & CStr(m_ListeDachInfo(l_Loop).DachID) & "D"
+          l_TeilProblem = l_TeilProblem & CStr(m_ListeDachInfo(l_Loop).DachID) & ";"
         Else
           l_TeilProblem = l_TeilProblem & CStr(m_ListeDachInfo(l_Loop).DachID)
         End If

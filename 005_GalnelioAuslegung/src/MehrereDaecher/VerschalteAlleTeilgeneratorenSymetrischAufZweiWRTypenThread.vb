@@ -41,11 +41,11 @@ Namespace MehrereDaecher
         End Sub
 
         Public Sub Berechne() Implements IHochskallieren.Berechne
-            'Schlüssel aus allen Dach-IDs bilden, z.B. "0-4-6"
+            'Schlüssel aus allen Dach-IDs bilden, z.B. "0;4;6"
             Dim Key As String = String.Empty
             For I As Integer = 0 To m_ListeDachInfo.Count - 1
                 If Not I = m_ListeDachInfo.Count - 1 Then
-                    Key = Key & m_ListeDachInfo(I).DachID & "-"
+                    Key = Key & m_ListeDachInfo(I).DachID & ";"
                 Else
                     Key = Key & m_ListeDachInfo(I).DachID
                 End If

@@ -340,13 +340,13 @@ Namespace MehrereDaecher
 
                                                         ' Builds the lookup key for the third wiring from
                                                         ' the DachIDs of roofs that still have modules, in
-                                                        ' m_ListeDachInfo order, joined with "_". Leftovers
-                                                        ' on roofs 3 and 5 give "3_5_" and, after trimming,
-                                                        ' "3_5".
+                                                        ' m_ListeDachInfo order, joined with ";". Leftovers
+                                                        ' on roofs 3 and 5 give "3;5;" and, after trimming,
+                                                        ' "3;5".
                                                         Dim l_pTpMTP_key As String = String.Empty
                                                         For lv_AnzahlModuleCounter As Integer = 0 To l_anzahlModule2.Count - 1
                                                             If l_anzahlModule2.Item(lv_AnzahlModuleCounter) > 0 Then
-                                                                l_pTpMTP_key = l_pTpMTP_key & CStr(m_ListeDachInfo(lv_AnzahlModuleCounter).DachID) & "_"
+                                                                l_pTpMTP_key = l_pTpMTP_key & CStr(m_ListeDachInfo(lv_AnzahlModuleCounter).DachID) & ";"
                                                             End If
                                                         Next
                                                         ' With no leftovers the first two wirings already
@@ -357,7 +357,7 @@ Namespace MehrereDaecher
                                                             Continue For
                                                         End If
                                                         If l_pTpMTP_key <> "" Then
-                                                            ' Drops the trailing "_" left by the loop above.
+                                                            ' Drops the trailing ";" left by the loop above.
                                                             Dim lv_LoeschenMenge As Integer = l_pTpMTP_key.Length - 1
                                                             l_pTpMTP_key = l_pTpMTP_key.Substring(0, lv_LoeschenMenge)
                                                         Else

@@ -188,7 +188,7 @@ Namespace MehrereDaecher
                            ' left, and it selects the candidate second wirings in m_SkV.
                            For restanzahlanTeilgeneratoren As Integer = 0 To restModulenAnzahlsliste.Count - 1
                               If restModulenAnzahlsliste(restanzahlanTeilgeneratoren) > 0 Then
-                                 wechselrichterStachel = wechselrichterStachel & CStr(m_ListeDachInfo(restanzahlanTeilgeneratoren).DachID) & ""
+                                 wechselrichterStachel = wechselrichterStachel & CStr(m_ListeDachInfo(restanzahlanTeilgeneratoren).DachID) & ";"
                               End If
                            Next
 

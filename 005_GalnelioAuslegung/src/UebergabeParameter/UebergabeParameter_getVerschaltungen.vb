@@ -8,56 +8,14 @@ Namespace UebergabeParameter
     ''' planning step needs.
     ''' </summary>
     Public Class UebergabeParameter_getVerschaltungen
+        Inherits MehrereDaecher.UebergabeParameter.UebergabeParameter_getVerschaltungen
 
+        ' Einzeldach: Modul, Anzahl und Lage des Daches; alle weiteren Felder erbt die Klasse vom Parameterobjekt der Mehrdachauslegung.
         Public m_PVModul As [Interface].Elektrik.IPVModul
 
-        Public m_Wechselrichter As List(Of [Interface].Elektrik.IWechselrichter)
-
-        'Berechnungsparameter
-        Public m_Einstrahlung_W_pro_qm As Double
-        Public m_minTemperatur_gradFuerMpp As Double
-        Public m_minTemperatur_gradFuerLeerlauf As Double
-        Public m_maxTemperatur_grad As Double
-        Public m_minLeistungsverhaeltinss_prozent As Double
-        Public m_maxLeistungsverhaeltinss_prozent As Double
-
-        'Elektrikparameter
         Public m_anz As Integer
-        Public m_ListeVonModulverteilern As List(Of [Interface].Elektrik.IModulverteiler)
-        Public m_ListeVonVerbindern As List(Of [Interface].Elektrik.IVerbindung)
-        Public m_listeVonFreischaltern As List(Of [Interface].Elektrik.IFreischalter)
-        Public m_listeVonStrangkoppelleitung As List(Of [Interface].Elektrik.IStrangkoppelleitung)
-        Public m_ModulverteilerBevorzugen As Boolean
-
-        Public m_InitialwerteVerwenden As Boolean
-        Public m_StringsNurPrinzipiellAufAnschlussklemmenVerteilen As Boolean
-        Public m_AbWievielStringsProASKModulverteilerNotwendig As Dictionary(Of String, Integer)
-        Public m_MaxAnzahlKnotenpunkteStrangkoppelleitung As Integer
         Public m_Neigung As Double
         Public m_Ausrichtung As Double
-
-        Public m_AuslegungCancel As MehrereDaecher.UebergabeParameter.AuslegungCancel
-
-        Public m_DebugstringTechnischMoeglicheVerschaltungen As Text.StringBuilder
-        Public m_schreibeDebugstringTechnischMoeglicheVerschaltungan As Boolean
-
-        Public m_DebugstringVerschaltungenMitZubehoer As Text.StringBuilder
-        Public m_schreibeDebugstringVerschaltungenMitZubehoer As Boolean
-
-        Public m_IstStrangWechsleichterBeachten As Boolean
-
-        Public m_AuselgungsVariante As Dictionary(Of String, Auslegung.[Enum].AuslegungsVariante)
-
-        Public m_VerschiebungsFaktor As Double
-        Public m_DCFreischaterVerwenden As Boolean
-
-        Public m_getModulverteiler As [Module].Suche.ModulverteilerSuche
-        Public m_getYStecker As [Module].Suche.YSteckerSuche
-        Public m_getStrangkoppelleitungen As [Module].Suche.StrangkoppelleitungenSuche
-        Public m_getFreischalter As [Module].Suche.DCFSuche
-
-        Public m_ZweiStufigeModulverteilerZulaessig As Boolean
-        Public m_ZweiteChanceZumFindenVonPereferieGeraete As Boolean
 
         Public Sub New()
 

@@ -1,0 +1,73 @@
+Imports System.IO
+Imports System.Xml
+Imports Galnelio.Auslegung
+
+Public Class ProjektSpeichernTests
+
+    Private Shared Function Schreibe(ByVal p_Kombination As Kombination.Data) As String
+        Dim l_Text As New StringWriter
+        Using l_Writer As XmlWriter = XmlWriter.Create(l_Text)
+            l_Writer.WriteStartElement("Kombination")
+            p_Kombination.WriteXml(l_Writer)
+            l_Writer.WriteEndElement()
+        End Using
+        Return l_Text.ToString()
+    End Function
+
+    Private Shared Function Lies(ByVal p_Xml As String) As Kombination.Data
+        Dim l_Gelesen As New Kombination.Data
+        Using l_Reader As XmlReader = XmlReader.Create(New StringReader(p_Xml))
+            l_Reader.MoveToContent()
+            l_Gelesen.ReadXml(l_Reader)
+        End Using
+        Return l_Gelesen
+    End Function
+
+    <Fact>
+    Public Sub AuslegungWirdInXmlGeschriebenUndGleichGelesen()
+        ' A design with one wiring: terminals on two trackers, module distributor and Y-plug stages, cabling.
+        Dim l_WR As TestWechselrichter = AuslegungTests.Wechselrichter("WR-8000-2", 2, 8000D)
+        Dim l_Verschaltung As New Verschaltung With {.Wechselrichter = l_WR, .PVModul = AuslegungTests.Modul(), .ArrAnschlussklemmen = New Anschlussklemme.DataList,
+            .ModulverteilerBenoetigt = True, .TechnischOK = True, .EnergieErtrag_kWh = 7650.5, .LeistungsPeak_WproQm = 180.25,
+            .ModulverteilerStufe1 = New Stufe.Modulverteiler(Nothing, 2), .StufeYStecker1 = New Stufe.YStecker With {.Anzahl = 1, .YSteckerStecker = New TestVerbinder With {.Artikelnummer = "Y-ST"}, .YSteckerBuchse = New TestVerbinder With {.Artikelnummer = "Y-BU"}}}
+        l_Verschaltung.ArrAnschlussklemmen.setAnschlussklemme(4, 0, 16, 1, 0, 0, 30, 0, AuslegungTests.Modul())
+        l_Verschaltung.ArrAnschlussklemmen.setAnschlussklemme(4, 2, 10, 1, 1, 1, 15, -90, AuslegungTests.Modul())
+        Dim l_Strecken As New Verkabelung.StreckeList(2, 5)
+        l_Strecken.m_arrVerkableungStreckeListe = {New Verkabelung.Strecke(Nothing, 12.5D, Nothing, Nothing, Nothing, 1)}
+        l_Verschaltung.Verkabelung = New Verkabelung.Data With {.KabelStreckeListeArr = New Verkabelung.StreckeListeArray}
+        l_Verschaltung.Verkabelung.KabelStreckeListeArr.addStreckeliste(l_Strecken)
+        Dim l_Kombination As New Kombination.Data
+        l_Kombination.addVerschaltung(l_Verschaltung, 3)
+
+        Dim l_Gelesen As Kombination.Data = Lies(Schreibe(l_Kombination))
+
+        Assert.True(Kombination.Data.Equals(l_Kombination, l_Gelesen))
+        Dim l_V As Verschaltung = l_Gelesen.getVerschaltungen(False).Single()
+        Assert.Equal("WR-8000-2", l_V.Wechselrichter.Artikelnummer)
+        Assert.Equal(3, l_Gelesen.m_listVerschaltungenWieOft.Single())
+        Assert.Equal(7650.5, l_V.EnergieErtrag_kWh)
+        Assert.Equal(2, l_V.ModulverteilerStufe1.Anzahl)
+        Assert.Equal({1, "Y-BU"}, {CObj(l_V.StufeYStecker1.Anzahl), l_V.StufeYStecker1.YSteckerBuchse.Artikelnummer})
+        Assert.Equal({1, 0, 1, 0}, l_V.ArrAnschlussklemmen.getAnschlussklemmen().Select(Function(k) k.AnzahlStrings).ToArray())
+        Assert.Equal(-90.0, l_V.ArrAnschlussklemmen.getAnschlussklemme(2).Ausrichtung)
+        Dim l_Liste As Verkabelung.StreckeList = l_V.Verkabelung.KabelStreckeListeArr.getkabelstreckenlistenarr().Single()
+        Assert.Equal({2, 5}, {l_Liste.StartIndex, l_Liste.EndIndex})
+        Assert.Equal(12.5, l_Liste.m_arrVerkableungStreckeListe.Single().EinfacheLaenge_m)
+    End Sub
+
+    <Fact>
+    Public Sub VerschaltungMitUnbekanntemWechselrichtertypWirdBeimLesenVerworfen()
+        Dim l_Kombination As New Kombination.Data
+        l_Kombination.addVerschaltung(New Verschaltung With {.Wechselrichter = AuslegungTests.Wechselrichter("WR-5000-1", 1, 5000D), .PVModul = AuslegungTests.Modul()}, 1)
+        l_Kombination.addVerschaltung(New Verschaltung With {.Wechselrichter = New TestWechselrichter With {.Artikelnummer = "WR-X"}, .PVModul = AuslegungTests.Modul()}, 2)
+        ' A file from a program with an inverter class this one does not know: the type name no longer resolves.
+        Dim l_Xml As String = Schreibe(l_Kombination)
+        Dim l_Typ As String = GetType(TestWechselrichter).AssemblyQualifiedName
+        Dim l_Stelle As Integer = l_Xml.LastIndexOf(l_Typ)
+        l_Xml = l_Xml.Substring(0, l_Stelle) & "Unbekannt.Wechselrichter, Unbekannt" & l_Xml.Substring(l_Stelle + l_Typ.Length)
+
+        Dim l_Gelesen As Kombination.Data = Lies(l_Xml)
+        Assert.Equal("WR-5000-1", l_Gelesen.getVerschaltungen(False).Single().Wechselrichter.Artikelnummer)
+    End Sub
+
+End Class
