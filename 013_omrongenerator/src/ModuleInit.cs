@@ -2,7 +2,6 @@ using Microsoft.Practices.Prism.Regions;
 using Microsoft.Practices.Unity;
 using Microsoft.Practices.Prism.Modularity;
 using Microsoft.Practices.Prism.Events;
-using omron.contracts.callbacks;
 
 namespace omron.generator
 {
@@ -63,24 +62,9 @@ namespace omron.generator
 
             // <<<
 
-            // >>> ViewModels
-
-            m_Container.RegisterType<contracts.viewmodels.ICosPhiArtVm, viewmodels.CosPhiArtVm>();
-
-            // PvModul
-
-            m_Container.RegisterType<contracts.models.IHerstellerM, models.HerstellerM>();
-            m_Container.RegisterType<contracts.viewmodels.IHerstellerVm, viewmodels.HerstellerVm>();
-
-            m_Container.RegisterType<contracts.models.IPvModulM, models.PvModulM>();
-            m_Container.RegisterType<contracts.viewmodels.IPvModulVm, viewmodels.PvModulVm>();
-            m_Container.RegisterType<contracts.viewmodels.IZelltypVm, viewmodels.ZelltypVm>();
+            RegistriereDienste();
 
             #region GeneratorVm
-            m_Container.RegisterType<contracts.models.IGeneratorM, models.GeneratorM>();
-            // One GeneratorService per container, shared by every consumer that resolves it.
-            m_Container.RegisterType<contracts.services.IGeneratorService, services.GeneratorService>(new ContainerControlledLifetimeManager());
-            m_Container.RegisterType<contracts.viewmodels.IGeneratorVm, viewmodels.GeneratorVm>();
 
             // Each Resolve of the view type builds a new view, so three separate views are stored
             // under three names. They are built now, so any registration they rely on must already
@@ -96,9 +80,6 @@ namespace omron.generator
             #endregion
 
             #region GeneratorOberflaecheVm
-            m_Container.RegisterType<contracts.models.IGeneratorOberflaecheM, models.GeneratorOberflaecheM>();
-            m_Container.RegisterType<contracts.services.IGeneratorOberflaecheService, services.GeneratorOberflaecheService>(new ContainerControlledLifetimeManager());
-            m_Container.RegisterType<contracts.viewmodels.IGeneratorOberflaecheVm, viewmodels.GeneratorOberflaecheVm>();
 
             m_RegionManager.RegisterViewWithRegion("MainRegion", () => m_Container.Resolve<views.GeneratorOberflaecheV>());
             // Navigation resolves targets as object by name, which is why the view is registered
@@ -106,8 +87,6 @@ namespace omron.generator
             m_Container.RegisterType<object, views.GeneratorOberflaecheV>("GeneratorOberflaecheV");
 
             #endregion
-
-            m_Container.RegisterType<contracts.localization.ITranslationManager, localization.TranslationManager>();
 
             // <<<
 
@@ -117,6 +96,35 @@ namespace omron.generator
             // Published last, after every registration, so subscribers can resolve all types of
             // this module; the event carries no payload.
             eventAggregator.GetEvent<contracts.events.GeneratorInitEvent>().Publish(null);
+        }
+
+        /// <summary>
+        /// Modelle, Dienste und ViewModels des Moduls (ohne WPF-Views); Initialize ruft es auf, bevor
+        /// die Views gebaut werden.
+        /// </summary>
+        internal void RegistriereDienste()
+        {
+            // >>> ViewModels
+
+            m_Container.RegisterType<contracts.viewmodels.ICosPhiArtVm, viewmodels.CosPhiArtVm>();
+
+            // PvModul
+
+            m_Container.RegisterType<contracts.models.IHerstellerM, models.HerstellerM>();
+            m_Container.RegisterType<contracts.viewmodels.IHerstellerVm, viewmodels.HerstellerVm>();
+
+            m_Container.RegisterType<contracts.models.IPvModulM, models.PvModulM>();
+            m_Container.RegisterType<contracts.viewmodels.IPvModulVm, viewmodels.PvModulVm>();
+            m_Container.RegisterType<contracts.viewmodels.IZelltypVm, viewmodels.ZelltypVm>();
+
+            m_Container.RegisterType<contracts.models.IGeneratorM, models.GeneratorM>();
+            // One GeneratorService per container, shared by every consumer that resolves it.
+            m_Container.RegisterType<contracts.services.IGeneratorService, services.GeneratorService>(new ContainerControlledLifetimeManager());
+            m_Container.RegisterType<contracts.viewmodels.IGeneratorVm, viewmodels.GeneratorVm>();
+            m_Container.RegisterType<contracts.models.IGeneratorOberflaecheM, models.GeneratorOberflaecheM>();
+            m_Container.RegisterType<contracts.services.IGeneratorOberflaecheService, services.GeneratorOberflaecheService>(new ContainerControlledLifetimeManager());
+            m_Container.RegisterType<contracts.viewmodels.IGeneratorOberflaecheVm, viewmodels.GeneratorOberflaecheVm>();
+            m_Container.RegisterType<contracts.localization.ITranslationManager, localization.TranslationManager>();
         }
     }
 }

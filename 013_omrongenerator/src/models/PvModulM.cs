@@ -260,8 +260,7 @@ namespace omron.generator.models
 
             p_Reader.ReadStartElement(p_Enclosure);
 
-            // The loop runs until an end tag with the wrapper's name, even one of a nested
-            // element, and leaves the reader on that end tag.
+            // The loop runs until the wrapper's end tag, which is then consumed.
             while (p_Reader.LocalName != p_Enclosure || p_Reader.NodeType != XmlNodeType.EndElement)
             {
                 // Whitespace, text and comments between fields are stepped over one node at a
@@ -355,14 +354,13 @@ namespace omron.generator.models
                             this.MaxSystemspannungV = p_Reader.ReadElementContentAsDouble();
                             break;
                         default:
-                            // Read only steps into an unknown element and does not skip its
-                            // subtree, so child elements inside it are matched by this switch as
-                            // if they were fields.
-                            p_Reader.Read();
+                            // An unknown element is skipped with its subtree.
+                            p_Reader.Skip();
                             break;
                     }
                 }
             }
+            p_Reader.ReadEndElement();
         }
 
         /// <summary>

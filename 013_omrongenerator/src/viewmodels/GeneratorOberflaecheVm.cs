@@ -33,7 +33,7 @@ namespace omron.generator.viewmodels
     /// selections, formats model values for binding, and announces every user change on the event
     /// aggregator. Most values are written back to the project only when ProjektSpeichern runs.
     /// </summary>
-    public class GeneratorOberflaecheVm : Microsoft.Practices.Prism.ViewModel.NotificationObject, IGeneratorOberflaecheVm
+    public class GeneratorOberflaecheVm : Microsoft.Practices.Prism.ViewModel.NotificationObject, IGeneratorOberflaecheVm, INavigationAware
     {
         private readonly IGeneratorOberflaecheService m_DataService;
         private readonly IEventAggregator m_EventAggregator;
@@ -722,9 +722,7 @@ namespace omron.generator.viewmodels
             set
             {
                 double val;
-                // This overload parses with the current culture, not the UI culture used by the
-                // other numeric setters.
-                if (!double.TryParse(value, out val))
+                if (!double.TryParse(value, System.Globalization.NumberStyles.Number, System.Threading.Thread.CurrentThread.CurrentUICulture.NumberFormat, out val))
                     return;
                 if (Math.Abs(m_Model.LeistungsverhaeltnisMin - val) > double.Epsilon)
                 {
@@ -741,7 +739,7 @@ namespace omron.generator.viewmodels
             set
             {
                 double val;
-                if (!double.TryParse(value, out val))
+                if (!double.TryParse(value, System.Globalization.NumberStyles.Number, System.Threading.Thread.CurrentThread.CurrentUICulture.NumberFormat, out val))
                     return;
                 if (Math.Abs(m_Model.LeistungsverhaeltnisMax - val) > double.Epsilon)
                 {

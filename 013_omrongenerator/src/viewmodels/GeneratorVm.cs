@@ -11,7 +11,6 @@ using System.Windows.Media;
 using Microsoft.Practices.Prism.Commands;
 using Microsoft.Practices.Prism.Events;
 using Microsoft.Practices.Prism.ViewModel;
-using omron.common;
 using omron.contracts.antwort;
 using omron.contracts.data;
 using omron.contracts.enums;
@@ -110,7 +109,7 @@ namespace omron.generator.viewmodels
         {
             // Rebuilds both lists from the reloaded database and keeps the previous maker and
             // module selected where the same Id or ArtNr still exists.
-            using (CustomCursor.DoWaitCursor)
+            using (omron.common.CustomCursor.DoWaitCursor)
             {
                 IAntwortObjekt<ObservableCollection<IHerstellerM>> antwortModelHersteller;
                 ObservableCollection<IHerstellerVm> viewModelHersteller;
@@ -575,10 +574,9 @@ namespace omron.generator.viewmodels
 
             set
             {
-                m_Model.Neigung = Convert.ToDouble(value);
-                // The image position comes from the tilt as text; a tilt with a fractional part
-                // makes Int32.Parse throw.
-                ModulbilderListe.MoveCurrentToPosition(Int32.Parse(m_Model.Neigung.ToString(CultureInfo.CurrentUICulture.NumberFormat)));
+                m_Model.Neigung = Convert.ToDouble(value, CultureInfo.InvariantCulture);
+                // The image position is the tilt rounded to whole degrees.
+                ModulbilderListe.MoveCurrentToPosition((Int32)Math.Round(m_Model.Neigung));
                 RaisePropertyChanged(() => Neigung);
                 OnGeneratorChanged();
             }
@@ -589,7 +587,7 @@ namespace omron.generator.viewmodels
             get { return m_Model.Ausrichtung.ToString(CultureInfo.InvariantCulture); }
             set
             {
-                m_Model.Ausrichtung = Convert.ToDouble(value);
+                m_Model.Ausrichtung = Convert.ToDouble(value, CultureInfo.InvariantCulture);
                 RaisePropertyChanged(() => Ausrichtung);
                 OnGeneratorChanged();
             }

@@ -121,7 +121,7 @@ namespace omron.generator.viewmodels
                 double l_Wert;
                 if (double.TryParse(value, NumberStyles.Number, Thread.CurrentThread.CurrentUICulture.NumberFormat, out l_Wert))
                 {
-                    m_Model.Wirkungsgrad = l_Wert;
+                    m_Model.Wirkungsgrad = l_Wert / 100.0;
                 }
                 RaisePropertyChanged(() => Wirkungsgrad);
             }
@@ -374,8 +374,7 @@ namespace omron.generator.viewmodels
         /// <param name="p_PvModulM"></param>
         public void SetzeModel(IPvModulM p_PvModulM)
         {
-            // Fields are copied into the existing instance so references from GetModel stay valid;
-            // the two temperature coefficients are not copied and keep their previous values.
+            // Fields are copied into the existing instance so references from GetModel stay valid.
             m_Model.ArtNr = p_PvModulM.ArtNr;
             m_Model.Hersteller = p_PvModulM.Hersteller;
             m_Model.Name = p_PvModulM.Name;
@@ -391,6 +390,15 @@ namespace omron.generator.viewmodels
             m_Model.Hoehe = p_PvModulM.Hoehe;
             m_Model.Breite = p_PvModulM.Breite;
             m_Model.Tiefe = p_PvModulM.Tiefe;
+            m_Model.TkLeerlaufspannungMvProK = p_PvModulM.TkLeerlaufspannungMvProK;
+            m_Model.TkKurzschlussstromMaProK = p_PvModulM.TkKurzschlussstromMaProK;
+            m_Model.MppSpannungStcInitialV = p_PvModulM.MppSpannungStcInitialV;
+            m_Model.MppStromStcInitialA = p_PvModulM.MppStromStcInitialA;
+            m_Model.LeerlaufspannungInititalV = p_PvModulM.LeerlaufspannungInititalV;
+            m_Model.KurzschlussstromStcInitialA = p_PvModulM.KurzschlussstromStcInitialA;
+            m_Model.TkLeerlaufspannungInitialMvProK = p_PvModulM.TkLeerlaufspannungInitialMvProK;
+            m_Model.TkKurzschlussstromInitialMaProK = p_PvModulM.TkKurzschlussstromInitialMaProK;
+            m_Model.MaxSystemspannungV = p_PvModulM.MaxSystemspannungV;
             // A single refresh after all fields are copied, so bindings never read a half-updated
             // module.
             RaisePropertyChanged(string.Empty);

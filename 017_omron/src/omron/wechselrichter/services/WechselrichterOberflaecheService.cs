@@ -27,6 +27,7 @@ namespace omron.wechselrichter.services
         private readonly IAntwortHelperService m_AntwortHelperService;
         private readonly IVerwaltungsService m_VerwaltungsService;
         private ObservableCollection<IWechselrichterFilterVm> m_WrFilter;
+        private string m_WrFilterStandortId;
         private IWechselrichterFilterVm m_WechselrichterFilterVm;
 
         #endregion
@@ -122,11 +123,12 @@ namespace omron.wechselrichter.services
  
         public ObservableCollection<IWechselrichterFilterVm> LadeWechselrichterFilter(string p_StandortId)
         {
-            // The list is built only on the first call. Later calls return it whatever site id
-            // they pass. An empty result is cached too, so a failed load is not retried.
-            if (m_WrFilter == null)
+            // The list is built once per site id; a call with another site builds it anew. An
+            // empty result is cached too, so a failed load is not retried for the same site.
+            if (m_WrFilter == null || m_WrFilterStandortId != p_StandortId)
             {
                 m_WrFilter = new ObservableCollection<IWechselrichterFilterVm>();
+                m_WrFilterStandortId = p_StandortId;
 
                 IAntwortObjekt<ObservableCollection<IWechselrichterVm>> antwortWechselrichter = GetWechselrichter(p_StandortId);
 

@@ -1,8 +1,6 @@
 using System.Windows;
 using System.Windows.Controls;
-using omron.contracts.constants;
 using omron.contracts.viewmodels;
-using omron.wechselrichter.helper;
 using Galnelio.Common.Message;
 using Galnelio.Typ;
 
