@@ -19,6 +19,9 @@ Public Class PrintEngine
         RightTop = 6
         RightMiddle = 7
         RightBottom = 8
+        ' Kurzformen für Text, der oben im Rechteck beginnt (omron.druck)
+        Left = LeftTop
+        Center = CenterTop
     End Enum
 
     Public Const MM_PER_INCH As Single = 25.4F

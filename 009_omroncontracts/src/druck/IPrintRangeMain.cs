@@ -14,21 +14,6 @@ namespace omron.contracts.druck
         Boolean PrintErtragVorgabe { get; set; }
 
         /// <summary>
-        /// true while content remains for further pages.
-        /// </summary>
-        bool hasMorePages();
-        Boolean Landscape();
-        /// <summary>
-        /// Margins in millimetres, passed by ref so the range can change them.
-        /// </summary>
-        void Border(ref float r_borderLeft_mm, ref float r_borderTop_mm, ref float r_borderRight_mm, ref float r_borderBottom_mm);
-        bool print();
-        /// <summary>
-        /// Resets paging state so printing can start over.
-        /// </summary>
-        void reset();
-
-        /// <summary>
         /// Allow* reports whether the data for that section exists to print.
         /// </summary>
         Boolean AllowProjektdatenDrucken();

@@ -18,6 +18,8 @@ using System.Globalization;
 using System.Threading;
 using Kombination = Galnelio.Auslegung.Kombination;
 using PrintResource = omron.druck.resources.PrintEngine;
+using PrintEngine = omron.druck.engine.PrintEngine;
+using PrintRange = Galnelio.Druck.PrintRange;
 
 namespace omron.druck.ranges
 {
@@ -91,6 +93,11 @@ namespace omron.druck.ranges
         #endregion
 
         #region Properties
+
+        /// <summary>
+        /// Die Engine, die diesen Bereich druckt (addPrintRange bindet ihn an sie), mit Schriften und Tabellen.
+        /// </summary>
+        private new PrintEngine PrintEngine { get { return (PrintEngine)base.PrintEngine; } }
 
         public bool PrintProjektdatenVorgabe { get; set; }
         public bool PrintGeneratordatenVorgabe { get; set; }
@@ -494,13 +501,13 @@ namespace omron.druck.ranges
                 IAntwortObjekt<IPvModulM> pvModul = m_GeneratorService.GetPvModul(teilgenerator.PvModulSolSArtNr);
                 IAntwortObjekt<IHerstellerM> hersteller = m_GeneratorService.GetHersteller(teilgenerator.PvModulHersteller);
 
-                // When a lookup fails the method returns false without changing any state, so the
-                // section stays pending.
+                // When a lookup fails this sub-array is left out, so the section still comes to an
+                // end.
                 if (m_GeneratorStandort == null ||
                     !pvModul.Erfolgreich ||
                     !hersteller.Erfolgreich)
                 {
-                    return false;
+                    continue;
                 }
 
                 // Überschrift für die Tabelle
@@ -617,9 +624,9 @@ namespace omron.druck.ranges
                 IAntwortObjekt<IErtrag> ertragVerschaltung = m_ErgebnisOberflaecheService.HasErtrag() ? m_ErgebnisOberflaecheService.GetErtag() : m_ErgebnisOberflaecheService.CalcErtrag();
                 if (ertragVerschaltung.Erfolgreich)
                 {
-                    // Yields are indexed the same way as the wiring list, with i.
-                    pv.SpezifischerErtrag = ertragVerschaltung.Daten.VerschaltungsErtraege[i].Ertrag;
-                    pv.PerformanceRatioProzent = ertragVerschaltung.Daten.VerschaltungsErtraege[i].PerformanceRatio;
+                    // Each copy of a wiring has its yield, carrying the wiring's index in this list.
+                    pv.SpezifischerErtrag = ertragVerschaltung.Daten.VerschaltungsErtraege.First(p_Ve => p_Ve.Index == i).Ertrag;
+                    pv.PerformanceRatioProzent = ertragVerschaltung.Daten.VerschaltungsErtraege.First(p_Ve => p_Ve.Index == i).PerformanceRatio;
                 }
 
                 string title = String.Format("{0} {1} = {2} x {3}", PrintRangeVerschaltung.AuslegungVerschaltung,
@@ -851,8 +858,8 @@ namespace omron.druck.ranges
         {
             // Pixels divided by dots per millimetre (dpi / 25.4) give millimetres. For example,
             // 310 px at 96 dpi is about 82 mm.
-            float pImageWidth = p_Image.Width / (p_Image.VerticalResolution / 25.4f);
-            float pImageHeight = p_Image.Height / (p_Image.HorizontalResolution / 25.4f);
+            float pImageWidth = p_Image.Width / (p_Image.HorizontalResolution / 25.4f);
+            float pImageHeight = p_Image.Height / (p_Image.VerticalResolution / 25.4f);
 
             // Überschrift für die Tabelle
             string title = String.Format("{0} {1}", PrintRangeVerschaltung.MPPT, p_Mppt);
@@ -928,7 +935,7 @@ namespace omron.druck.ranges
                              };
 
                 // The revenue row is added only for this one category id.
-                if (m_Standort.Item1.KategorieId.Equals("10004"))
+                if (m_Standort != null && m_Standort.Item1.KategorieId.Equals("10004"))
                 {
                     fields.Add(PrintRangeErtrag.UmsatzGesamt, String.Format("{0} {1}", m_Ertrag.Gesamtumsatz.ToString("F2", Thread.CurrentThread.CurrentUICulture.NumberFormat), PrintResource.Euro));
                 }
@@ -1044,7 +1051,8 @@ namespace omron.druck.ranges
 
                 // Max() throws when the inverter has no MPP trackers, because the list is then
                 // empty.
-                pv.MppSpannungMax = pv.MpptListe.Select(p_M => p_M.StrangSpannungM10).Max();
+                // The highest MPP voltage of a string is reached at the minimum module temperature.
+                pv.MppSpannungMax = pv.MpptListe.Select(p_M => (double)p_M.Modul.getUmpp_V((decimal)gs.ModultemperaturMin, 1000, false) * p_M.AnzahlModuleProStrang).Max();
                 pv.DcStromMax = pv.MpptListe.Select(p_M => p_M.MaxGeneratorStrom).Max();
                 pv.SystemSpannungMax = Math.Min(systemSpannungMax, (double)p_Verschaltung.Wechselrichter.UdcMax_V);
                 pv.Leistungsverhaeltnis = p_Verschaltung.getLeistungsverhaeltnis_prozent(true, true, gs.CosPhi);

@@ -22,8 +22,8 @@ using Galnelio.Auslegung.Kombination;
 using Galnelio.Auslegung.MehrereDaecher;
 using Galnelio.Auslegung.MehrereDaecher.UebergabeParameter;
 using Galnelio.Auslegung.Module;
-using Galnelio.Auslegung.Module.Filter;
-using Galnelio.Auslegung.Module.Suche;
+using static Galnelio.Auslegung.Module.Filter;
+using static Galnelio.Auslegung.Module.Suche;
 using Galnelio.Auslegung.UebergabeParameter;
 using Galnelio.Interface.Artikel;
 using Galnelio.Interface.Elektrik;
@@ -116,9 +116,9 @@ namespace omron.ergebnis.services
 
         /// <summary>
         /// Returns null when nothing changed since the last run, so callers must keep their current
-        /// result then. If the search finds nothing, a default layout is returned without being
-        /// handed to the results view or having its yield computed. Both paths clear the flag, so
-        /// later calls return null until the next change event.
+        /// result then. If the search finds nothing, a default layout is returned. Either result is
+        /// handed to the results view and its yield computed by the caller. Both paths clear the
+        /// flag, so later calls return null until the next change event.
         /// </summary>
         public DataList StarteAuslegung()
         {
@@ -127,7 +127,7 @@ namespace omron.ergebnis.services
                 return null;
             }
             var g_getKombinationen = GetUebergabeParameter_MehrereDaecher();
-            var g_MehrereDaecher = ModHochskallieren.getKombinationen(g_getKombinationen);
+            var g_MehrereDaecher = Galnelio.Auslegung.MehrereDaecher.ModHochskallieren.getKombinationen(g_getKombinationen);
             // Clears the stored design before the new result is applied, also when the search
             // fails.
             m_VerwaltungsService.SpeicherAuslegung(null);
@@ -145,41 +145,13 @@ namespace omron.ergebnis.services
                     if (g_Teilgeneratoren.Select(g => g.Value).ToList().Sum(g => g.Modul.DcNennleistungW * g.Modulanzahl) / 1000d >
                         6.0)
                     {
-                        // Message and brush are built and published on the UI thread, since a
-                        // SolidColorBrush belongs to the thread that creates it.
-                        if (Application.Current.Dispatcher.CheckAccess())
-                        {
-                            var g_Nachricht = new Tuple<string, System.Resources.ResourceManager, System.Windows.Media.Brush>(
-                                    "Meldung_Denmark6kWExceeded", Resources.ResourceManager,
-                                    new System.Windows.Media.SolidColorBrush(TextColors.Error));
-
-                            m_EventAggregator.GetEvent<ShowUebersichtNachricht>().Publish(g_Nachricht);
-                        }
-                        else
-                        {
-                            // Invoke blocks until the message is published, so the design
-                            // continues only afterwards.
-                            Application.Current.Dispatcher.Invoke(new Action(() =>
-                                    {
-                                        var g_Nachricht = new Tuple<string, System.Resources.ResourceManager, System.Windows.Media.Brush>(
-                                                "Meldung_Denmark6kWExceeded", Resources.ResourceManager,
-                                                new System.Windows.Media.SolidColorBrush(TextColors.Error));
-
-                                        m_EventAggregator.GetEvent<ShowUebersichtNachricht>().Publish(g_Nachricht);
-                                    }));
-                        }
+                        ZeigeDenmarkMeldung();
                     }
                 }
 
-                // The result reaches the view before the yield is computed and before completion
-                // is announced.
-                m_ErgebnisOberflaecheService.SetVerschaltungsErgebnis(g_MehrereDaecher);
-                m_ErgebnisOberflaecheService.CalcErtrag();
-              
+                // The caller (ErgebnisOberflaecheVm) hands the result to the results view,
+                // computes its yield and announces completion on the UI thread.
                 m_AuslegungNeuBerechnenNotwendig = false;
-
-               
-                m_EventAggregator.GetEvent<AuslegungAbgeschlossenEvent>().Publish(g_MehrereDaecher);
             }
             else
             {
@@ -215,6 +187,37 @@ namespace omron.ergebnis.services
                 m_AuslegungNeuBerechnenNotwendig = false;
             }
             return g_MehrereDaecher;
+        }
+
+        /// <summary>
+        /// Publishes the Denmark 6 kW message (WPF brush and dispatcher, kept out of
+        /// StarteAuslegung so the design itself needs no WPF).
+        /// </summary>
+        private void ZeigeDenmarkMeldung()
+        {
+            // Message and brush are built and published on the UI thread, since a
+            // SolidColorBrush belongs to the thread that creates it.
+            if (Application.Current.Dispatcher.CheckAccess())
+            {
+                var g_Nachricht = new Tuple<string, System.Resources.ResourceManager, System.Windows.Media.Brush>(
+                        "Meldung_Denmark6kWExceeded", Resources.ResourceManager,
+                        new System.Windows.Media.SolidColorBrush(TextColors.Error));
+
+                m_EventAggregator.GetEvent<ShowUebersichtNachricht>().Publish(g_Nachricht);
+            }
+            else
+            {
+                // Invoke blocks until the message is published, so the design
+                // continues only afterwards.
+                Application.Current.Dispatcher.Invoke(new Action(() =>
+                        {
+                            var g_Nachricht = new Tuple<string, System.Resources.ResourceManager, System.Windows.Media.Brush>(
+                                    "Meldung_Denmark6kWExceeded", Resources.ResourceManager,
+                                    new System.Windows.Media.SolidColorBrush(TextColors.Error));
+
+                            m_EventAggregator.GetEvent<ShowUebersichtNachricht>().Publish(g_Nachricht);
+                        }));
+            }
         }
 
         private void SchreibeDebugDatei(string p_Text, string p_Name)
@@ -260,7 +263,7 @@ namespace omron.ergebnis.services
                     m_ModulverteilerBevorzugen = true,
                     m_StringsNurPrinzipiellAufAnschlussklemmenVerteilen = true,
                     m_ZweiStufigeModulverteilerZulaessig = false,
-                    m_bgWorker = g_BGWorker,
+                    m_AuslegungCancel = new AuslegungCancel(),
                     m_getFreischalter = null,
                     m_getModulverteiler = null,
                     m_getStrangkoppelleitungen = null,
@@ -268,10 +271,10 @@ namespace omron.ergebnis.services
                     m_listeVonFreischaltern = null,
                     m_listeVonStrangkoppelleitung = null,
                     m_maxLeistungsverhaeltinss_prozent = g_Standort.LeistungsverhaeltnisMax,
-                    m_maxTemperaturFuerMpp_grad = g_Standort.ModultemperaturMax,
                     m_maxTemperatur_grad = g_Standort.ModultemperaturMax,
                     m_minLeistungsverhaeltinss_prozent = g_Standort.LeistungsverhaeltnisMin,
-                    m_minTemperatur_grad = g_Standort.ModultemperaturMin,
+                    m_minTemperatur_gradFuerMpp = g_Standort.ModultemperaturMin,
+                    m_minTemperatur_gradFuerLeerlauf = g_Standort.ModultemperaturMin,
                     m_MaxAnzahlErgebnisse = 5000,
                     m_MaxAnzahlGleicherModulanzahlenInFlacherTabelle = 1,
                     m_MaxAnzahlWechselrichterDesZweitenTypes = 5,
@@ -279,10 +282,11 @@ namespace omron.ergebnis.services
                     m_MaximaleSchwelleFuerEinPhasigeEinspeisung = 13.86,
                     m_PhasenSchieflastACseitigignorieren = !g_Standort.PhasenschieflastBeachten,
                     m_SymmetrischeEinspeisungErforderlich = false,
-                    m_VorFilterOption = VerschaltungsVorfilter.None,
+                    m_VorFilterOption = VerschaltungsVorfilter.KeinFilter,
                     m_WechselrichterHerstellerNichtMischen = false,
                     m_maximaleDifferenzZwischenLeistungsverhaeltnissen_prozent = 20.0,
                     m_ListeDachInfo = GetDachinfoListe(),
+                    m_VerschiebungsFaktor = g_Standort.CosPhi,
                     m_wieVieleLeistungsverhaeltinsseSchlechter = 10,
                 };
             // Replaces the null from the initializer with a value of 1 per inverter article
@@ -330,7 +334,7 @@ namespace omron.ergebnis.services
                 m_Wechselrichter = GetWechselrichter(),
                 m_ZweiStufigeModulverteilerZulaessig = false,
                 m_ZweiteChanceZumFindenVonPereferieGeraete = false,
-                m_bgWorker = g_BGWorker,
+                m_AuslegungCancel = new AuslegungCancel(),
                 m_getFreischalter = null,
                 m_getModulverteiler = null,
                 m_getStrangkoppelleitungen = null,
@@ -338,10 +342,10 @@ namespace omron.ergebnis.services
                 m_listeVonFreischaltern = null,
                 m_listeVonStrangkoppelleitung = null,
                 m_maxLeistungsverhaeltinss_prozent = g_Standort.LeistungsverhaeltnisMax,
-                m_maxTemperaturFuerMpp_grad = g_Standort.ModultemperaturMax,
                 m_maxTemperatur_grad = g_Standort.ModultemperaturMax,
                 m_minLeistungsverhaeltinss_prozent = g_Standort.LeistungsverhaeltnisMin,
-                m_minTemperatur_grad = g_Standort.ModultemperaturMin,
+                m_minTemperatur_gradFuerMpp = g_Standort.ModultemperaturMin,
+                m_minTemperatur_gradFuerLeerlauf = g_Standort.ModultemperaturMin,
                 m_schreibeDebugstringTechnischMoeglicheVerschaltungan = true,
                 m_schreibeDebugstringVerschaltungenMitZubehoer = true
             };
@@ -389,10 +393,10 @@ namespace omron.ergebnis.services
         /// Single-roof parameters without a background worker. Count, orientation, tilt and module
         /// come from the arguments, everything else from the current site.
         /// </summary>
-        private Galnelio.Auslegung.UebergabeParameter.UebergabeParameter_getVerschaltungen GetUebergabeParameter(int p_Anzahl, double p_Ausrichtung, double p_Neigung, IPVModul p_PvModul)
+        private UebergabeParameter_getVerschaltungen GetUebergabeParameter(int p_Anzahl, double p_Ausrichtung, double p_Neigung, IPVModul p_PvModul)
         {
             var g_Standort = m_VerwaltungsService.LadeGeneratorStandort();
-            var g_UebergabeParameter = new Galnelio.Auslegung.UebergabeParameter.UebergabeParameter_getVerschaltungen
+            var g_UebergabeParameter = new UebergabeParameter_getVerschaltungen
                 {
                     m_AbWievielStringsProASKModulverteilerNotwendig = null,
                     m_AuselgungsVariante = null,
@@ -411,7 +415,7 @@ namespace omron.ergebnis.services
                     m_Wechselrichter = GetWechselrichter(),
                     m_ZweiStufigeModulverteilerZulaessig = false,
                     m_ZweiteChanceZumFindenVonPereferieGeraete = false,
-                    m_bgWorker = null,
+                    m_AuslegungCancel = new AuslegungCancel(),
                     m_getFreischalter = null,
                     m_getModulverteiler = null,
                     m_getStrangkoppelleitungen = null,
@@ -419,16 +423,12 @@ namespace omron.ergebnis.services
                     m_listeVonFreischaltern = null,
                     m_listeVonStrangkoppelleitung = null,
                     m_maxLeistungsverhaeltinss_prozent = g_Standort.LeistungsverhaeltnisMax,
-                    m_maxTemperaturFuerMpp_grad = g_Standort.ModultemperaturMax,
                     m_maxTemperatur_grad = g_Standort.ModultemperaturMax,
                     m_minLeistungsverhaeltinss_prozent = g_Standort.LeistungsverhaeltnisMin,
-                    m_minTemperatur_grad = g_Standort.ModultemperaturMin,
+                    m_minTemperatur_gradFuerMpp = g_Standort.ModultemperaturMin,
+                    m_minTemperatur_gradFuerLeerlauf = g_Standort.ModultemperaturMin,
                     m_schreibeDebugstringTechnischMoeglicheVerschaltungan = true,
                     m_schreibeDebugstringVerschaltungenMitZubehoer = true,
-                    m_Ausrichtung = p_Ausrichtung,
-                    m_Neigung = p_Neigung,
-                    m_PVModul = p_PvModul,
-                    m_anz = p_Anzahl,
                 };
             return g_UebergabeParameter;
         }
@@ -478,9 +478,10 @@ namespace omron.ergebnis.services
             var g_AntwortObjekt = m_ErgebnisOberflaecheService.CalcErtrag();
             if (g_AntwortObjekt.Erfolgreich)
             {
-                // VerschaltungsNummer is 1-based: number 1 reads entry 0.
-                g_Neu.Jahresertrag = g_AntwortObjekt.Daten.VerschaltungsErtraege[p_VerschaltungM.VerschaltungsNummer - 1].Ertrag;
-                g_Neu.PerformanceRation = g_AntwortObjekt.Daten.VerschaltungsErtraege[p_VerschaltungM.VerschaltungsNummer - 1].PerformanceRatio;
+                // The entries carry the index of their wiring in the combination.
+                var g_Index = GetKombination().getKombination(0).getVerschaltungen(false).IndexOf(p_VerschaltungM.Verschaltung);
+                g_Neu.Jahresertrag = g_AntwortObjekt.Daten.VerschaltungsErtraege.First(p_Ve => p_Ve.Index == g_Index).Ertrag;
+                g_Neu.PerformanceRation = g_AntwortObjekt.Daten.VerschaltungsErtraege.First(p_Ve => p_Ve.Index == g_Index).PerformanceRatio;
             }
             // The tracker list is rebuilt from the computed wiring, one entry per tracker, so it
             // reflects what the library made of the input.
@@ -521,12 +522,15 @@ namespace omron.ergebnis.services
             {
                 return;
             }
-            // A wiring used n times is treated as n consecutive entries from g_Index, and all of
-            // them are replaced. Example: index 2 with count 3 replaces entries 2, 3 and 4.
-            var g_VerschaltungAnzahl = GetKombination().getKombination(0).m_listVerschaltungenWieOft[g_Index];
-            for (var g_Z = g_Index; g_Z < g_Index + g_VerschaltungAnzahl; g_Z++)
+            // Every entry equal to the old wiring is replaced: after gruppieren() the entries folded
+            // into this row need not be adjacent (A, B, A gives counts 2, 1, 0).
+            var g_Verschaltungen = GetKombination().getKombination(0).getVerschaltungen(false);
+            for (var g_Z = g_Index; g_Z < g_Verschaltungen.Count; g_Z++)
             {
-                GetKombination().getKombination(0).setVerschaltung(g_Z, p_VerschaltungM.Verschaltung);
+                if (g_Verschaltungen[g_Z].Equals(p_VerschaltungM.VerschaltungAlt))
+                {
+                    GetKombination().getKombination(0).setVerschaltung(g_Z, p_VerschaltungM.Verschaltung);
+                }
             }
 
             // Internal wirings are numbered from 1. The loop stops at the first one with zero

@@ -17,7 +17,6 @@ using omron.contracts.models;
 using omron.common;
 using omron.contracts.services;
 using Galnelio.Common;
-using Galnelio.Common.Base;
 using Galnelio.Interface;
 using Galnelio.Interface.Artikel;
 using Galnelio.Interface.Elektrik;
@@ -357,7 +356,7 @@ namespace omron.ergebnis.services
             }
             catch (Exception ex)
             {
-                m_AntwortHelperService.GetAntwortObjekt<Image>(ex, Microsoft.Practices.Prism.Logging.Category.Warn);
+                tempReturn = m_AntwortHelperService.GetAntwortObjekt<Image>(ex, Microsoft.Practices.Prism.Logging.Category.Warn);
             }
 
             return tempReturn;
@@ -395,11 +394,11 @@ namespace omron.ergebnis.services
             model.TemperaturMax = values.Item2;
 
             PVModulDaten L_ModulDaten = new PVModulDaten();
-            L_ModulDaten.m_Breite_m = Convert.ToDouble(p_Modul.Breite_mm);
+            L_ModulDaten.m_Breite_m = Convert.ToDouble(p_Modul.Breite_mm) / 1000;
             L_ModulDaten.m_Celltechnology = Celltechnology.mono;
             L_ModulDaten.m_Impp_A = Convert.ToDouble(p_Modul.Impp_A);
             L_ModulDaten.m_Isc_A = Convert.ToDouble(p_Modul.Isc_A);
-            L_ModulDaten.m_Laenge_m = Convert.ToDouble(p_Modul.Laenge_mm);
+            L_ModulDaten.m_Laenge_m = Convert.ToDouble(p_Modul.Laenge_mm) / 1000;
             L_ModulDaten.m_TK_Impp_AproK = Convert.ToDouble(p_Modul.TK_Impp_AproK);
             L_ModulDaten.m_TK_Umpp_VproK = Convert.ToDouble(p_Modul.TK_Umpp_VproK);
             L_ModulDaten.m_Umpp_V = Convert.ToDouble(p_Modul.Umpp_V);
@@ -507,12 +506,12 @@ namespace omron.ergebnis.services
                     {
                         int kl = Int32.MinValue;
                         int kl2 = Int32.MaxValue;
-                        foreach (Anschlussklemme.Data anschlussKlemme in v.ArrAnschlussklemmen.getAnschlussklemmen())
+                        foreach (Galnelio.Auslegung.Anschlussklemme.Data anschlussKlemme in v.ArrAnschlussklemmen.getAnschlussklemmen())
                         {
-                            if (anschlussKlemme != null && anschlussKlemme.AnzModuleProString > kl)
-                                kl = anschlussKlemme.AnzModuleProString;
-                            if (anschlussKlemme != null && anschlussKlemme.AnzModuleProString < kl2)
-                                kl2 = anschlussKlemme.AnzModuleProString;
+                            if (anschlussKlemme != null && anschlussKlemme.AnzahlModuleProString > kl)
+                                kl = anschlussKlemme.AnzahlModuleProString;
+                            if (anschlussKlemme != null && anschlussKlemme.AnzahlModuleProString < kl2)
+                                kl2 = anschlussKlemme.AnzahlModuleProString;
                         }
 
                         if (gr < (kl - kl2))
@@ -610,19 +609,19 @@ namespace omron.ergebnis.services
                         if (this.m_WetsynErgebnisse.Count(p_Kvp => p_Kvp.Key.Item1 == L_Ausrichtung && p_Kvp.Key.Item2 == L_Neigung) == 0)
                         {
                             IHaeufigkeitenUebergabe L_HaeufigkeitenUebergabe = this.m_UnityContainer.Resolve<IHaeufigkeitenUebergabe>();
-                            L_HaeufigkeitenUebergabe.Parameter = this.m_UnityContainer.Resolve<Galnelio.WetterdatenSynthese.Interface.Haeufigkeiten.IParameter>();
-                            L_HaeufigkeitenUebergabe.Rohdaten = this.m_UnityContainer.Resolve<IRohdaten>();
-                            L_HaeufigkeitenUebergabe.Parameter.Albedo = 0.2;
-                            L_HaeufigkeitenUebergabe.Parameter.Ausrichtung = L_Teilgenerator.Ausrichtung;
-                            L_HaeufigkeitenUebergabe.Parameter.HoeheUeberNormalNull = L_RohdatenM.Daten.HNN;
-                            L_HaeufigkeitenUebergabe.Parameter.MaximaleEinstrahlung = 1230;
-                            L_HaeufigkeitenUebergabe.Parameter.Neigung = L_Teilgenerator.Neigung;
+                            L_HaeufigkeitenUebergabe.HaeufigkeitenParameter = this.m_UnityContainer.Resolve<Galnelio.WetterdatenSynthese.Interface.Haeufigkeiten.IHaeufigkeitenParameter>();
+                            L_HaeufigkeitenUebergabe.Rohdaten = this.m_UnityContainer.Resolve<Galnelio.WetterdatenSynthese.Interface.IRohdaten>();
+                            L_HaeufigkeitenUebergabe.HaeufigkeitenParameter.Albedo = 0.2;
+                            L_HaeufigkeitenUebergabe.HaeufigkeitenParameter.Ausrichtung = L_Teilgenerator.Ausrichtung;
+                            L_HaeufigkeitenUebergabe.HaeufigkeitenParameter.HoeheUeberNormalNull = L_RohdatenM.Daten.HNN;
+                            L_HaeufigkeitenUebergabe.HaeufigkeitenParameter.MaximaleEinstrahlung = 1230;
+                            L_HaeufigkeitenUebergabe.HaeufigkeitenParameter.Neigung = L_Teilgenerator.Neigung;
                             // These strings are parsed with the current culture, and the Parse
                             // calls throw on non-numeric text.
-                            L_HaeufigkeitenUebergabe.Parameter.Temperaturzone = Int32.Parse(L_RohdatenM.Daten.Temperaturzone);
-                            L_HaeufigkeitenUebergabe.Parameter.Truebungszone = new Galnelio.WetterdatenSynthese.Truebungszone(Int32.Parse(L_RohdatenM.Daten.Truebungszone));
-                            L_HaeufigkeitenUebergabe.Parameter.Zeitzone = Double.Parse(L_RohdatenM.Daten.Zeitzone);
-                            L_HaeufigkeitenUebergabe.Parameter.Zufallszahleninitialisierung = 1;
+                            L_HaeufigkeitenUebergabe.HaeufigkeitenParameter.Temperaturzone = Int32.Parse(L_RohdatenM.Daten.Temperaturzone);
+                            L_HaeufigkeitenUebergabe.HaeufigkeitenParameter.Truebungszone = new Galnelio.WetterdatenSynthese.Truebungszone(Int32.Parse(L_RohdatenM.Daten.Truebungszone));
+                            L_HaeufigkeitenUebergabe.HaeufigkeitenParameter.Zeitzone = Double.Parse(L_RohdatenM.Daten.Zeitzone);
+                            L_HaeufigkeitenUebergabe.HaeufigkeitenParameter.Zufallszahleninitialisierung = 1;
                             L_HaeufigkeitenUebergabe.Rohdaten.Breitengrad = L_RohdatenM.Daten.Breitengrad;
                             L_HaeufigkeitenUebergabe.Rohdaten.Einstrahlungsdaten = L_RohdatenM.Daten.Einstrahlungen.Select(p_Kvp => p_Kvp.Value * einstrahlungsFaktor).ToArray();
                             L_HaeufigkeitenUebergabe.Rohdaten.Laengengrad = L_RohdatenM.Daten.Laengengrad;
@@ -636,8 +635,8 @@ namespace omron.ergebnis.services
                             // Einstrahlungshaeufigkeit and Temperatur from there. The empty arrays
                             // above are its contents until the service sets them.
                             L_Wetsynservice.Inject(L_HaeufigkeitenRueckgabe);
-                            L_Wetsynservice.CalcEinstrahlung(L_HaeufigkeitenUebergabe, Galnelio.WetterdatenSynthese.enums.EinstrahlungsdatenAufloesung.Tale,
-                                                             Galnelio.WetterdatenSynthese.enums.EinstrahlungsdatenDarstellung.gesamt);
+                            L_Wetsynservice.CalcEinstrahlung(L_HaeufigkeitenUebergabe, Galnelio.WetterdatenSynthese.enums.EinstrahlungsdatenAufloesung.Stunden,
+                                                             Galnelio.WetterdatenSynthese.enums.EinstrahlungsdatenDarstellung.Haeufigkeit);
 
                             if (!this.m_WetsynErgebnisse.ContainsKey(new Tuple<int, int>(L_Ausrichtung, L_Neigung)))
                             {
@@ -804,7 +803,7 @@ namespace omron.ergebnis.services
                         {
                             IVerschaltungsErtrag L_Ve = m_UnityContainer.Resolve<IVerschaltungsErtrag>();
 
-                            L_Ve.Index = iVerschaltung + i;
+                            L_Ve.Index = iVerschaltung;
 
                             L_Ve.Ertrag = L_ErtragExemplar.Sum();
 

@@ -131,24 +131,24 @@ namespace omron.ergebnis.services
                 uebergabe.Rohdaten.Laengengrad = antwortRohdaten.Daten.Laengengrad;
                 uebergabe.Rohdaten.Einstrahlungsdaten = antwortRohdaten.Daten.Einstrahlungen.Select(p_E => p_E.Value).ToArray();
                 uebergabe.Rohdaten.Temperaturwerte = antwortRohdaten.Daten.Temperaturen.Select(p_T => p_T.Value).ToArray();
-                uebergabe.Parameter.Ausrichtung = parameter.Value.Ausrichtung;
-                uebergabe.Parameter.HoeheUeberNormalNull = antwortRohdaten.Daten.HNN;
+                uebergabe.HaeufigkeitenParameter.Ausrichtung = parameter.Value.Ausrichtung;
+                uebergabe.HaeufigkeitenParameter.HoeheUeberNormalNull = antwortRohdaten.Daten.HNN;
                 // Throws if the irradiance series is empty. The cast truncates, so a peak of 987.6
                 // becomes 987.
-                uebergabe.Parameter.MaximaleEinstrahlung = (int)antwortRohdaten.Daten.Einstrahlungen.Max(p_E => p_E.Value);
-                uebergabe.Parameter.Neigung = parameter.Value.Neigung;
+                uebergabe.HaeufigkeitenParameter.MaximaleEinstrahlung = (int)antwortRohdaten.Daten.Einstrahlungen.Max(p_E => p_E.Value);
+                uebergabe.HaeufigkeitenParameter.Neigung = parameter.Value.Neigung;
 
                 int zone;
                 // An unparsable zone leaves the field as the resolved instance set it. The same
                 // variable is reused for the Truebungszone parse below.
                 if (int.TryParse(antwortRohdaten.Daten.Temperaturzone, out zone))
                 {
-                    uebergabe.Parameter.Temperaturzone = zone;
+                    uebergabe.HaeufigkeitenParameter.Temperaturzone = zone;
                 }
 
                 if (int.TryParse(antwortRohdaten.Daten.Truebungszone, out zone))
                 {
-                    uebergabe.Parameter.Truebungszone = new Galnelio.WetterdatenSynthese.Truebungszone(zone);
+                    uebergabe.HaeufigkeitenParameter.Truebungszone = new Galnelio.WetterdatenSynthese.Truebungszone(zone);
                 }
 
                 double zeitzone;
@@ -156,7 +156,7 @@ namespace omron.ergebnis.services
                 // example, "-1" becomes -1.0.
                 if (double.TryParse(antwortRohdaten.Daten.Zeitzone, out zeitzone))
                 {
-                    uebergabe.Parameter.Zeitzone = zeitzone;
+                    uebergabe.HaeufigkeitenParameter.Zeitzone = zeitzone;
                 }
 
                 p_UebergabeParams[parameter.Key] = uebergabe;

@@ -60,9 +60,8 @@ namespace omron.ergebnis.viewmodels
             }
             set
             {
-                // The setter stores the given value as it stands while the getter divides by 1000,
-                // so a value read and written back ends up 1000 times smaller.
-                m_Model.PvLeistungGesamt = Convert.ToDouble(value);
+                // The text is in kilowatts like the getter's; the model holds watts.
+                m_Model.PvLeistungGesamt = Convert.ToDouble(value) * 1000;
                 RaisePropertyChanged(() => PvLeistungGesamt);
             }
         }
@@ -75,7 +74,7 @@ namespace omron.ergebnis.viewmodels
             }
             set
             {
-                m_Model.ScheinleistungGesamt = Convert.ToDouble(value);
+                m_Model.ScheinleistungGesamt = Convert.ToDouble(value) * 1000;
                 RaisePropertyChanged(() => ScheinleistungGesamt);
             }
         }
@@ -88,7 +87,7 @@ namespace omron.ergebnis.viewmodels
             }
             set
             {
-                m_Model.AcLeistungGesamt = Convert.ToDouble(value);
+                m_Model.AcLeistungGesamt = Convert.ToDouble(value) * 1000;
                 RaisePropertyChanged(() => AcLeistungGesamt);
             }
         }

@@ -17,6 +17,8 @@ using omron.ergebnis.localization;
 using Galnelio.Artikel;
 using Galnelio.Auslegung;
 using Galnelio.Common.Data;
+using CultureInfo = System.Globalization.CultureInfo;
+using Container = Galnelio.Common.Data.Container;
 
 namespace omron.ergebnis.viewmodels
 {
@@ -85,7 +87,7 @@ namespace omron.ergebnis.viewmodels
                 double umppMaxDouble;
                 // The decimal is formatted and parsed back in the same culture to get a double; on
                 // failure the limit is 0.
-                if (Double.TryParse(umppMaxDecimal.ToString(CultureInfo.CurrentUICulture), out umppMaxDouble))
+                if (Double.TryParse(umppMaxDecimal.ToString(CultureInfo.CurrentCulture), out umppMaxDouble))
                 {
                     mppt.UmppMax = umppMaxDouble;
                 }
@@ -96,7 +98,7 @@ namespace omron.ergebnis.viewmodels
 
                 decimal umppMinDecimal = p_Verschaltung.Wechselrichter.UmppMin_V;
                 double umppMinDouble;
-                if (Double.TryParse(umppMinDecimal.ToString(CultureInfo.CurrentUICulture), out umppMinDouble))
+                if (Double.TryParse(umppMinDecimal.ToString(CultureInfo.CurrentCulture), out umppMinDouble))
                 {
                     mppt.UmppMin = umppMinDouble;
                 }
@@ -105,10 +107,9 @@ namespace omron.ergebnis.viewmodels
                     mppt.UmppMin = 0;
                 }
 
-                // Only the current limit of input 0 is read, for every tracker alike.
-                decimal idcMaxDecimal = p_Verschaltung.Wechselrichter.getIdcMax_A(0);
+                decimal idcMaxDecimal = p_Verschaltung.Wechselrichter.getIdcMax_A(i);
                 double idcMaxDouble;
-                if (Double.TryParse(idcMaxDecimal.ToString(CultureInfo.CurrentUICulture),out idcMaxDouble))
+                if (Double.TryParse(idcMaxDecimal.ToString(CultureInfo.CurrentCulture),out idcMaxDouble))
                 {
                     mppt.IdcMax = idcMaxDouble;   
                 }
@@ -119,7 +120,7 @@ namespace omron.ergebnis.viewmodels
 
                 decimal udcMaxDecimal = p_Verschaltung.Wechselrichter.UdcMax_V;
                 double udcMaxDouble;
-                if (Double.TryParse(udcMaxDecimal.ToString(CultureInfo.CurrentUICulture), out udcMaxDouble))
+                if (Double.TryParse(udcMaxDecimal.ToString(CultureInfo.CurrentCulture), out udcMaxDouble))
                 {
                     mppt.UdcMax = udcMaxDouble;
                 }

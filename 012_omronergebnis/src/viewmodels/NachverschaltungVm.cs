@@ -1,6 +1,7 @@
 namespace omron.ergebnis.viewmodels
 {
   using System.Collections.ObjectModel;
+  using System.Linq;
   using System.Windows;
   using omron.contracts.data;
   using omron.contracts.events;
@@ -136,14 +137,14 @@ namespace omron.ergebnis.viewmodels
 
               l_VerschaltungM.MpptListe = new ObservableCollection<IMpptEingabeM>();
 
-              // A stored yield is reused, otherwise it is calculated. VerschaltungsErtraege is
-              // read with the same l_Index. On failure, yield and ratio keep the model's values.
+              // A stored yield is reused, otherwise it is calculated. The entries carry the index
+              // of their wiring (l_Index). On failure, yield and ratio keep the model's values.
               var l_Ertrag = m_ErgebnisOberflaecheService.HasErtrag() ? m_ErgebnisOberflaecheService.GetErtag() : m_ErgebnisOberflaecheService.CalcErtrag();
 
               if (l_Ertrag.Erfolgreich)
               {
-                l_VerschaltungM.Jahresertrag = l_Ertrag.Daten.VerschaltungsErtraege[l_Index].Ertrag;
-                l_VerschaltungM.PerformanceRation = l_Ertrag.Daten.VerschaltungsErtraege[l_Index].PerformanceRatio;
+                l_VerschaltungM.Jahresertrag = l_Ertrag.Daten.VerschaltungsErtraege.First(p_Ve => p_Ve.Index == l_Index).Ertrag;
+                l_VerschaltungM.PerformanceRation = l_Ertrag.Daten.VerschaltungsErtraege.First(p_Ve => p_Ve.Index == l_Index).PerformanceRatio;
               }
 
 

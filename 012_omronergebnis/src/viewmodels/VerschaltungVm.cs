@@ -1,6 +1,7 @@
 namespace omron.ergebnis.viewmodels
 {
   using System.Collections.ObjectModel;
+  using System.Linq;
   using System.Globalization;
   using System.Threading;
   using System.Windows;
@@ -102,8 +103,10 @@ namespace omron.ergebnis.viewmodels
         var l_Ertrag = m_ErgebnisOberflaecheService.CalcErtrag(l_Kombination.getKombination(0));
         if (l_Ertrag.Erfolgreich)
         {
-          l_Verschaltung.Jahresertrag = l_Ertrag.Daten.VerschaltungsErtraege[l_Verschaltung.VerschaltungsNummer].Ertrag;
-          l_Verschaltung.PerformanceRation = l_Ertrag.Daten.VerschaltungsErtraege[l_Verschaltung.VerschaltungsNummer].PerformanceRatio;
+          // The entries carry the index of their wiring in the combination.
+          int l_Index = l_Kombination.getKombination(0).getVerschaltungen(false).IndexOf(l_Verschaltung.Verschaltung);
+          l_Verschaltung.Jahresertrag = l_Ertrag.Daten.VerschaltungsErtraege.First(p_Ve => p_Ve.Index == l_Index).Ertrag;
+          l_Verschaltung.PerformanceRation = l_Ertrag.Daten.VerschaltungsErtraege.First(p_Ve => p_Ve.Index == l_Index).PerformanceRatio;
         }
 
         // Erzeugt die View
