@@ -1,3 +1,5 @@
+using omron.contracts.localization;
+
 namespace omron.verwaltung.localization
 {
     /// <summary>

@@ -2,9 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
-using omron.contracts.localization;
 
-namespace omron.verwaltung.localization
+namespace omron.contracts.localization
 {
     /// <summary>
     /// Gemeinsamer Teil der TranslationManager der Module: jedes Modul leitet seinen eigenen
