@@ -107,10 +107,13 @@ namespace omron.verwaltung.Tests
             var container = Starte(ordner);
             var geaendert = new List<int>();
             container.Resolve<IEventAggregator>().GetEvent<GeneratorChangedEvent>().Subscribe(p_T => geaendert.Add(p_T.Item1));
+            var titel = new List<string>();
+            container.Resolve<IEventAggregator>().GetEvent<ProjektnameChangedEvent>().Subscribe(titel.Add);
             var service = container.Resolve<IVerwaltungsService>();
             service.OeffneProjekt(datei);
 
             Assert.Equal("Halle 4", service.LadeProjektnamen());
+            Assert.Equal(new[] { "halle.pvp" }, titel);
             Assert.Equal("501", service.LadeStandort());
             Assert.Equal(12, service.LadeTeilgenerator(2).Modulanzahl);
             Assert.Equal(new[] { "WR-1", "WR-2" }, service.LadeWechselrichter().Select(p_W => p_W.Artikelnummer));

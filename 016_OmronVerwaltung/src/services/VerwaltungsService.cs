@@ -379,6 +379,7 @@ namespace omron.verwaltung.services
                     // The file name is taken only once the project has loaded, so a failed open
                     // never makes the next save overwrite that file.
                     m_AktuellerFilename = datei;
+                    m_EventAggregator.GetEvent<ProjektnameChangedEvent>().Publish(m_AktuellerFilename.Name);
                     // The snapshot is taken right after loading, so a freshly opened project
                     // counts as unchanged.
                     CopyProjekt();
