@@ -27,6 +27,20 @@ namespace omron.update
 
         public void Initialize()
         {
+            RegistriereDienste();
+            m_Container.RegisterType<UpdateV>();
+            m_Container.RegisterType<ProxyV>();
+            m_Container.RegisterType<UpdateContainerV>();
+            // Navigation (UpdateContainerVm) löst die Ansicht über ihren Namen auf.
+            m_Container.RegisterType<object, UpdateV>("UpdateV");
+            m_Container.RegisterType<object, ProxyV>("ProxyV");
+        }
+
+        /// <summary>
+        /// Dienste, Modelle und ViewModels (ohne die Ansichten, die WPF brauchen).
+        /// </summary>
+        internal void RegistriereDienste()
+        {
             TranslationManager.Instance.TranslationProvider = new TranslationProvider("omron.update.localization.Resources",
                                                                                       Assembly.GetExecutingAssembly());
 
@@ -37,12 +51,6 @@ namespace omron.update
             m_Container.RegisterType<IUpdateVm, UpdateVm>();
             m_Container.RegisterType<IProxyVm, ProxyVm>();
             m_Container.RegisterType<IUpdateContainerVm, UpdateContainerVm>();
-            m_Container.RegisterType<UpdateV>();
-            m_Container.RegisterType<ProxyV>();
-            m_Container.RegisterType<UpdateContainerV>();
-            // Navigation (UpdateContainerVm) löst die Ansicht über ihren Namen auf.
-            m_Container.RegisterType<object, UpdateV>("UpdateV");
-            m_Container.RegisterType<object, ProxyV>("ProxyV");
         }
     }
 }

@@ -57,6 +57,10 @@ namespace omron.update.services {
 
         private BackgroundWorker m_ProgrammWorker;
         private WebClient m_ProgrammClient;
+
+        // in diesem Dialog fertig heruntergeladen
+        private bool m_DbGeladen;
+        private bool m_ProgrammGeladen;
         #endregion
 
         #region Eigenschaften
@@ -103,7 +107,11 @@ namespace omron.update.services {
             m_UpdateOpen = false;
             RegionManager.SetRegionManager(p_UpdateV, null);
             RegionManager.UpdateRegions();
+            UpdateUebernehmen();
+        }
 
+        // laufende Downloads abbrechen, fertig geladene Updates übernehmen
+        internal void UpdateUebernehmen() {
             var dbAbgebrochen = false;
             var programmAbgebrochen = false;
             var dbUpdatePath = GetTempUpdatePath("DB");
@@ -119,8 +127,14 @@ namespace omron.update.services {
                 while (m_ProgrammClient.IsBusy) ;
             }
 
-            if (m_UpdateModel.UpdateDatenbank && !dbAbgebrochen) {
-                DatenbankenUebernehmen(dbUpdatePath);
+            if (m_UpdateModel.UpdateDatenbank && !dbAbgebrochen && m_DbGeladen) {
+                // heruntergeladene Datenbanken übernehmen
+                if (Directory.Exists(dbUpdatePath)) {
+                    foreach (var file in Directory.GetFiles(dbUpdatePath)) {
+                        var fileInfo = new FileInfo(file);
+                        fileInfo.CopyTo(Path.Combine(getDBPath(), fileInfo.Name), true);
+                    }
+                }
                 using (CustomCursor.DoWaitCursor) {
                     var verwaltungsService = m_Container.Resolve<IVerwaltungsService>();
                     verwaltungsService.DatenbankenNeuladen();
@@ -130,7 +144,10 @@ namespace omron.update.services {
                 }
             }
 
-            if (m_UpdateModel.UpdateProgramm && !programmAbgebrochen) {
+            var updateProgramm = m_UpdateModel.UpdateProgramm && !programmAbgebrochen && m_ProgrammGeladen;
+            m_UpdateModel = m_Container.Resolve<IUpdateM>();
+            m_DbGeladen = m_ProgrammGeladen = false;
+            if (updateProgramm) {
                 var setupPath = Path.Combine(getAppDataPath(), "update", "setup.exe");
                 if (!File.Exists(setupPath)) return;
                 var result = MessageBox.Show(Resources.Update_ProgrammUpdateInstallieren, Resources.Update_ProgrammUpdateInstallierenTitel, MessageBoxButton.YesNo, MessageBoxImage.Question);
@@ -156,17 +173,6 @@ namespace omron.update.services {
                         }
                     };
                     timer.Start();
-                }
-            }
-            m_UpdateModel = m_Container.Resolve<IUpdateM>();
-        }
-
-        // heruntergeladene Datenbanken übernehmen
-        internal void DatenbankenUebernehmen(string dbUpdatePath) {
-            if (Directory.Exists(dbUpdatePath)) {
-                foreach (var file in Directory.GetFiles(dbUpdatePath)) {
-                    var fileInfo = new FileInfo(file);
-                    fileInfo.CopyTo(Path.Combine(getDBPath(), fileInfo.Name), true);
                 }
             }
         }
@@ -216,7 +222,11 @@ namespace omron.update.services {
                 this.m_UpdateModel.CanUpdateProgramm = false;
                 return;
             }
+            ProgrammupdatePruefen();
+        }
 
+        // Programmupdate beim Server abfragen (nach der Verbindungsprüfung)
+        internal void ProgrammupdatePruefen() {
             var url = getCompleteHTTPString("setup_version.txt");
             if (string.IsNullOrEmpty(url)) {
                 this.m_UpdateModel.CanUpdateProgramm = false;
@@ -257,7 +267,11 @@ namespace omron.update.services {
                 m_UpdateModel.CanUpdateDatenbank = false;
                 return;
             }
+            DatenbankupdatePruefen();
+        }
 
+        // Datenbankupdates beim Server abfragen (nach der Verbindungsprüfung)
+        internal void DatenbankupdatePruefen() {
             //Alle Datenbanken im Benutzerverzeichnis
             var url = getCompleteHTTPString("download.txt", p_Folder: C_ORDNERDATENBANKEN);
             if (string.IsNullOrEmpty(url)) {
@@ -374,8 +388,7 @@ namespace omron.update.services {
                 var returnvalue = InternetGetConnectedState(out Description, 0);
                 return returnvalue;
             } catch {
-                // ohne wininet.dll (nicht Windows): verbunden über einen eingestellten Proxy oder ein aktives Netzwerk
-                return (m_ProxyModel != null && m_ProxyModel.UseProxy) || NetworkInterface.GetIsNetworkAvailable();
+                return false;
             }
         }
 
@@ -529,7 +542,7 @@ namespace omron.update.services {
 
             //pruefen, ob Ordner upload existiert ansonsten neu erstellen
             var uploadPath = Path.Combine(getAppDataPath(), "update", "setup.exe");
-            uploadPath = createPathUnderAppdata(uploadPath);
+            uploadPath = createPathUnderAppdata(Path.GetDirectoryName(uploadPath));
             if (m_ProgrammWorker.CancellationPending) {
                 p_E.Cancel = true; return;
             }
@@ -560,8 +573,7 @@ namespace omron.update.services {
             if (string.IsNullOrEmpty(url))
                 return;
             var uploadPath = Path.Combine(getAppDataPath(), "update", "setup.exe");
-            uploadPath = createPathUnderAppdata(uploadPath);
-            if (string.IsNullOrEmpty(uploadPath)) return;
+            if (string.IsNullOrEmpty(createPathUnderAppdata(Path.GetDirectoryName(uploadPath)))) return;
 
             m_EventAggregator.GetEvent<UpdateStatusChangeEvent>().Publish(new Tuple<UpdateKategorie, bool, string, bool>(UpdateKategorie.Programm, true, "setup.exe", false));
 
@@ -676,6 +688,7 @@ namespace omron.update.services {
             if (!string.IsNullOrEmpty(update)) {
                 m_Updates[UpdateKategorie.Datenbank].RemoveAt(0);
             } else {
+                m_DbGeladen = true;
                 m_EventAggregator.GetEvent<UpdateStatusChangeEvent>().Publish(new Tuple<UpdateKategorie, bool, string, bool>(UpdateKategorie.Datenbank, false, string.Empty, false));
                 m_DbClient.Dispose();
                 return;
@@ -698,6 +711,7 @@ namespace omron.update.services {
         private void datenbank_DownloadFileCompleted(object sender, AsyncCompletedEventArgs e) {
             if (e.Cancelled) return;
             bool hasError = e.Error != null;
+            if (hasError) File.Delete(Path.Combine(GetTempUpdatePath("DB"), e.UserState.ToString()));
             m_EventAggregator.GetEvent<UpdateStatusChangeEvent>().Publish(new Tuple<UpdateKategorie, bool, string, bool>(UpdateKategorie.Datenbank, false, e.UserState.ToString(), hasError));
             downloadDatenbankUpdate();
         }
@@ -712,6 +726,7 @@ namespace omron.update.services {
 
         private void programm_DownloadFileCompleted(object sender, AsyncCompletedEventArgs e) {
             bool hasError = e.Error != null;
+            m_ProgrammGeladen = !hasError && !e.Cancelled;
             m_EventAggregator.GetEvent<UpdateStatusChangeEvent>().Publish(new Tuple<UpdateKategorie, bool, string, bool>(UpdateKategorie.Programm, false, e.UserState.ToString(), hasError));
             m_EventAggregator.GetEvent<UpdateStatusChangeEvent>().Publish(new Tuple<UpdateKategorie, bool, string, bool>(UpdateKategorie.Programm, false, string.Empty, false));
             if (sender is WebClient)
