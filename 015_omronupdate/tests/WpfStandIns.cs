@@ -1,8 +1,8 @@
 // Nur für die Tests unter Mono, das weder PresentationCore noch PresentationFramework hat: die Typen, die UpdateService,
 // die ViewModels und der Dialogdienst (016) laden, stehen hier unter ihren WPF-Namen; UpdateTests leitet die Suche nach
 // beiden Assemblies auf diese Assembly um (wie die Tests von 013; stubs/PresentationCore.Mono hat kein ImageSource, das
-// IModalDialogService nennt). Es läuft keine Anwendung (Current bleibt null); MessageBox merkt sich nur die Titel, der
-// Wartecursor wird nur gemerkt.
+// IModalDialogService nennt). Es läuft keine Anwendung (Current bleibt null); MessageBox merkt sich die Titel und gibt
+// die vorgegebene Antwort (ohne Vorgabe None, wie ein geschlossenes Fenster), der Wartecursor wird nur gemerkt.
 using System.Collections.Generic;
 
 namespace System.Windows
@@ -27,10 +27,11 @@ namespace System.Windows
     public static class MessageBox
     {
         public static readonly List<string> Titel = new List<string>();
+        public static MessageBoxResult Antwort = MessageBoxResult.None;
         public static MessageBoxResult Show(string p_Text, string p_Titel, MessageBoxButton p_Knoepfe, MessageBoxImage p_Bild)
         {
             lock (Titel) Titel.Add(p_Titel);
-            return MessageBoxResult.None;
+            return Antwort;
         }
     }
 }

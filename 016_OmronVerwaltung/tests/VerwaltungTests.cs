@@ -4,11 +4,10 @@ using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Xml;
 using System.Xml.Linq;
-using System.Xml.Schema;
-using System.Xml.Serialization;
+using System.Windows;
 using Galnelio.Auslegung.Kombination;
+using Microsoft.Win32;
 using Microsoft.Practices.Prism.Events;
 using Microsoft.Practices.Prism.Regions;
 using Microsoft.Practices.Unity;
@@ -20,12 +19,20 @@ using omron.contracts.viewmodels;
 using omron.generator.models;
 using omron.verwaltung.data;
 using omron.verwaltung.localization;
+using omron.wechselrichter.models;
 using Xunit;
 
 namespace omron.verwaltung.Tests
 {
     public class VerwaltungTests
     {
+        static VerwaltungTests()
+        {
+            // Mono hat kein PresentationCore/-Framework: MessageBox und Speichern-Dialog liefert diese Assembly.
+            AppDomain.CurrentDomain.AssemblyResolve += (p_S, p_E) =>
+                p_E.Name.StartsWith("PresentationCore,") || p_E.Name.StartsWith("PresentationFramework,") ? typeof(VerwaltungTests).Assembly : null;
+        }
+
         // Ein Programmstart: Prism-Dienste, das PV-Modul-Modell (013) und die Registrierungen des Moduls,
         // %APPDATA% in einem eigenen Ordner (die mitgelieferten Datenbanken werden dort angelegt).
         private static IUnityContainer Starte(string p_AppData)
@@ -54,47 +61,80 @@ namespace omron.verwaltung.Tests
                                   LeerlaufspannungStcV = 37.5, KurzschlussstromStcA = 8.9, TkLeerlaufspannungMvProK = -120, Hoehe = 1650, Breite = 990, Tiefe = 40, MaxSystemspannungV = 1000 };
         }
 
-        // Ein Projekt mit Dateinamen (leer gespeichert und geöffnet), dann über den Dienst zwei Dächer, zwei
-        // Wechselrichter, Name, Standort und eine (leere) Auslegung gesetzt und gespeichert.
+        // Ein Projekt über den Dienst: zwei Dächer, zwei Wechselrichter, Name, Standort und eine (leere) Auslegung,
+        // dann "Speichern unter", der Dialog antwortet mit p_Datei.
         private static IVerwaltungsService SpeichereProjekt(IUnityContainer p_Container, string p_Datei)
         {
-            p_Container.Resolve<IFileAccessService>().Serialize(p_Container.Resolve<IProjekt>(), p_Datei);
             var service = p_Container.Resolve<IVerwaltungsService>();
-            service.OeffneProjekt(p_Datei);
             service.SpeichereProjektnamen("Halle 4");
             service.SpeichereStandort("501");
             service.SpeicherTeilgenerator(1, "A", "PV-A60M-320", 20, 30, 180, Modul("PV-A60M-320", "A 320"));
             service.SpeicherTeilgenerator(2, "Eigen", "E-1", 12, 15, 90, Modul("E-1", "Eigen 250"));
-            service.SpeichereWechselrichter(new List<IWechselrichterM> { new WechselrichterM { Artikelnummer = "WR-1" }, new WechselrichterM { Artikelnummer = "WR-2" } });
+            service.SpeichereWechselrichter(new List<IWechselrichterM> { new WechselrichterM { Name = "WR 1", Artikelnummer = "WR-1" }, new WechselrichterM { Name = "WR 2", Artikelnummer = "WR-2" } });
             service.SpeicherAuslegung(new Data());
-            Assert.True(service.SpeichereProjekt());
+            SaveFileDialog.Auswahl = p_Datei;
+            Assert.True(service.SpeichereProjektUnter());
             return service;
         }
 
-        // V1: das neue Projekt, wie Unity es dem Dienst gibt (NeuesProjekt selbst fragt per MessageBox, WPF).
+        private static List<string> Projektnamen(IUnityContainer p_Container)
+        {
+            var namen = new List<string>();
+            p_Container.Resolve<IEventAggregator>().GetEvent<ProjektnameChangedEvent>().Subscribe(namen.Add);
+            return namen;
+        }
+
+        // V1: ein neues Projekt fragt nach dem Speichern des geänderten; Abbrechen behält es, Nein verwirft es
+        // (die Datei bleibt), das neue ist leer und meldet einen leeren Namen.
         [Fact]
         public void V1_NeuesProjekt()
         {
-            var service = Starte(NeuerOrdner()).Resolve<IVerwaltungsService>();
+            string ordner = NeuerOrdner();
+            string datei = Path.Combine(ordner, "halle.pvp");
+            var container = Starte(ordner);
+            var service = SpeichereProjekt(container, datei);
+            service.SpeichereProjektnamen("Halle 5");
+            var namen = Projektnamen(container);
+            MessageBox.Titel.Clear();
 
+            MessageBox.Antwort = MessageBoxResult.Cancel;
+            service.NeuesProjekt();
+            Assert.Equal("Halle 5", service.LadeProjektnamen());
+            Assert.Empty(namen);
+
+            MessageBox.Antwort = MessageBoxResult.No;
+            service.NeuesProjekt();
+            Assert.Equal(new[] { Resources.ProjektSpeichernTitel, Resources.ProjektSpeichernTitel }, MessageBox.Titel);
+            Assert.Equal(new[] { string.Empty }, namen);
             Assert.Equal(string.Empty, service.LadeProjektnamen());
             Assert.Equal("141", service.LadeStandort());
             Assert.Empty(service.GetTeilgeneratoren());
             Assert.Empty(service.LadeWechselrichter());
+            Assert.Contains("Halle 4", File.ReadAllText(datei));
         }
 
+        // V2: "Speichern unter" schlägt den Projektnamen vor, schreibt die gewählte Datei und meldet ihren Namen;
+        // ein abgebrochener Dialog schreibt und meldet nichts.
         [Fact]
-        public void V2_SpeichernAlsXml()
+        public void V2_SpeichernUnter()
         {
             string ordner = NeuerOrdner();
             string datei = Path.Combine(ordner, "halle.pvp");
-            SpeichereProjekt(Starte(ordner), datei);
+            var container = Starte(ordner);
+            var namen = Projektnamen(container);
+            var service = SpeichereProjekt(container, datei);
 
+            Assert.Equal("Halle 4.pvp", SaveFileDialog.Vorschlag);
+            Assert.Equal(new[] { "halle.pvp" }, namen);
             XElement projekt = XDocument.Load(datei).Descendants("Projekt").Last();
             Assert.Equal("Halle 4", projekt.Element("Projektdaten").Element("Projektname").Value);
             Assert.Equal(new[] { "1", "2" }, projekt.Descendants("TeilGeneratorListe").Elements("Value").Select(p_V => (string)p_V.Attribute("Key")));
             Assert.Equal("15", projekt.Descendants("Teilgenerator").Last().Element("Neigung").Value);
             Assert.Equal(2, projekt.Element("WechselrichterListe").Elements().Count());
+
+            SaveFileDialog.Auswahl = null;
+            Assert.False(service.SpeichereProjektUnter());
+            Assert.Single(namen);
         }
 
         [Fact]
@@ -123,6 +163,31 @@ namespace omron.verwaltung.Tests
             Assert.Contains(service.GetBenutzerPvModulDatenbank().Daten, p_M => p_M.Name == "Eigen 250");
             Assert.False(container.Resolve<Auslegung>().Loading);
             Assert.NotNull(service.LadeAuslegung());
+        }
+
+        // V4: die Nachfrage, wie das Schließen des Hauptfensters sie stellt (false hält es offen): ein gerade
+        // gespeichertes Projekt fragt nicht, Abbrechen hält offen, Ja speichert in die Datei des Projekts; bei einem
+        // nie gespeicherten Projekt hält ein abgebrochener Dialog "Speichern unter" offen.
+        [Fact]
+        public void V4_NachfrageBeimBeenden()
+        {
+            string ordner = NeuerOrdner();
+            string datei = Path.Combine(ordner, "halle.pvp");
+            var service = SpeichereProjekt(Starte(ordner), datei);
+            MessageBox.Titel.Clear();
+            MessageBox.Antwort = MessageBoxResult.Cancel;
+            Assert.True(service.SpeichernNachfrage());
+            Assert.Empty(MessageBox.Titel);
+
+            service.SpeichereProjektnamen("Halle 5");
+            Assert.False(service.SpeichernNachfrage());
+            MessageBox.Antwort = MessageBoxResult.Yes;
+            Assert.True(service.SpeichernNachfrage());
+            Assert.Contains("Halle 5", File.ReadAllText(datei));
+
+            SaveFileDialog.Auswahl = null;
+            Assert.False(Starte(NeuerOrdner()).Resolve<IVerwaltungsService>().SpeichernNachfrage());
+            Assert.Equal(3, MessageBox.Titel.Count);
         }
 
         [Fact]
@@ -240,20 +305,6 @@ namespace omron.verwaltung.Tests
             Directory.CreateDirectory(datei);
             Assert.False(service.SpeichereProjekt());
         }
-    }
-
-    // Stand-in fuer das Wechselrichter-Modell (017 hat noch keines): nur die Artikelnummer geht in die Datei.
-    public class WechselrichterM : IWechselrichterM
-    {
-        public bool Checked { get; set; } public string Name { get; set; } public string Artikelnummer { get; set; }
-        public double Nennleistung { get; set; } public double WirkungsgradMax { get; set; } public double Nennspannung { get; set; }
-        public double PvGeneratorLeistungMax { get; set; } public double MppSpannungMin { get; set; } public double StartSpannung { get; set; }
-        public double MppSpannungMax { get; set; } public double LeerlaufspannungMax { get; set; } public double DcStromMax { get; set; }
-        public double Einspeisephasen { get; set; } public double WirkungsgradEurop { get; set; } public int Schutzart { get; set; }
-        public bool GalvanischeTrennung { get; set; } public int AnzahlMppt { get; set; } public bool HatDcFreischalter { get; set; }
-        public XmlSchema GetSchema() { return null; }
-        public void ReadXml(XmlReader p_Reader) { Artikelnummer = p_Reader.GetAttribute("Artikelnummer"); p_Reader.Skip(); }
-        public void WriteXml(XmlWriter p_Writer) { p_Writer.WriteAttributeString("Artikelnummer", Artikelnummer); }
     }
 
     // Stand-in fuer den Auslegungsdienst (012): merkt sich nur das Laden.
