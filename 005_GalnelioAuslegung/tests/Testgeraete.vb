@@ -9,6 +9,7 @@ Imports System.Xml.Serialization
 ' Only what the design reads is filled; temperatures follow the linear datasheet coefficients.
 
 Public Class TestWechselrichter
+    Inherits TestArtikel
     Implements IWechselrichter
     Implements ICloneable(Of IWechselrichter)
     Public Function getAnzahlAnschlussklemmen() As Integer Implements IWechselrichter.getAnzahlAnschlussklemmen
@@ -115,35 +116,12 @@ Public Class TestWechselrichter
         End Get
     End Property
 
-    Public Property Artikelnummer As String Implements IArtikel.Artikelnummer
-    Public Property Hersteller As String Implements IArtikel.Hersteller
     Public Property TypText As String
-    Public ReadOnly Property Typ As String Implements IArtikel.Typ
+    Public Overrides ReadOnly Property Typ As String
         Get
             Return TypText
         End Get
     End Property
-    Public Property Einheit As Unit Implements IArtikel.Einheit
-    Public Function gettyp() As Type Implements IArtikel.gettyp
-        Return Me.GetType()
-    End Function
-    Public Function ReadXmlSelect(ByVal p_Reader As XmlReader) As Boolean Implements IObject.ReadXmlSelect
-        Return False
-    End Function
-    Public Function Copy() As Object Implements IObject.Copy
-        Return Me.MemberwiseClone()
-    End Function
-    Public Function GetSchema() As System.Xml.Schema.XmlSchema Implements IXmlSerializable.GetSchema
-        Return Nothing
-    End Function
-    Public Sub ReadXml(ByVal reader As XmlReader) Implements IXmlSerializable.ReadXml
-        reader.ReadStartElement()
-        Artikelnummer = reader.ReadElementString("Artikelnummer")
-        reader.ReadEndElement()
-    End Sub
-    Public Sub WriteXml(ByVal writer As XmlWriter) Implements IXmlSerializable.WriteXml
-        writer.WriteElementString("Artikelnummer", Artikelnummer)
-    End Sub
 
     Public Function Clone() As IWechselrichter Implements ICloneable(Of IWechselrichter).Clone
         Return DirectCast(Me.MemberwiseClone(), IWechselrichter)
@@ -165,6 +143,7 @@ Public Class TestMPPTracker
 End Class
 
 Public Class TestPVModul
+    Inherits TestArtikel
     Implements IPVModul
     Implements ICloneable(Of IPVModul)
     Public Property Zelltechnologie As Galnelio.Typ.Zellen Implements IPVModul.Zelltechnologie
@@ -234,35 +213,12 @@ Public Class TestPVModul
         Return Umpp_V + p_TKFuerBerechnung * (p_temperatur_C - 25D)
     End Function
 
-    Public Property Artikelnummer As String Implements IArtikel.Artikelnummer
-    Public Property Hersteller As String Implements IArtikel.Hersteller
     Public Property TypText As String
-    Public ReadOnly Property Typ As String Implements IArtikel.Typ
+    Public Overrides ReadOnly Property Typ As String
         Get
             Return TypText
         End Get
     End Property
-    Public Property Einheit As Unit Implements IArtikel.Einheit
-    Public Function gettyp() As Type Implements IArtikel.gettyp
-        Return Me.GetType()
-    End Function
-    Public Function ReadXmlSelect(ByVal p_Reader As XmlReader) As Boolean Implements IObject.ReadXmlSelect
-        Return False
-    End Function
-    Public Function Copy() As Object Implements IObject.Copy
-        Return Me.MemberwiseClone()
-    End Function
-    Public Function GetSchema() As System.Xml.Schema.XmlSchema Implements IXmlSerializable.GetSchema
-        Return Nothing
-    End Function
-    Public Sub ReadXml(ByVal reader As XmlReader) Implements IXmlSerializable.ReadXml
-        reader.ReadStartElement()
-        Artikelnummer = reader.ReadElementString("Artikelnummer")
-        reader.ReadEndElement()
-    End Sub
-    Public Sub WriteXml(ByVal writer As XmlWriter) Implements IXmlSerializable.WriteXml
-        writer.WriteElementString("Artikelnummer", Artikelnummer)
-    End Sub
 
     Public Function Clone() As IPVModul Implements ICloneable(Of IPVModul).Clone
         Return DirectCast(Me.MemberwiseClone(), IPVModul)
@@ -271,39 +227,12 @@ End Class
 
 ''' <summary>A plug or socket article; it keeps its article number in the project file.</summary>
 Public Class TestVerbinder
+    Inherits TestArtikel
     Implements IVerbindung
     Public Property DCAnschluss As Galnelio.Typ.Anschluss Implements IVerbindung.DCAnschluss
     Public Property BuchseStecker As Galnelio.Typ.Stecker Implements IVerbindung.BuchseStecker
     Public Property minQuerschnitt_qmm As Single Implements IVerbindung.minQuerschnitt_qmm
     Public Property maxQuerschnitt_qmm As Single Implements IVerbindung.maxQuerschnitt_qmm
-    Public Property Artikelnummer As String Implements IArtikel.Artikelnummer
-    Public Property Hersteller As String Implements IArtikel.Hersteller
-    Public ReadOnly Property Typ As String Implements IArtikel.Typ
-        Get
-            Return Artikelnummer
-        End Get
-    End Property
-    Public Property Einheit As Unit Implements IArtikel.Einheit
-    Public Function gettyp() As Type Implements IArtikel.gettyp
-        Return Me.GetType()
-    End Function
-    Public Function ReadXmlSelect(ByVal p_Reader As XmlReader) As Boolean Implements IObject.ReadXmlSelect
-        Return False
-    End Function
-    Public Function Copy() As Object Implements IObject.Copy
-        Return Me.MemberwiseClone()
-    End Function
-    Public Function GetSchema() As System.Xml.Schema.XmlSchema Implements IXmlSerializable.GetSchema
-        Return Nothing
-    End Function
-    Public Sub ReadXml(ByVal reader As XmlReader) Implements IXmlSerializable.ReadXml
-        reader.ReadStartElement()
-        Artikelnummer = reader.ReadElementString("Artikelnummer")
-        reader.ReadEndElement()
-    End Sub
-    Public Sub WriteXml(ByVal writer As XmlWriter) Implements IXmlSerializable.WriteXml
-        writer.WriteElementString("Artikelnummer", Artikelnummer)
-    End Sub
     Public Overrides Function Equals(ByVal obj As Object) As Boolean
         Return TypeOf obj Is TestVerbinder AndAlso DirectCast(obj, TestVerbinder).Artikelnummer = Artikelnummer
     End Function
@@ -314,6 +243,7 @@ End Class
 
 ''' <summary>A PV storage (battery) with datasheet-like values.</summary>
 Public Class TestSpeicher
+    Inherits TestArtikel
     Implements IPvSpeicher
     Public ReadOnly Property Bezeichnung As String Implements IPvSpeicher.Bezeichnung
         Get
@@ -332,9 +262,19 @@ Public Class TestSpeicher
     Public Property VorladungMoeglich As Boolean Implements IPvSpeicher.VorladungMoeglich
     Public Property Netzparallel As Boolean = True Implements IPvSpeicher.Netzparallel
     Public Property Berechnungssystem As Integer Implements IPvSpeicher.Berechnungssystem
+    Public Overrides Sub ReadXml(ByVal reader As XmlReader)
+        reader.Skip()
+    End Sub
+    Public Overrides Sub WriteXml(ByVal writer As XmlWriter)
+    End Sub
+End Class
+
+''' <summary>The article part all test devices share: article number, maker, type, and the article number in the project file.</summary>
+Public MustInherit Class TestArtikel
+    Implements IArtikel
     Public Property Artikelnummer As String Implements IArtikel.Artikelnummer
     Public Property Hersteller As String Implements IArtikel.Hersteller
-    Public ReadOnly Property Typ As String Implements IArtikel.Typ
+    Public Overridable ReadOnly Property Typ As String Implements IArtikel.Typ
         Get
             Return Artikelnummer
         End Get
@@ -352,9 +292,12 @@ Public Class TestSpeicher
     Public Function GetSchema() As System.Xml.Schema.XmlSchema Implements IXmlSerializable.GetSchema
         Return Nothing
     End Function
-    Public Sub ReadXml(ByVal reader As XmlReader) Implements IXmlSerializable.ReadXml
-        reader.Skip()
+    Public Overridable Sub ReadXml(ByVal reader As XmlReader) Implements IXmlSerializable.ReadXml
+        reader.ReadStartElement()
+        Artikelnummer = reader.ReadElementString("Artikelnummer")
+        reader.ReadEndElement()
     End Sub
-    Public Sub WriteXml(ByVal writer As XmlWriter) Implements IXmlSerializable.WriteXml
+    Public Overridable Sub WriteXml(ByVal writer As XmlWriter) Implements IXmlSerializable.WriteXml
+        writer.WriteElementString("Artikelnummer", Artikelnummer)
     End Sub
 End Class
