@@ -147,6 +147,17 @@ Public Class AuslegungTests
     End Sub
 
     <Fact>
+    Public Sub LeistungsverhaeltnisDerKombinationIstPvLeistungUeberAcBezugsleistung()
+        ' Two strings of 9 x 300 W on a 5000 VA inverter: 5400 W over 5000 VA give 108 %, as the wiring's own ratio.
+        Dim l_Verschaltung As New Verschaltung With {.Wechselrichter = Wechselrichter("WR-5000-1", 1, 5000D), .PVModul = Modul(), .ArrAnschlussklemmen = New Anschlussklemme.DataList}
+        l_Verschaltung.ArrAnschlussklemmen.setAnschlussklemme(2, 0, 9, 1, 0, 0, 30, 0, Modul())
+        l_Verschaltung.ArrAnschlussklemmen.setAnschlussklemme(2, 1, 9, 1, 0, 0, 30, 0, Modul())
+        Dim l_Kombination As New Kombination.Data
+        l_Kombination.addVerschaltung(l_Verschaltung, 1)
+        Assert.Equal(108.0, l_Kombination.getLeistungsverhaeltnis_prozent(False, True), 6)
+    End Sub
+
+    <Fact>
     Public Sub KlemmenOhneZubehoerBelegenJeStrangEineKlemmeDesTrackers()
         Dim l_WR As TestWechselrichter = Wechselrichter("WR-8000-2", 2, 8000D)
         Dim l_Moeglich As New Verschaltung With {.Wechselrichter = l_WR, .PVModul = Modul(), .ArrAnschlussklemmen = New Anschlussklemme.DataList}

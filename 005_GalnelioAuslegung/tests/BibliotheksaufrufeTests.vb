@@ -51,9 +51,9 @@ Public Class BibliotheksaufrufeTests
     Public Sub AkkuauswahlNimmtDenBestenSpeicherDerLeerUndVollWird()
         Dim l_Last As New Lastprofil_Data
         l_Last.setLastgang_W(VerbraucherArt.Sonstige, Tagesgang(3, 500, 500))
-        ' The night needs 6 kWh: 4 and 5 kWh batteries run empty, 10 kWh never does and is too large.
-        Dim l_Akkus As New List(Of IPvSpeicher) From {New TestSpeicher With {.Artikelnummer = "AKKU-4", .Kapatzitaet_Wh = 4000},
-            New TestSpeicher With {.Artikelnummer = "AKKU-10", .Kapatzitaet_Wh = 10000}, New TestSpeicher With {.Artikelnummer = "AKKU-5", .Kapatzitaet_Wh = 5000}}
+        ' The night needs 6 kWh: 4 and 5 kWh batteries run empty, 10 kWh never does and is too large, also when listed first.
+        Dim l_Akkus As New List(Of IPvSpeicher) From {New TestSpeicher With {.Artikelnummer = "AKKU-10", .Kapatzitaet_Wh = 10000},
+            New TestSpeicher With {.Artikelnummer = "AKKU-4", .Kapatzitaet_Wh = 4000}, New TestSpeicher With {.Artikelnummer = "AKKU-5", .Kapatzitaet_Wh = 5000}}
         Dim l_Kombination As New Kombination.Data
         l_Kombination.addVerschaltung(New Verschaltung With {.Wechselrichter = WR("WR-5000", 5000D, 3), .PVModul = AuslegungTests.Modul(), .ArrAnschlussklemmen = New Anschlussklemme.DataList}, 1)
         Dim l_Akku As New Kombination.BerechneAkku(l_Kombination, Tagesgang(3, 3000, 0), l_Akkus, 60, l_Last, 0, 0, False, 0, False)
@@ -61,8 +61,8 @@ Public Class BibliotheksaufrufeTests
 
         Dim l_Ergebnis As Kombination.Data = l_Akku.GetErgebnisAutakieGrad(VerbraucherArt.Sonstige)
         Assert.Equal("AKKU-5", l_Ergebnis.PVSpeicher.Artikelnummer)
-        Assert.InRange(l_Ergebnis.AutakieGrad_Absolut, l_Akku.GetErgebnisListeAkkuSimulation()(0).GetErgebnis.GetAutarkieGrad(VerbraucherArt.Sonstige) + 0.01, 1.0)
-        Assert.Equal({"AKKU-4", "AKKU-10", "AKKU-5"}, l_Akku.GetErgebnisListe(VerbraucherArt.Sonstige).Select(Function(k) k.PVSpeicher.Artikelnummer))
+        Assert.InRange(l_Ergebnis.AutakieGrad_Absolut, l_Akku.GetErgebnisListeAkkuSimulation()(1).GetErgebnis.GetAutarkieGrad(VerbraucherArt.Sonstige) + 0.01, 1.0)
+        Assert.Equal({"AKKU-10", "AKKU-4", "AKKU-5"}, l_Akku.GetErgebnisListe(VerbraucherArt.Sonstige).Select(Function(k) k.PVSpeicher.Artikelnummer))
     End Sub
 
     <Fact>
@@ -107,12 +107,13 @@ Public Class BibliotheksaufrufeTests
 
     <Fact>
     Public Sub EinDachAuslegungSkaliertWechselrichterAufModulanzahl()
+        ' One inverter with one tracker and one with two (whose per-tracker module counts are joined and split again).
         Dim l_WR As TestWechselrichter = AuslegungTests.Wechselrichter("WR-5000-1", 1, 5000D)
         Dim l_Parameter As New UebergabeParameter.UebergabeParameter_getKombinationen With {
-            .m_PVModul = AuslegungTests.Modul(), .m_Wechselrichter = New List(Of IWechselrichter) From {l_WR}, .m_anz = 36, .m_Neigung = 30, .m_Ausrichtung = 0,
+            .m_PVModul = AuslegungTests.Modul(), .m_Wechselrichter = New List(Of IWechselrichter) From {l_WR, AuslegungTests.Wechselrichter("WR-5000-2", 2, 5000D)}, .m_anz = 36, .m_Neigung = 30, .m_Ausrichtung = 0,
             .m_minTemperatur_grad = -10, .m_maxTemperatur_grad = 70, .m_minLeistungsverhaeltinss_prozent = 80, .m_maxLeistungsverhaeltinss_prozent = 120,
             .m_StringsNurPrinzipiellAufAnschlussklemmenVerteilen = True, .m_ModulverteilerBevorzugen = True, .m_MaxAnzahlKnotenpunkteStrangkoppelleitung = -1,
-            .m_AbWievielStringsProASKModulverteilerNotwendig = New Dictionary(Of String, Integer) From {{"WR-5000-1", 1}}}
+            .m_AbWievielStringsProASKModulverteilerNotwendig = New Dictionary(Of String, Integer) From {{"WR-5000-1", 1}, {"WR-5000-2", 1}}}
         Dim l_Ergebnis As Kombination.DataList = Galnelio.Auslegung.Module.ModHochskallieren.getKombinationen(l_Parameter)
 
         Assert.NotEmpty(l_Ergebnis.getKombinationen())

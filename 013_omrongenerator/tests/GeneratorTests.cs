@@ -121,6 +121,8 @@ namespace omron.generator.Tests
             Waehle<IKategorieVm>(seite.LandListe, p_L => p_L.Id == "10131");
             Waehle<IStandortVm>(seite.OrtListe, p_O => p_O.Id == "501");
             Assert.Empty(nachrichten);
+            // Lage und Jahreseinstrahlung des gewählten Orts (Kopenhagen), nicht die des vorigen
+            Assert.Equal(new[] { "55,6800", "12,5700", "1006" }, new[] { seite.Breitengrad, seite.Laengengrad, seite.Einstrahlung });
             Assert.True(seite.DenmarkKp100LOnly && seite.DenmarkKp100LOnlyVisible);
             Assert.Equal("25", seite.LeistungsverhaeltnisMin);
             seite.CosPhi = "0.95";

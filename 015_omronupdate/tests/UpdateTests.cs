@@ -115,6 +115,10 @@ namespace omron.update.Tests
                 container.Resolve<IEventAggregator>().GetEvent<DatenbankNeugeladenEvent>().Subscribe(geladen);
 
                 Assert.Equal("127.0.0.1", container.Resolve<IProxyVm>().ProxyHost);
+                // Ein falscher Port im Dialog, dann Abbrechen: der Dienst behält den eingestellten
+                var abgebrochen = container.Resolve<IProxyVm>();
+                abgebrochen.ProxyPort = "1";
+                abgebrochen.CancelCommand.Execute(null);
                 var vm = OeffneDialog(container, service);
                 Assert.Equal("99.0", vm.ProgrammVersionOnline);
                 Assert.Equal("3", vm.DatenbankenInstalliert);

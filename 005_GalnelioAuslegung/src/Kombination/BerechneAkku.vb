@@ -24,7 +24,7 @@ Namespace Kombination
         Private m_SpeicherVerlusteInBerechnungEinbeziehen As Boolean
 
         ''' <summary>
-        ''' Nothing until Berechne runs, and still Nothing if it produced no simulations.
+        ''' Nothing until Berechne runs, and still Nothing if no simulation fits.
         ''' </summary>
         Public ReadOnly Property ErgebnisAutakieGrad As AkkuSimulation
             Get
@@ -101,16 +101,8 @@ Namespace Kombination
         End Sub
 
         Private Sub GetBesteErgebnisse(p_AkkuSimulationList As List(Of AkkuSimulation))
-            ' An empty simulation list leaves both results as Nothing.
+            ' A list without a fitting battery leaves both results as Nothing.
             For Each AkkuSimulation As AkkuSimulation In p_AkkuSimulationList
-                ' The first simulation always becomes the starting best for both goals, even
-                ' before its fit is checked. Later entries replace it only if they fit and compare
-                ' better.
-                If m_ErgebnisAutakieGrad Is Nothing Then
-                    m_ErgebnisAutakieGrad = AkkuSimulation
-                    m_ErgebnisEigenverbrauchsQuote = AkkuSimulation
-                End If
-
                 Dim k_Akku As IPvSpeicher = GetAkkuByArtikelnummer(AkkuSimulation.GetErgebnis.AkkuArtikelnummer)
 
                 ' Usable energy is capacity minus the discharge floor. Charging divides by the
@@ -250,7 +242,7 @@ Namespace Kombination
         ''' </summary>
         Public Function GetErgebnisAutakieGrad(p_key As VerbraucherArt) As Data
             ' Returns Nothing when no Kombination was passed in, or when Berechne has not run or
-            ' found no simulation.
+            ' found no fitting simulation.
             If m_Kombination Is Nothing Then Return Nothing
             If m_ErgebnisAutakieGrad Is Nothing Then Return Nothing
 

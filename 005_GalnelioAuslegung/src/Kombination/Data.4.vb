@@ -191,12 +191,12 @@ Namespace Kombination
 				result = 0.0
 
 				For Each feld In Me.m_listVerschaltungen
-					result += feld.getLeistungsverhaeltnis_prozent(p_IstStrangWechsleichterBeachten, p_Neuberechnen, p_VerschiebungsFaktor)
+					result += feld.getACBezugsleistungFuerLV(p_VerschiebungsFaktor, p_IstStrangWechsleichterBeachten)
 				Next
 
 				' Rebuilding here also rebuilds the PV total, because p_Neuberechnen is passed on.
-				' The ratio is total PV power over the summed per-wiring ratios: 10000 W over a
-				' sum of 8000 gives 125. A sum of zero gives Infinity or NaN, and neither is <= 0,
+				' The ratio is total PV power over the summed AC reference power of the wirings:
+				' 10000 W over 8000 W gives 125. A sum of zero gives Infinity or NaN, and neither is <= 0,
 				' so that value stays cached.
 				m_Leistungsverhaeltnis_prozent = (Me.getGesamtPVLeistung_W(p_Neuberechnen) / result) * 100.0
 
@@ -224,8 +224,8 @@ Namespace Kombination
 					result += feld.getACBezugsleistungFuerLV(p_VerschiebungsFaktor, p_IstStrangWechsleichterBeachten)
 				Next
 
-				' The sum of the getP_max_W values is divided by the same summed ratios as the
-				' static ratio.
+				' The sum of the getP_max_W values is divided by the summed
+				' per-wiring ratios.
 				m_LeistungsverhaeltnisDynamisch_prozent = (result / max) * 100.0
 
 			End If

@@ -1159,11 +1159,11 @@ Module ModTechnischMoeglicheVerschaltung
                                                ByVal p_MinAnzahlStrings As Integer) As List(Of String)
 
         ' Builds the candidate module counts per string for each MPP tracker as text, one number
-        ' per tracker joined with ":", with each entry listed only once. For one tracker the
+        ' per tracker joined with ";", with each entry listed only once. For one tracker the
         ' entries are the plain numbers from p_MaxAnzahl down to p_MinAnzahl. Otherwise the equal
         ' distributions come first, from max down to min. For two trackers every pair in the range
         ' follows, then the step-down phases run. Example for max 11, min 10 and three trackers:
-        ' "11:11:11", "10:10:10", "11:11:10", "11:10:11", "10:11:11", "11:10:10".
+        ' "11;11;11", "10;10;10", "11;11;10", "11;10;11", "10;11;11", "11;10;10".
         Dim strReturn As String
         Dim ArrIntMatrix As Integer()
         Dim li_Counter As Integer
@@ -1213,7 +1213,7 @@ Module ModTechnischMoeglicheVerschaltung
             For MPP As Integer = 0 To ArrIntMatrix.GetLength(0) - 1
                 strReturn &= ArrIntMatrix(MPP).ToString()
                 If MPP <> ArrIntMatrix.GetLength(0) - 1 Then
-                    strReturn &= ":"
+                    strReturn &= ";"
                 End If
             Next
 
@@ -1233,7 +1233,7 @@ Module ModTechnischMoeglicheVerschaltung
 
                 For Each item2 In getZahlenlisteVonBis(p_MinAnzahl, p_MaxAnzahl)
 
-                    strReturn = CStr(item1) & ":" & CStr(item2)
+                    strReturn = CStr(item1) & ";" & CStr(item2)
                     If Not liste_ModulVerteilung.Contains(strReturn) Then
                         liste_ModulVerteilung.Add(strReturn)
                     End If
@@ -1275,7 +1275,7 @@ Module ModTechnischMoeglicheVerschaltung
                     For i As Integer = 0 To ArrIntMatrix.GetLength(0) - 1
                         strReturn &= ArrIntMatrix(i).ToString()
                         If i <> ArrIntMatrix.GetLength(0) - 1 Then
-                            strReturn &= ":"
+                            strReturn &= ";"
                         End If
                     Next
 
@@ -1301,7 +1301,7 @@ Module ModTechnischMoeglicheVerschaltung
                     For i As Integer = 0 To ArrIntMatrix.GetLength(0) - 1
                         strReturn &= ArrIntMatrix(i).ToString()
                         If i <> ArrIntMatrix.GetLength(0) - 1 Then
-                            strReturn &= ":"
+                            strReturn &= ";"
                         End If
                     Next
 
@@ -1338,7 +1338,7 @@ Module ModTechnischMoeglicheVerschaltung
                 For i As Integer = 0 To ArrIntMatrix.GetLength(0) - 1
                     strReturn &= ArrIntMatrix(i).ToString()
                     If i <> ArrIntMatrix.GetLength(0) - 1 Then
-                        strReturn &= ":"
+                        strReturn &= ";"
                     End If
                 Next
 
@@ -1359,7 +1359,7 @@ Module ModTechnischMoeglicheVerschaltung
             For i As Integer = 0 To ArrIntMatrix.GetLength(0) - 1
                 strReturn &= ArrIntMatrix(i).ToString()
                 If i <> ArrIntMatrix.GetLength(0) - 1 Then
-                    strReturn &= ":"
+                    strReturn &= ";"
                 End If
             Next
 

@@ -555,6 +555,17 @@ namespace omron.generator.viewmodels
             EinstrahlungsAnpassungMax = 4 * abs;
 
             Ort = vm.Id;
+            // The chosen site's position and yearly irradiation, read as ProjektGeladen reads them.
+            var antwortRohdaten = m_StandortService.GetRohdaten(m_StandortService.GetStandortById(vm.Id).Daten.RohdatenId);
+            if (antwortRohdaten.Erfolgreich && antwortRohdaten.Daten != null)
+            {
+                m_Model.Laengengrad = antwortRohdaten.Daten.Laengengrad;
+                m_Model.Breitengrad = antwortRohdaten.Daten.Breitengrad;
+                m_Model.Einstrahlung = antwortRohdaten.Daten.Einstrahlungen.Select(e => e.Value).Sum();
+                RaisePropertyChanged(() => Laengengrad);
+                RaisePropertyChanged(() => Breitengrad);
+                RaisePropertyChanged(() => Einstrahlung);
+            }
             m_EventAggregator.GetEvent<OrtAuswahlChangedEvent>().Publish(vm.Id);
 
         }

@@ -15,7 +15,7 @@ namespace omron.update.viewmodels
 
 	/// <summary>
 	/// Dialog view model that edits the proxy settings held by the update service. Edits go into
-	/// the model fetched from the service and are handed back to it only when OK is chosen.
+	/// a copy of the service's model and are handed back to it only when OK is chosen.
 	/// </summary>
 	public class ProxyVm : NotificationObject, IProxyVm, INavigationAware, IDialogViewModel
 	{
@@ -166,9 +166,8 @@ namespace omron.update.viewmodels
 
 		public void OnNavigatedTo(NavigationContext p_NavigationContext)
 		{
-			// Navigation fetches the model from the service again, so the bindings read from the
-			// service's current model.
-			this.m_Model = m_UpdateService.GetProxyModel();
+			// Navigation copies the service's current model again.
+			this.LoadModel();
 		}
 
 		#endregion Public Methods
@@ -177,7 +176,9 @@ namespace omron.update.viewmodels
 
 		private void LoadModel()
 		{
-			this.m_Model = m_UpdateService.GetProxyModel();
+			// A copy, so Cancel leaves the service's settings as they were.
+			IProxyM l_Model = m_UpdateService.GetProxyModel();
+			this.m_Model = new ProxyM { UseProxy = l_Model.UseProxy, ProxyHost = l_Model.ProxyHost, ProxyPort = l_Model.ProxyPort, ProxyUser = l_Model.ProxyUser, ProxyPass = l_Model.ProxyPass };
 		}
 
 		private void InitCommands()
@@ -196,7 +197,7 @@ namespace omron.update.viewmodels
 
 		private void ExecuteOk()
 		{
-			// The whole model object is handed back to the service, and then the dialog closes.
+			// The edited copy is handed back to the service, and then the dialog closes.
 			this.m_UpdateService.SetProxyModel(m_Model);
 			this.m_ModalDialogService.CloseDialog<ProxyVm>(this);
 		}
