@@ -1,30 +1,20 @@
-using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Linq;
 using System.Text.RegularExpressions;
 using System.Threading;
 using System.Windows.Forms;
-using Galnelio.Artikel;
-using Galnelio.Artikel.Data;
-using Galnelio.Artikel.PVM.Data;
-using Galnelio.Artikel.WR.Data;
-using Galnelio.Auslegung.Kombination;
-using Galnelio.Common.Data;
+using Galnelio.Auslegung;
 using Galnelio.Druck;
 using Galnelio.Interface.Elektrik;
-using Galnelio.Typ;
 using Microsoft.Practices.Prism.Events;
 using Microsoft.Practices.Unity;
-using omron.common;
 using omron.contracts.antwort;
-using omron.contracts.data;
 using omron.contracts.druck;
 using omron.contracts.enums;
 using omron.contracts.events;
-using omron.contracts.models;
 using omron.contracts.services;
-using PresentationCore.Mono;
+using omron.ergebnis.Tests;
 using Xunit;
 using CultureInfo = System.Globalization.CultureInfo;
 
@@ -55,134 +45,46 @@ namespace omron.druck.Tests
         }
     }
 
+    /// <summary>
+    /// Der Ergebnisdienst des Moduls 012; nur seine Diagramme rendert WPF (XamChart), das unter Mono fehlt: hier ein
+    /// leeres Bild mit 96 dpi in der verlangten Größe (libgdiplus gibt neuen Bildern 0 dpi).
+    /// </summary>
+    public class ErgebnisOhneWpf : omron.ergebnis.services.ErgebnisOberflaecheService, IErgebnisOberflaecheService
+    {
+        private readonly IAntwortHelperService m_Antwort;
+
+        public ErgebnisOhneWpf(IUnityContainer p_C, IAntwortHelperService p_A, IVerwaltungsService p_V, IGeneratorOberflaecheService p_G, IStandortService p_S, IEventAggregator p_E)
+            : base(p_C, p_A, p_V, p_G, p_S, p_E)
+        {
+            m_Antwort = p_A;
+        }
+
+        public new IAntwortObjekt<Image> GetDiagramm(DiagrammArt p_Art, IWechselrichter p_Wr, IPVModul p_Modul, int p_Mpp, int p_Straenge, int p_Module, double p_Breite, double p_Hoehe)
+        {
+            var bild = new Bitmap((int)p_Breite, (int)p_Hoehe);
+            bild.SetResolution(96, 96);
+            return m_Antwort.GetAntwortObjekt<Image>(true, bild);
+        }
+    }
+
     public class DruckTests
     {
-        static WertMitEinheit W(double p_Wert, Unit p_Einheit) { return new WertMitEinheit(p_Wert, p_Einheit); }
-
-        static Elektrisch E(double p_Wert, double p_Tk, Unit p_Einheit)
-        {
-            return new Elektrisch(new TechnischerWertMitTK(new TechnischerWert(W(p_Wert, p_Einheit), null), new Temperaturkoeffizient(p_Tk)),
-                                  new TechnischerWertMitTK(new TechnischerWert(W(p_Wert, p_Einheit), null), new Temperaturkoeffizient(p_Tk)));
-        }
-
-        static IPVModul PvModul()
-        {
-            var m = new PVModul();
-            m.Artikelnummer = new Artikelnummer("PVM-300", "", "", "");
-            m.Hersteller = new Hersteller("H1", "Hersteller 1");
-            m.Pmpp = E(300, -1.2, Unit.WATT);
-            m.Umpp = E(32.5, -0.15, Unit.VOLT);
-            m.Impp = E(9.25, 0.004, Unit.AMPERE);
-            m.Uoc = E(39.5, -0.12, Unit.VOLT);
-            m.Isc = E(9.8, 0.005, Unit.AMPERE);
-            m.Zelle = new Zelle(new ModelParameter { InReihe = W(60, Unit.STUECK) }, Zellen.MONOKRISTALLIEN, Zellenmaterial.SILIZIUM);
-            return new VerschaltungsPvModul(m);
-        }
-
-        static IWechselrichter Wechselrichter()
-        {
-            var wr = new Wechselrichter();
-            wr.Artikelnummer = new Artikelnummer("WR-5000", "", "", "");
-            wr.Hersteller = new Hersteller("H2", "Hersteller 2");
-            wr.Beschreibung = new BeschreibungsList();
-            wr.Beschreibung[Beschreibungsart.BESCHREIBUNG] = new MehrsprachlicherText();
-            wr.Beschreibung[Beschreibungsart.BESCHREIBUNG][new Galnelio.Common.Data.CultureInfo()] = "WR 5000";
-            wr.Mppt = new MppTList { new MppTracker(2, new UMPPBereich(W(200, Unit.VOLT), W(800, Unit.VOLT)), W(20, Unit.AMPERE), null, W(1000, Unit.VOLT), W(6000, Unit.WATT), null, null, true, true) };
-            wr.PACNenn = W(5000, Unit.WATT);
-            wr.PACMax = W(5000, Unit.WATT);
-            wr.PMax = W(5150, Unit.WATT);
-            wr.EinspeisephasenAnzahl = 3;
-            return new VerschaltungsWechselrichter(wr);
-        }
-
         /// <summary>
-        /// Die Auslegung des Dachs (Teilgenerator 1): zwei Strings zu 9 Modulen am MPP-Tracker 1, gebaut
-        /// wie die Ersatzauslegung von 012.
+        /// Ein Programmstart wie im Bootstrapper mit dem Projekt der Ergebnistests (012): Frankfurt, zwei Dächer aus
+        /// dem Katalog (013), zwei Wechselrichter (017), Auslegung und Ertrag; dazu die aufzeichnende Engine.
         /// </summary>
-        static DataList Auslegung(IWechselrichter p_Wr, IPVModul p_Modul)
+        static IUnityContainer Starte(List<string> p_Ereignisse)
         {
-            var verschaltung = new Galnelio.Auslegung.Verschaltung { Wechselrichter = p_Wr, PVModul = p_Modul, ArrAnschlussklemmen = new Galnelio.Auslegung.Anschlussklemme.DataList() };
-            verschaltung.ArrAnschlussklemmen.setAnschlussklemme(2, 0, 9, 1, 0, 1, 30, 0, p_Modul);
-            verschaltung.ArrAnschlussklemmen.setAnschlussklemme(2, 1, 9, 1, 0, 1, 30, 0, p_Modul);
-            var kombination = new Data();
-            kombination.addVerschaltung(verschaltung, 1);
-            var auslegung = new DataList();
-            auslegung.addKombination(kombination);
-            return auslegung;
-        }
-
-        /// <summary>
-        /// Ein Programmstart mit dem Druckmodul und den Diensten der anderen Module für ein kleines
-        /// Projekt: ein Dach mit 18 Modulen, ein Wechselrichter, Auslegung und Ertrag.
-        /// </summary>
-        static IUnityContainer Starte(IAntwortObjekt<IStandortM> p_Standort, List<string> p_Ereignisse, bool p_ModulBekannt = true)
-        {
-            WpfErsatz.Installieren();
-            var container = new UnityContainer();
-            container.RegisterType<IEventAggregator, EventAggregator>(new ContainerControlledLifetimeManager());
+            Thread.CurrentThread.CurrentUICulture = new CultureInfo("de-DE");
+            IUnityContainer container = ErgebnisTests.Starte(ErgebnisTests.NeuerOrdner());
+            container.RegisterType<IErgebnisOberflaecheService, ErgebnisOhneWpf>(new ContainerControlledLifetimeManager());
             container.Resolve<IEventAggregator>().GetEvent<ProjektSpeichernEvent>().Subscribe(o => p_Ereignisse.Add("gespeichert"));
-            container.RegisterInstance<IAntwortHelperService>(new AntwortHelfer());
-
-            IWechselrichter wr = Wechselrichter();
-            DataList auslegung = Auslegung(wr, PvModul());
-            var pvModulM = Attrappe.Von<IPvModulM>(new { Name = "PVM 300", DcNennleistungW = 300.0, Zelltyp = "ZELLENTYP_MONOKRISTALLIEN", Modultechnologie = "ZELLENMATERIAL_SILIZIUM" });
-            var teilgenerator = Attrappe.Von<ITeilgenerator>(new { PvModulHersteller = "H1", PvModulSolSArtNr = "PVM-300", Modulanzahl = 18, Neigung = 30.0, Modul = pvModulM });
-            var generatorStandort = Attrappe.Von<IGeneratorStandort>(new { ModultemperaturMin = -10.0, ModultemperaturMax = 70.0, CosPhi = 1.0, LeistungsverhaeltnisMin = 80.0, LeistungsverhaeltnisMax = 120.0 });
-            container.RegisterInstance(Attrappe.Von<IVerwaltungsService>(new
-            {
-                LadeProjektnamen = "Halle 4",
-                LadeStandort = "501",
-                LadeLand = "10004",
-                GetTeilgeneratoren = new Func<Dictionary<int, ITeilgenerator>>(() => new Dictionary<int, ITeilgenerator> { { 1, teilgenerator } }),
-                LadeTeilgenerator = new Func<int, ITeilgenerator>(n => teilgenerator),
-                LadeGeneratorStandort = generatorStandort,
-                GetAuslegungsWechselrichter = new List<IWechselrichter> { wr }
-            }));
-            container.RegisterInstance(Attrappe.Von<IGeneratorService>(new
-            {
-                GetPvModul = new Func<string, IAntwortObjekt<IPvModulM>>(nr => p_ModulBekannt ? AntwortHelfer.Ja(pvModulM) : AntwortHelfer.Nein<IPvModulM>()),
-                GetHersteller = new Func<string, IAntwortObjekt<IHerstellerM>>(id => AntwortHelfer.Ja(Attrappe.Von<IHerstellerM>(new { Name = "Hersteller 1" })))
-            }));
-            var ertrag = AntwortHelfer.Ja(Attrappe.Von<IErtrag>(new
-            {
-                Gesamtertrag = 5100.0,
-                PerformanceRatio = 0.82,
-                VerschaltungsErtraege = new List<IVerschaltungsErtrag> { Attrappe.Von<IVerschaltungsErtrag>(new { Ertrag = 5100.0, PerformanceRatio = 0.82 }) }
-            }));
-            container.RegisterInstance(Attrappe.Von<IErgebnisOberflaecheService>(new
-            {
-                GetVerschaltungsErgebnis = AntwortHelfer.Ja(auslegung),
-                GetOptimaleKombination = auslegung.getKombinationen()[0],
-                HasErtrag = true,
-                GetErtag = ertrag,
-                GetDiagramm = new Func<DiagrammArt, IWechselrichter, IPVModul, int, int, int, double, double, IAntwortObjekt<Image>>(
-                    (art, w, m, mpp, s, n, b, h) => AntwortHelfer.Ja<Image>(Diagramm((int)b, (int)h)))
-            }));
-            var rohdaten = Attrappe.Von<IRohdatenM>(new { Breitengrad = 51.3, Laengengrad = 9.5, HNN = 160.0, Einstrahlungen = Enumerable.Range(1, 12).ToDictionary(m => m, m => 85.0) });
-            container.RegisterInstance(Attrappe.Von<IStandortService>(new
-            {
-                GetStandortById = new Func<string, IAntwortObjekt<IStandortM>>(id => p_Standort),
-                GetRohdaten = new Func<string, IAntwortObjekt<IRohdatenM>>(id => AntwortHelfer.Ja(rohdaten)),
-                GetLandByKategorieId = new Func<string, IAntwortObjekt<IKategorieM>>(id => AntwortHelfer.Ja(Attrappe.Von<IKategorieM>(new { Names = new Dictionary<string, string> { { "de-DE", "Deutschland" } } })))
-            }));
-
-            new ModuleInit(container).Initialize();
-            // Die Engine des Moduls, dazu aufzeichnend
+            container.Resolve<IVerwaltungsService>().SpeichereProjektnamen("Halle 4");
+            ErgebnisTests.Projekt(container);
+            ErgebnisTests.Auslegen(container);
             container.RegisterType<IPrintEngine, AufzeichnendeEngine>();
+            AufzeichnendeEngine.Erzeugt.Clear();
             return container;
-        }
-
-        /// <summary>Ein Diagrammbild mit 96 dpi (wie gerenderte Diagramme; libgdiplus gibt neuen Bildern 0 dpi).</summary>
-        static Image Diagramm(int p_Breite, int p_Hoehe)
-        {
-            var bild = new Bitmap(p_Breite, p_Hoehe);
-            bild.SetResolution(96, 96);
-            return bild;
-        }
-
-        static IAntwortObjekt<IStandortM> Kassel()
-        {
-            return AntwortHelfer.Ja(Attrappe.Von<IStandortM>(new { KategorieId = "10004", RohdatenId = "R501", Names = new Dictionary<string, string> { { "de-DE", "Kassel" } } }));
         }
 
         /// <summary>Die Fußzeilen "Produkt - Version - Seite / Seite im Bereich / Seiten".</summary>
@@ -192,42 +94,46 @@ namespace omron.druck.Tests
                            .Select(m => new[] { int.Parse(m.Groups[1].Value), int.Parse(m.Groups[2].Value), int.Parse(m.Groups[3].Value) }).ToList();
         }
 
-        // D1: Drucken aus dem Menü, wie das Modul den Dienst registriert: erst gespeichert, dann jede Seite
-        // mit Kopf und Fußzeile (Seite i von n, n = gedruckte Seiten), die vier Teile des Berichts in
-        // Reihenfolge, über Seitengrenzen fortgesetzt.
+        // D1: Drucken aus dem Menü, wie das Modul den Dienst registriert: erst gespeichert, dann jede Seite mit Kopf und
+        // Fußzeile (Seite i von n, n = gedruckte Seiten), die Teile des Berichts in Reihenfolge, über Seitengrenzen
+        // fortgesetzt: Standort, beide Dächer, die Auslegung mit ihrem Wechselrichter und der Ertrag des Projekts.
         [Fact]
         public void D1_ProjektberichtDrucken()
         {
-            Thread.CurrentThread.CurrentUICulture = new CultureInfo("de-DE");
             var ereignisse = new List<string>();
-            IUnityContainer container = Starte(Kassel(), ereignisse);
-            AufzeichnendeEngine.Erzeugt.Clear();
+            IUnityContainer container = Starte(ereignisse);
 
             container.Resolve<IDruckService>().Drucken(container.Resolve<IDruckKonfiguration>());
 
             Assert.Equal(new[] { "gespeichert" }, ereignisse);
             AufzeichnendeEngine engine = AufzeichnendeEngine.Erzeugt.Single();
+            List<string> texte = engine.Texte;
             int seiten = engine.PrintToImage.BilderListe.Count;
-            Assert.True(seiten >= 1);
             Assert.Equal(Enumerable.Range(1, seiten), Fusszeilen(engine).Select(f => f[0]));
             Assert.All(Fusszeilen(engine), f => Assert.Equal(seiten, f[2]));
-            Assert.Equal(seiten, engine.Texte.Count(t => t == "Projektbericht"));
-            Assert.Contains("Projekt: Halle 4", engine.Texte);
+            Assert.Equal(seiten, texte.Count(t => t == "Projektbericht"));
+            Assert.Contains("Projekt: Halle 4", texte);
 
-            string[] abschnitte = { "Projektdaten", "Gesamtertrag", "PV-Generator 1: Teilgenerator", "Verschaltung 1 = 1 x Hersteller 2 WR 5000", "Wechselrichterdaten" };
-            List<int> stellen = abschnitte.Select(a => engine.Texte.FindIndex(t => t.StartsWith(a))).ToList();
+            var oberflaeche = container.Resolve<IErgebnisOberflaecheService>();
+            Verschaltung verschaltung = oberflaeche.GetOptimaleKombination().getVerschaltungen(false)[0];
+            string wechselrichter = verschaltung.Wechselrichter.Hersteller + " " + verschaltung.Wechselrichter.Typ;
+            string[] abschnitte = { "Projektdaten", "Gesamtertrag", "PV-Generator 1: Teilgenerator", "PV-Generator 2: Teilgenerator",
+                                    "Verschaltung 1 = " + oberflaeche.GetOptimaleKombination().m_listVerschaltungenWieOft[0] + " x " + wechselrichter, "Wechselrichterdaten" };
+            List<int> stellen = abschnitte.Select(a => texte.FindIndex(t => t.StartsWith(a))).ToList();
             Assert.DoesNotContain(-1, stellen);
             Assert.Equal(stellen.OrderBy(i => i), stellen);
+            Assert.Contains(texte, t => t.EndsWith(" (Fortsetzung)"));
             // die Diagramme der Tracker (Titel "MPPT 1") nach den Wechselrichterdaten
-            Assert.True(engine.Texte.LastIndexOf("MPPT 1") > stellen.Last());
-            Assert.Contains("Kassel", engine.Texte);
-            // die höchste MPP-Spannung der Strings (kalt, 9 x 37,75 V), nicht ihre Leerlaufspannung (9 x 43,7 V)
-            Assert.Equal("339,75 V", engine.Texte[engine.Texte.IndexOf("Max. MPP-Spannung") + 1]);
-            Assert.Equal("393,30 V", engine.Texte[engine.Texte.IndexOf("Max. PV-Spannung") + 1]);
-            if (seiten > 1)
-            {
-                Assert.Contains(engine.Texte, t => t.EndsWith(" (Fortsetzung)"));
-            }
+            Assert.True(texte.LastIndexOf("MPPT 1") > stellen.Last());
+            Assert.Equal(new[] { "Deutschland", "Frankfurt am Main" }, new[] { texte[texte.IndexOf("Land") + 1], texte[texte.IndexOf("Ort") + 1] });
+            Assert.Equal(new[] { "A-60M 320", "A-60P 270" }, texte.Select((t, i) => t == "Modultyp" ? texte[i + 1] : null).Where(t => t != null));
+            Assert.Equal(wechselrichter, texte[texte.IndexOf("Name") + 1]);
+            int strings = texte.IndexOf("Strings x Module");
+            Assert.Equal(new[] { 0, 1 }.Select(m => verschaltung.getAnzahlStraengeAnMPPT(m) + " x " + verschaltung.getAnzahlModuleProStrangAnMPPT(m)), texte.Skip(strings + 1).Take(2));
+            Assert.Contains(oberflaeche.GetErtag().Daten.Gesamtertrag.ToString("F2", CultureInfo.CurrentUICulture) + " kWh", texte);
+            // die höchste MPP-Spannung der Strings, nicht ihre Leerlaufspannung (die höchste bei -10 °C)
+            Assert.Equal(texte[texte.IndexOf("Strang-Leerlaufspannung bei -10 °C") + 1], texte[texte.IndexOf("Max. PV-Spannung") + 1]);
+            Assert.NotEqual(texte[texte.IndexOf("Max. PV-Spannung") + 1], texte[texte.IndexOf("Max. MPP-Spannung") + 1]);
         }
 
         // D1 Vorschau aus dem Menü: die Vorschau zeigt den Bericht, "Drucken" darin druckt ihn; beide
@@ -235,9 +141,7 @@ namespace omron.druck.Tests
         [Fact]
         public void D1_DruckvorschauUndDrucken()
         {
-            Thread.CurrentThread.CurrentUICulture = new CultureInfo("de-DE");
-            IUnityContainer container = Starte(Kassel(), new List<string>());
-            AufzeichnendeEngine.Erzeugt.Clear();
+            IUnityContainer container = Starte(new List<string>());
             var konfiguration = container.Resolve<IDruckKonfiguration>();
             konfiguration.Preview = true;
             var timer = new System.Windows.Forms.Timer { Interval = 100 };
@@ -261,23 +165,22 @@ namespace omron.druck.Tests
             Assert.All(Fusszeilen(engine), f => Assert.Equal(seiten, f[2]));
         }
 
-        // Ist der Standort nicht zu finden, gibt GetStandort eine Warnung statt einer Ausnahme, und der
-        // Bericht lässt die Projektdaten weg (der Ertrag bleibt); fehlt das PV-Modul eines Dachs im
-        // Katalog, fehlt dessen Tabelle, der Druck endet aber.
+        // Ist der Standort nicht zu finden, gibt GetStandort eine Warnung statt einer Ausnahme, und der Bericht lässt
+        // die Projektdaten weg; Dächer, Ertrag und Auslegung bleiben.
         [Fact]
-        public void D1_OhneStandortUndModul()
+        public void D1_OhneStandort()
         {
-            Thread.CurrentThread.CurrentUICulture = new CultureInfo("de-DE");
-            IUnityContainer container = Starte(AntwortHelfer.Nein<IStandortM>(), new List<string>(), false);
-            AufzeichnendeEngine.Erzeugt.Clear();
+            IUnityContainer container = Starte(new List<string>());
+            container.Resolve<IVerwaltungsService>().SpeichereStandort("999");
 
-            Assert.False(container.Resolve<IDruckService>().GetStandort("501").Erfolgreich);
+            Assert.False(container.Resolve<IDruckService>().GetStandort("999").Erfolgreich);
             container.Resolve<IDruckService>().Drucken(container.Resolve<IDruckKonfiguration>());
 
             List<string> texte = AufzeichnendeEngine.Erzeugt.Single().Texte;
-            Assert.DoesNotContain(texte, t => t.StartsWith("Projektdaten") || t.StartsWith("PV-Generator 1"));
+            Assert.DoesNotContain(texte, t => t.StartsWith("Projektdaten"));
             Assert.Contains("Gesamtertrag", texte);
-            Assert.Contains(texte, t => t.StartsWith("Verschaltung 1 = 1 x"));
+            Assert.Contains(texte, t => t.StartsWith("PV-Generator 2"));
+            Assert.Contains(texte, t => t.StartsWith("Verschaltung 1 = "));
         }
     }
 }

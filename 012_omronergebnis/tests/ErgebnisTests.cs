@@ -1,13 +1,12 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
-using System.Xml;
-using System.Xml.Schema;
+using System.Reflection;
 using Galnelio.Auslegung;
 using Galnelio.Auslegung.Kombination;
 using Microsoft.Practices.Prism.Events;
-using Microsoft.Practices.Prism.Regions;
 using Microsoft.Practices.Unity;
 using omron.contracts.data;
 using omron.contracts.enums;
@@ -15,32 +14,30 @@ using omron.contracts.events;
 using omron.contracts.models;
 using omron.contracts.services;
 using omron.contracts.viewmodels;
-using omron.generator.models;
+using PresentationCore.Mono;
 using Xunit;
 
 namespace omron.ergebnis.Tests
 {
     public class ErgebnisTests
     {
-        // Ein Programmstart: Prism-Dienste, die Module Verwaltung (016) und Ergebnis (012) mit ihren
-        // Registrierungen, der Dienst der Generatorseite (013); %APPDATA% in einem eigenen Ordner.
-        private static IUnityContainer Starte(string p_Ordner)
+        // Ein Programmstart wie im Bootstrapper (020): seine Prism-Dienste, dann die Module in seiner Reihenfolge, von
+        // Verwaltung (016), Generator (013), Wechselrichter (017) und Ergebnis (012) die Dienste ohne die Ansichten
+        // (WPF läuft unter Mono nicht); %APPDATA% in einem eigenen Ordner.
+        public static IUnityContainer Starte(string p_Ordner)
         {
+            WpfErsatz.Installieren();
             Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", p_Ordner);
-            var container = new UnityContainer();
-            container.RegisterType<IEventAggregator, EventAggregator>(new ContainerControlledLifetimeManager());
-            container.RegisterInstance<IRegionManager>(new RegionManager(container));
-            container.RegisterType<IPvModulM, PvModulM>();
-            container.RegisterType<IWechselrichterM, WechselrichterM>();
-            // Die Dienste von 016 ohne seine Ansichten (WPF); RegistriereDienste ist intern.
-            var verwaltung = new omron.verwaltung.ModuleInit(container, container.Resolve<IRegionManager>(), container.Resolve<IEventAggregator>());
-            verwaltung.GetType().GetMethod("RegistriereDienste", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Public).Invoke(verwaltung, null);
-            container.RegisterType<IGeneratorOberflaecheService, omron.generator.services.GeneratorOberflaecheService>(new ContainerControlledLifetimeManager());
-            ModuleInit.RegistriereDienste(container);
-            return container;
+            var start = new omron.shell.Bootstrapper();
+            start.ConfigureContainer();
+            start.InitializeModules(new[] { typeof(omron.druck.ModuleInit) });
+            foreach (Type modul in new[] { typeof(omron.verwaltung.ModuleInit), typeof(omron.generator.ModuleInit), typeof(omron.wechselrichter.ModuleInit) })
+                modul.GetMethod("RegistriereDienste", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(start.Container.Resolve(modul), null);
+            ModuleInit.RegistriereDienste(start.Container);
+            return start.Container;
         }
 
-        private static string NeuerOrdner()
+        public static string NeuerOrdner()
         {
             string ordner = Path.Combine(Path.GetTempPath(), "e012_" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(ordner);
@@ -48,15 +45,20 @@ namespace omron.ergebnis.Tests
         }
 
         // Das Projekt: Frankfurt (Deutschland), Dach 1 mit 20 x 320 W nach Süden (180°), Dach 2 mit 20 x 270 W
-        // nach Südwesten; ein Wechselrichter mit einem und einer mit zwei MPP-Trackern.
-        private static IVerwaltungsService Projekt(IUnityContainer p_Container, int p_ModuleDach1 = 20, int p_ModuleDach2 = 20)
+        // nach Südwesten, die Module aus dem Katalog (013); auf der Wechselrichterseite (017) ein Wechselrichter mit
+        // einem und einer mit zwei MPP-Trackern gewählt.
+        public static IVerwaltungsService Projekt(IUnityContainer p_Container, int p_ModuleDach1 = 20, int p_ModuleDach2 = 20)
         {
             var service = p_Container.Resolve<IVerwaltungsService>();
+            var katalog = p_Container.Resolve<IGeneratorService>();
             service.SpeichereLand("10004");
             service.SpeicherGeneratorStandort("141", false, -10, 70, 4.6, CosPhiArt.Induktiv, 1.0, 80, 120, false, -10, 10, 0);
-            service.SpeicherTeilgenerator(1, "A", "PV-A60M-320", p_ModuleDach1, 30, 180, new PvModulM { ArtNr = "PV-A60M-320", DcNennleistungW = 320 });
-            service.SpeicherTeilgenerator(2, "A", "PV-A60P-270", p_ModuleDach2, 20, 225, new PvModulM { ArtNr = "PV-A60P-270", DcNennleistungW = 270 });
-            service.SpeichereWechselrichter(new List<IWechselrichterM> { new WechselrichterM { Artikelnummer = "WR-C-6000-1" }, new WechselrichterM { Artikelnummer = "WR-D-5000-2" } });
+            service.SpeicherTeilgenerator(1, "HA", "PV-A60M-320", p_ModuleDach1, 30, 180, katalog.GetPvModul("PV-A60M-320").Daten);
+            service.SpeicherTeilgenerator(2, "HA", "PV-A60P-270", p_ModuleDach2, 20, 225, katalog.GetPvModul("PV-A60P-270").Daten);
+            var seite = p_Container.Resolve<IWechselrichterOberflaecheService>();
+            List<IWechselrichterVm> gewaehlt = seite.GetWechselrichter("141").Daten.Where(p_Wr => new[] { "WR-C-6000-1", "WR-D-5000-2" }.Contains(p_Wr.GetModel().Artikelnummer)).ToList();
+            gewaehlt.ForEach(p_Wr => p_Wr.Checked = true);
+            seite.SpeicherAusgewaehlteWechselrichter(gewaehlt);
             // Wie die Generatorseite meldet jedes Dach seine Änderung
             var generator = p_Container.Resolve<IEventAggregator>().GetEvent<GeneratorChangedEvent>();
             generator.Publish(Tuple.Create(1, p_ModuleDach1, "A 320", 30.0, 180.0));
@@ -64,13 +66,14 @@ namespace omron.ergebnis.Tests
             return service;
         }
 
-        // Wie ErgebnisOberflaecheVm.OnNavigatedTo: Auslegung, Ergebnis an die Oberfläche, Ertrag.
-        private static DataList Auslegen(IUnityContainer p_Container)
+        // Wie ErgebnisOberflaecheVm.OnNavigatedTo: Auslegung, Ergebnis an die Oberfläche, Ertrag, Abschluss gemeldet.
+        public static DataList Auslegen(IUnityContainer p_Container)
         {
             DataList ergebnis = p_Container.Resolve<IAuslegungsService>().StarteAuslegung();
             var oberflaeche = p_Container.Resolve<IErgebnisOberflaecheService>();
             oberflaeche.SetVerschaltungsErgebnis(ergebnis);
             oberflaeche.CalcErtrag();
+            p_Container.Resolve<IEventAggregator>().GetEvent<AuslegungAbgeschlossenEvent>().Publish(ergebnis);
             return ergebnis;
         }
 
@@ -191,6 +194,7 @@ namespace omron.ergebnis.Tests
             Projekt(container);
             var oberflaeche = container.Resolve<IErgebnisOberflaecheService>();
             var auslegung = container.Resolve<IAuslegungsService>();
+            var anlage = container.Resolve<viewmodels.ErgebnisProjektVm>();
             Data optimal = oberflaeche.GetOptimaleKombination(Auslegen(container));
             auslegung.SetKombination(new DataList());
             auslegung.GetKombination().addKombination(optimal);
@@ -212,10 +216,15 @@ namespace omron.ergebnis.Tests
             IVerschaltungM neu = auslegung.VerschalteNach(modell);
             auslegung.SetVerschaltungInKombination(neu);
             IErtrag ertrag = oberflaeche.CalcErtrag(auslegung.GetKombination().getKombination(0)).Daten;
+            // Wie NachverschaltungVm danach: die Anlagensummen zeigen die neue Kombination
+            container.Resolve<IEventAggregator>().GetEvent<AktualisiereErgebnisProjektEvent>().Publish(optimal);
 
             Assert.Same(neu.Verschaltung, optimal.getVerschaltungen(false)[0]);
             Assert.Equal(alt.getAnzahlModuleProStrangAnMPPT(0) - 1, neu.MpptListe[0].ModuleAnzahl);
             Assert.True(ertrag.Gesamtertrag < vorher);
+            string pvLeistung = anlage.PvLeistungGesamt;
+            Assert.Equal((optimal.getGesamtPVLeistung_W(true) / 1000).ToString("F2", CultureInfo.CurrentUICulture), pvLeistung);
+            Assert.NotEqual((11.8).ToString("F2", CultureInfo.CurrentUICulture), pvLeistung);
         }
 
         // Nach gruppieren() liegen gleiche Verschaltungen nicht nebeneinander (A, B, A gibt 2, 1, 0):
@@ -278,19 +287,5 @@ namespace omron.ergebnis.Tests
             // Die gespeicherte Auslegung bleibt: kein neuer Lauf nach dem Öffnen
             Assert.Null(geoeffnet.Resolve<IAuslegungsService>().StarteAuslegung());
         }
-    }
-
-    // Stand-in für das Wechselrichter-Modell des Projekts (017): nur die Artikelnummer geht in die Datei.
-    public class WechselrichterM : IWechselrichterM
-    {
-        public bool Checked { get; set; } public string Name { get; set; } public string Artikelnummer { get; set; }
-        public double Nennleistung { get; set; } public double WirkungsgradMax { get; set; } public double Nennspannung { get; set; }
-        public double PvGeneratorLeistungMax { get; set; } public double MppSpannungMin { get; set; } public double StartSpannung { get; set; }
-        public double MppSpannungMax { get; set; } public double LeerlaufspannungMax { get; set; } public double DcStromMax { get; set; }
-        public double Einspeisephasen { get; set; } public double WirkungsgradEurop { get; set; } public int Schutzart { get; set; }
-        public bool GalvanischeTrennung { get; set; } public int AnzahlMppt { get; set; } public bool HatDcFreischalter { get; set; }
-        public XmlSchema GetSchema() { return null; }
-        public void ReadXml(XmlReader p_Reader) { Artikelnummer = p_Reader.GetAttribute("Artikelnummer"); p_Reader.Skip(); }
-        public void WriteXml(XmlWriter p_Writer) { p_Writer.WriteAttributeString("Artikelnummer", Artikelnummer); }
     }
 }

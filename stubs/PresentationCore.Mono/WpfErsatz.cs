@@ -1,7 +1,8 @@
 // Stand-in for WPF's PresentationCore (System.Windows.Input.Cursor, Cursors.Wait, Mouse.OverrideCursor)
 // under Mono, which has no PresentationCore: the services beneath the views set the wait cursor
 // (omron.common.CustomCursor), so tests that run them under Mono install this first. Only the members
-// CustomCursor calls; the cursor set is remembered and read back, nothing is shown.
+// CustomCursor calls, and System.Windows.Visibility, which the view models of 012 and 017 name; the
+// cursor set is remembered and read back, nothing is shown.
 using System;
 using System.Reflection;
 using System.Reflection.Emit;
@@ -12,7 +13,8 @@ namespace PresentationCore.Mono
     /// Für Tests unter Mono, das kein PresentationCore hat: Installieren() gibt dem Prozess, wenn er
     /// PresentationCore nicht findet, eine im Speicher erzeugte Baugruppe dieses Namens mit dem
     /// Wartecursor (System.Windows.Input.Cursor, Cursors.Wait, Mouse.OverrideCursor), den
-    /// omron.common.CustomCursor setzt. Vor dem ersten Aufruf von Code aufrufen, der ihn braucht.
+    /// omron.common.CustomCursor setzt, und System.Windows.Visibility. Vor dem ersten Aufruf von
+    /// Code aufrufen, der ihn braucht.
     /// </summary>
     public static class WpfErsatz
     {
@@ -44,6 +46,12 @@ namespace PresentationCore.Mono
             TypeBuilder mouse = mb.DefineType("System.Windows.Input.Mouse", TypeAttributes.Public | TypeAttributes.Class | TypeAttributes.Abstract | TypeAttributes.Sealed);
             Eigenschaft(mouse, "OverrideCursor", cursorTyp, true, true, null);
             mouse.CreateType();
+
+            EnumBuilder visibility = mb.DefineEnum("System.Windows.Visibility", TypeAttributes.Public, typeof(int));
+            visibility.DefineLiteral("Visible", 0);
+            visibility.DefineLiteral("Hidden", 1);
+            visibility.DefineLiteral("Collapsed", 2);
+            visibility.CreateType();
             return ab;
         }
 

@@ -251,7 +251,7 @@ namespace omron.ergebnis.viewmodels
                 // positive active power, e.g. 10000 VA at -0.95 gives 9500 W.
                 double cosPhi = Math.Abs(m_VerwaltungsService.LadeGeneratorStandort().CosPhi);
 
-                m_Model.PvLeistungGesamt = p_Kombination.getGesamtPVLeistung_W(false);
+                m_Model.PvLeistungGesamt = p_Kombination.getGesamtPVLeistung_W(true);
                 m_Model.ScheinleistungGesamt = p_Kombination.getGesamtACNennLeistung_W(false);
                 m_Model.AcLeistungGesamt = p_Kombination.getGesamtACNennLeistung_W(false) * cosPhi;
                 m_Model.LeistungsverhaeltnisGesamt = p_Kombination.getLeistungsverhaeltnis_prozent(true, true, cosPhi);
