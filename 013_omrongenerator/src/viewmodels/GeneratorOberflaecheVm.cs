@@ -140,22 +140,7 @@ namespace omron.generator.viewmodels
             // passed in, the value is then replaced from the saved data below.
             CosPhiListe.MoveCurrentToFirst();
 
-            var antwortStandort = m_StandortService.GetStandortById(ortId);
-            if (antwortStandort.Erfolgreich && antwortStandort.Daten != null)
-            {
-                var antwortRohdaten = m_StandortService.GetRohdaten(antwortStandort.Daten.RohdatenId);
-
-                if(antwortRohdaten.Erfolgreich && antwortRohdaten.Daten != null)
-                {
-                    m_Model.Ort = antwortStandort.Daten.Id;
-                    m_Model.Laengengrad = antwortRohdaten.Daten.Laengengrad;
-                    m_Model.Breitengrad = antwortRohdaten.Daten.Breitengrad;
-                    // The yearly irradiation is the sum of every value in Einstrahlungen. For
-                    // example, values of 80, 120 and 100 give 300, which the Einstrahlung property
-                    // shows as "300".
-                    m_Model.Einstrahlung = antwortRohdaten.Daten.Einstrahlungen.Select(e => e.Value).Sum();
-                }
-            }
+            LadeLage(ortId);
 
             // A null project comes from OnNavigatedTo for a new project. In that case only the
             // list defaults chosen above apply.
@@ -555,19 +540,36 @@ namespace omron.generator.viewmodels
             EinstrahlungsAnpassungMax = 4 * abs;
 
             Ort = vm.Id;
-            // The chosen site's position and yearly irradiation, read as ProjektGeladen reads them.
-            var antwortRohdaten = m_StandortService.GetRohdaten(m_StandortService.GetStandortById(vm.Id).Daten.RohdatenId);
-            if (antwortRohdaten.Erfolgreich && antwortRohdaten.Daten != null)
-            {
-                m_Model.Laengengrad = antwortRohdaten.Daten.Laengengrad;
-                m_Model.Breitengrad = antwortRohdaten.Daten.Breitengrad;
-                m_Model.Einstrahlung = antwortRohdaten.Daten.Einstrahlungen.Select(e => e.Value).Sum();
-                RaisePropertyChanged(() => Laengengrad);
-                RaisePropertyChanged(() => Breitengrad);
-                RaisePropertyChanged(() => Einstrahlung);
-            }
+            LadeLage(vm.Id);
             m_EventAggregator.GetEvent<OrtAuswahlChangedEvent>().Publish(vm.Id);
 
+        }
+
+        /// <summary>
+        /// Position and yearly irradiation of the site, for a loaded project and for each site
+        /// chosen in the list. If the site or its raw data is not found, the values stay.
+        /// </summary>
+        private void LadeLage(string p_OrtId)
+        {
+            var antwortStandort = m_StandortService.GetStandortById(p_OrtId);
+            if (antwortStandort.Erfolgreich && antwortStandort.Daten != null)
+            {
+                var antwortRohdaten = m_StandortService.GetRohdaten(antwortStandort.Daten.RohdatenId);
+
+                if(antwortRohdaten.Erfolgreich && antwortRohdaten.Daten != null)
+                {
+                    m_Model.Ort = antwortStandort.Daten.Id;
+                    m_Model.Laengengrad = antwortRohdaten.Daten.Laengengrad;
+                    m_Model.Breitengrad = antwortRohdaten.Daten.Breitengrad;
+                    // The yearly irradiation is the sum of every value in Einstrahlungen. For
+                    // example, values of 80, 120 and 100 give 300, which the Einstrahlung property
+                    // shows as "300".
+                    m_Model.Einstrahlung = antwortRohdaten.Daten.Einstrahlungen.Select(e => e.Value).Sum();
+                    RaisePropertyChanged(() => Laengengrad);
+                    RaisePropertyChanged(() => Breitengrad);
+                    RaisePropertyChanged(() => Einstrahlung);
+                }
+            }
         }
 
         private string LadeStandortAusProjekt()
