@@ -94,10 +94,10 @@ namespace Galnelio.Artikel.DBF
 
 
 		/// <summary>
-		/// Hides rather than overrides, so calls made through an object reference still use the
-		/// inherited Equals.
+		/// Overrides the inherited Equals, so calls made through an object reference also compare
+		/// the lists and the table.
 		/// </summary>
-		public new bool Equals(object p)
+		public override bool Equals(object p)
 		{
 			return Equals(this, p);
 		}
