@@ -186,7 +186,8 @@ namespace Galnelio.Artikel.Data {
         /// Gibt den von der aktuellen Object-Instanz generierten Hashcode zurück.
         /// </summary>
         public override int GetHashCode() {
-            return base.GetHashCode();
+            // Equal groups have equal group types, whose hash code follows their text key.
+            return ((object)this.Gruppe == null) ? 0 : this.Gruppe.GetHashCode();
         }
 
         #endregion
