@@ -150,7 +150,9 @@ namespace Galnelio.Artikel.Data
 		/// <inheritdoc/>
 		public override int GetHashCode()
 		{
-			return base.GetHashCode();
+			int hashPreis = ( (object)Preis == null ) ? 0 : Preis.GetHashCode();
+			int hashWert = ( (object)Wert == null ) ? 0 : Wert.GetHashCode();
+			return hashPreis ^ hashWert;
 		}
 
 
