@@ -88,11 +88,11 @@ namespace Galnelio.Artikel
         }
 
         /// <summary>
-        /// The hash uses only Artikelnummer, which is not part of this class's Equals.
+        /// The hash uses only the runtime type, which Equals requires to match.
         /// </summary>
         public override int GetHashCode()
         {
-            return this.Artikelnummer.GetHashCode();
+            return this.GetType().GetHashCode();
         }
     }
 }
