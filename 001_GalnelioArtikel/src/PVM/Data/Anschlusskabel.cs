@@ -196,7 +196,13 @@ namespace Galnelio.Artikel.PVM.Data
         /// <returns></returns>
         public override int GetHashCode()
         {
-            return base.GetHashCode();
+            unchecked
+            {
+                int hash = 17;
+                hash = hash * 31 + (Laenge != null ? Laenge.GetHashCode() : 0);
+                hash = hash * 31 + (Anschluss != null ? Anschluss.GetHashCode() : 0);
+                return hash;
+            }
         }
 
 
@@ -252,7 +258,12 @@ namespace Galnelio.Artikel.PVM.Data
 					return 1;
                 }
 
-				return -1;
+				if(((Anschlusskabel)obj).Laenge.Wert < this.Laenge.Wert)
+                {
+					return -1;
+                }
+
+				return 0;
             }
 
 			// Anything that is not an Anschlusskabel, including null, returns -1.
