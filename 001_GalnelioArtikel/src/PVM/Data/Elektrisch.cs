@@ -145,8 +145,14 @@ namespace Galnelio.Artikel.PVM.Data
         /// <returns>Hash-Code des Objektes</returns>
         public override int GetHashCode()
         {
-            // The hash code comes from identity, not from the two values.
-            return base.GetHashCode();
+            // The hash code comes from the two values, matching Equals.
+            unchecked
+            {
+                int hash = 17;
+                hash = hash * 31 + ((object)Value_Statisch != null ? Value_Statisch.GetHashCode() : 0);
+                hash = hash * 31 + ((object)Value_Initial != null ? Value_Initial.GetHashCode() : 0);
+                return hash;
+            }
         }
 
         /// <summary>
