@@ -156,7 +156,7 @@ namespace Galnelio.Artikel.PVM.Data
 		/// <returns>Der ermittelte HashCode</returns>
 		public override int GetHashCode()
 		{
-			return base.GetHashCode();
+			return ((object)this.Eta_Absolut == null) ? 0 : this.Eta_Absolut.GetHashCode();
 		}
 		#endregion
 
