@@ -204,7 +204,8 @@ namespace Galnelio.Artikel.PVM.Data
 		/// <returns>Der ermittelte HashCode</returns>
 		public override int GetHashCode()
 		{
-			return base.GetHashCode();
+			// Equal cells have equal cell materials, whose hash code follows their text key.
+			return ((object)this.Zellenmaterial == null) ? 0 : this.Zellenmaterial.GetHashCode();
 		}
 		#endregion
 
