@@ -204,11 +204,14 @@ namespace Galnelio.Artikel.PVM.Data {
             if (obj as ZulaessigesPotenzial == null) return -1;
             // Object.Equals reaches the overridden Equals, so equal flag values give 0.
             if (Object.Equals(this, obj)) return 0;
-            // Among unequal instances only the negative flag is looked at: if it differs the
-            // result is 1, otherwise -1. Example: this has NEGATIV true, the other false, result
-            // 1.
-            if(PotentialNegativZulaessig != ((ZulaessigesPotenzial)obj).PotentialNegativZulaessig) return 1;
-            return -1;
+            // Among unequal instances the flags are compared in turn, negative flag first, with
+            // false before true. Example: this has NEGATIV true, the other false, result 1.
+            ZulaessigesPotenzial other = (ZulaessigesPotenzial)obj;
+            int result = PotentialNegativZulaessig.CompareTo(other.PotentialNegativZulaessig);
+            if (result == 0) result = PotentialPositivZulaessig.CompareTo(other.PotentialPositivZulaessig);
+            if (result == 0) result = PotentialWechselndZulaessig.CompareTo(other.PotentialWechselndZulaessig);
+            if (result == 0) result = PotentialWechselndBisPDCWRZulaessig.CompareTo(other.PotentialWechselndBisPDCWRZulaessig);
+            return result;
         }
 
         #endregion
