@@ -266,7 +266,7 @@ namespace Galnelio.Artikel.WR.Data {
         /// Gibt den von der aktuellen Object-Instanz generierten Hashcode zurück.
         /// </summary>
         public override int GetHashCode() {
-            return base.GetHashCode();
+            return unchecked((this.AnschlussklemmenAnzahl * 4) ^ (this.MussBeschaltenWerden ? 2 : 0) ^ (this.LeistungsgrenzenBeachten ? 1 : 0));
         }
 
         /// <summary>
