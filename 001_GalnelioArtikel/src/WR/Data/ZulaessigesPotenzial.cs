@@ -155,7 +155,7 @@ namespace Galnelio.Artikel.WR.Data
 		/// <inheritdoc/>
 		public override int GetHashCode()
 		{
-			return base.GetHashCode();
+			return ( PotentialPositivZulaessig ? 1 : 0 ) | ( PotentialNegativZulaessig ? 2 : 0 ) | ( PotentialWechselndZulaessig ? 4 : 0 );
 		}
 
 		
