@@ -611,6 +611,18 @@ namespace Galnelio.Artikel
 			{
 				return false;
 			}
+			if (left.UAC != right.UAC)
+			{
+				return false;
+			}
+			if (left.Abmessung != right.Abmessung)
+			{
+				return false;
+			}
+			if (left.IDCMax != right.IDCMax)
+			{
+				return false;
+			}
 			return true;
 		}
 
