@@ -43,7 +43,7 @@ namespace omron.controls
     /// Dependency Property
     /// </summary>
     public static readonly DependencyProperty ButtonsTriggerLargeChangeProperty =
-        DependencyProperty.Register("TriggerTogglesLargeChange", typeof (bool), typeof (Numeric),
+        DependencyProperty.Register("ButtonsTriggerLargeChange", typeof (bool), typeof (Numeric),
             new FrameworkPropertyMetadata(false));
 
     /// <summary>
@@ -148,9 +148,15 @@ namespace omron.controls
     /// </summary>
     public Numeric()
     {
-      // Every instance subscribes to the shared static event, so one ChangeCulture call refreshes
-      // all of them.
-      OnCultureChanged += NumericOnOnCultureChanged;
+      // Every loaded instance subscribes to the shared static event, so one ChangeCulture call
+      // refreshes all of them; loading again also shows a culture changed while unloaded.
+      Loaded += (p_Sender, p_E) =>
+      {
+        OnCultureChanged -= NumericOnOnCultureChanged;
+        OnCultureChanged += NumericOnOnCultureChanged;
+        NumericOnOnCultureChanged();
+      };
+      Unloaded += (p_Sender, p_E) => OnCultureChanged -= NumericOnOnCultureChanged;
       ValueChanged += NumericUpDownValueChanged;
       // The bindings live on the control itself, so the commands work for any element inside it
       // that routes them up.
