@@ -105,8 +105,8 @@ namespace omron.controls
             }
 
             // The length counted is the fraction already in the box, before the new digit is
-            // added.
-            if (values[1].Length > updown.DecimalPlaces)
+            // added; a digit typed into the integer part or over a selection is not counted.
+            if (values[1].Length >= updown.DecimalPlaces && control.CaretIndex > values[0].Length && control.SelectionLength == 0)
             {
                 p_E.Handled = true;
                 return;
@@ -130,7 +130,7 @@ namespace omron.controls
             double value = 0.0;
 
             // Text that does not parse leaves the key to the TextBox's default handling.
-            if (!double.TryParse(control.Text, out value)) { return; }
+            if (!double.TryParse(control.Text, NumberStyles.Number, CultureInfo.CurrentUICulture, out value)) { return; }
 
             // コントロールを取得
             NumericUpDown updown = this.FindParent<NumericUpDown>(control);
