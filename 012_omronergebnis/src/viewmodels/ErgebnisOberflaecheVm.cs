@@ -82,7 +82,7 @@ namespace omron.ergebnis.viewmodels
             {
                 // RunWorkerCompleted runs on the UI thread, so subscribers of the completion event
                 // may update bindings directly.
-                if (p_E.Result != null)
+                if (p_E.Error == null && p_E.Result != null)
                 {
                     m_EventAggregator.GetEvent<AuslegungAbgeschlossenEvent>().Publish(p_E.Result as Galnelio.Auslegung.Kombination.DataList);
                 }
