@@ -64,8 +64,7 @@ namespace omron.generator.services
 		{
 			var solSModule = m_VerwaltungsService.GetPvModulDatenbank();
 
-			// Stays null when the user module cache is already filled and not forced, so then only
-			// database manufacturers are listed.
+			// Taken from the user module cache, which is loaded first when it is empty or forced.
 			List<IPvModulM> module = null;
 			if (p_Force)
 				m_BenutzerModule = null;
@@ -76,10 +75,12 @@ namespace omron.generator.services
 				var antwortModulListe = m_VerwaltungsService.GetBenutzerPvModulDatenbank(p_Force);
 				if (antwortModulListe.Erfolgreich && antwortModulListe.Daten != null)
 				{
-					module = new List<IPvModulM>(antwortModulListe.Daten);
+					m_BenutzerModule = new List<IPvModulM>(antwortModulListe.Daten);
 				}
 			}
 
+
+			module = m_BenutzerModule;
 
 			// Database manufacturers are grouped by ID and take the name of the first module with
 			// that ID.
@@ -368,6 +369,11 @@ namespace omron.generator.services
 				// Hole zuerst das PV-Modul aus der SolS Datenbank
 				PVModul modul = module.SingleOrDefault(p_M => p_M.Artikelnummer.ArtikelnummerSolS.Equals(p_ModulArtNr));
 				// Wenn das PV_Modul aus SolS null ist, dann ist es vermutlich ein Benutzerdefinierter Artikel, hole diesen
+				if (modul == null && (m_BenutzerModule == null || m_BenutzerModule.Count == 0))
+				{
+					var modulListe = m_VerwaltungsService.GetBenutzerPvModulDatenbank();
+					m_BenutzerModule = modulListe.Erfolgreich && modulListe.Daten != null ? new List<IPvModulM>(modulListe.Daten) : new List<IPvModulM>();
+				}
 				IPvModulM ret = modul != null ? ConvertModul(modul) : m_BenutzerModule.SingleOrDefault(p_Um => p_Um.ArtNr.Equals(p_ModulArtNr));
 
 				antwortObjekt = m_AntwortHelperService.GetAntwortObjekt(true, ret);
