@@ -25,8 +25,9 @@ namespace omron.generator.viewmodels
 			set
 			{
 				m_Art = value;
-				// Name is not raised here; bindings to Name refresh only on a language change.
+				// Name depends on Art, so bindings to Name refresh here as well.
 				RaisePropertyChanged(() => Art);
+				RaisePropertyChanged(() => Name);
 			}
 		}
 
