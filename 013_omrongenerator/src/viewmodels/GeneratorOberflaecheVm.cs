@@ -242,6 +242,10 @@ namespace omron.generator.viewmodels
 
             var generatorDataService = m_UnityContainer.Resolve<IGeneratorService>();
             var antwortModul = generatorDataService.GetPvModul(generator.ModulTyp);
+            if (!antwortModul.Erfolgreich || antwortModul.Daten == null)
+            {
+                return;
+            }
 
             // Modules with the DUENNFILM or TANDEM cell type raise a warning. Any other module
             // clears the warning.
@@ -485,7 +489,11 @@ namespace omron.generator.viewmodels
             {
                 if(en.Current is IKategorieVm && ((IKategorieVm) en.Current).Id.Equals(landId))
                 {
+                    var warAktuell = LandListe.CurrentItem == en.Current;
                     LandListe.MoveCurrentTo(en.Current);
+                    // Called explicitly when the land was already current, because no
+                    // CurrentChanged is raised then and the site list would not be loaded.
+                    if (warAktuell) LandListeCurrentChanged(LandListe, new EventArgs());
                     return;
                 }
             }
