@@ -72,8 +72,8 @@ namespace omron.mitteilung.viewmodels {
         /// <param name="p_Anzahl">Anzahl der Module</param>
         public void setAnzahl(int p_TgNummer, int p_Anzahl) {
             // Generator numbers other than 1 to 3, and slots with no view model yet, are ignored.
-            // Unlike OnModulanzahlChanged, no change notification is raised here, so the
-            // TG*Visible bindings are not refreshed.
+            // Like OnModulanzahlChanged, a change notification is raised afterwards, so the
+            // TG*Visible bindings are refreshed.
             switch (p_TgNummer) {
                 case 1:
                     if (m_TG1 != null) {
@@ -93,6 +93,7 @@ namespace omron.mitteilung.viewmodels {
                     }
                     break;
             }
+            RaisePropertyChanged(String.Empty);
         }
 
         #region Public Properties
