@@ -441,7 +441,7 @@ namespace omron.update.services {
                 var pathElements = p_Path.Split(Path.DirectorySeparatorChar).ToList();
                 while (pathElements.Count > 0) {
                     createdPath = Path.Combine(createdPath, pathElements[0]);
-                    if (Path.HasExtension(createdPath)) {
+                    if (pathElements.Count == 1 && Path.HasExtension(createdPath)) {
                         if (!File.Exists(createdPath)) {
                             var fs = File.Create(createdPath);
                             fs.Close();
@@ -697,6 +697,10 @@ namespace omron.update.services {
             var url = getCompleteHTTPString(update, p_Folder: C_ORDNERDATENBANKEN);
             if (string.IsNullOrEmpty(url)) return;
             var uploadPath = Path.Combine(GetTempUpdatePath("DB"), update);
+            if (!Path.GetFullPath(uploadPath).StartsWith(Path.GetFullPath(GetTempUpdatePath("DB")) + Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase)) {
+                downloadDatenbankUpdate();
+                return;
+            }
             var path = createPathUnderAppdata(Path.GetDirectoryName(uploadPath));
             if (string.IsNullOrEmpty(path)) return;
 
