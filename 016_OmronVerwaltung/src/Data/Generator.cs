@@ -86,6 +86,7 @@ namespace omron.verwaltung.data
             if (p_Reader.IsEmptyElement)
             {
                 p_Reader.ReadElementString();
+                return;
             }
 
             // The name of the wrapping element is read at runtime, so the loop stops at whatever
@@ -168,15 +169,24 @@ namespace omron.verwaltung.data
                                             TeilGeneratorListe.Add(i, teilGen);
 
                                             break;
+
+                                        default:
+                                            p_Reader.Skip();
+                                            break;
                                     }
                                 }
                             }
 
                             break;
 
+                        default:
+                            p_Reader.Skip();
+                            break;
                     }
                 }
             }
+
+            p_Reader.ReadEndElement();
         }
 
         /// <summary>
