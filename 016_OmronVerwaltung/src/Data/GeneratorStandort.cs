@@ -244,6 +244,7 @@ namespace omron.verwaltung.data
             if (p_Reader.IsEmptyElement)
             {
                 p_Reader.ReadElementString();
+                return;
             }
 
             // The wrapping element name comes from the caller's XML, e.g. GeneratorStandort when
@@ -334,9 +335,15 @@ namespace omron.verwaltung.data
                         case "DenmarkKp100LOnly":
                             DenmarkKp100LOnly = p_Reader.ReadElementContentAsBoolean();
                             break;
+
+                        default:
+                            p_Reader.Skip();
+                            break;
                     }
                 }
             }
+
+            p_Reader.ReadEndElement();
 
 
         }
