@@ -145,8 +145,12 @@ public class Projekt : IProjekt, IXmlSerializable
 			}
 			while (p_Reader.LocalName != "WechselrichterListe" || p_Reader.NodeType != XmlNodeType.EndElement)
 			{
-			    if (p_Reader.NodeType != XmlNodeType.Element && !p_Reader.Read())
-				break;
+			    if (p_Reader.NodeType != XmlNodeType.Element)
+			    {
+				if (!p_Reader.Read())
+				    break;
+				continue;
+			    }
 			    var l_Wechselrichter = Container.UnityContainer.Resolve<IWechselrichterM>();
 			    ((IXmlSerializable)l_Wechselrichter).ReadXml(p_Reader);
 			    m_WechselrichterListe.Add(l_Wechselrichter);
@@ -161,7 +165,7 @@ public class Projekt : IProjekt, IXmlSerializable
 			Kombination.ReadXml(p_Reader);
 			break;
 		    case "Ertrag":
-			Ertrag = s_UnityContainer.Resolve<IErtrag>();
+			Ertrag = (s_UnityContainer ?? Container.UnityContainer).Resolve<IErtrag>();
 			((IXmlSerializable)Ertrag).ReadXml(p_Reader);
 			break;
 
