@@ -49,6 +49,7 @@ public class Projektdaten : IProjektdaten, IXmlSerializable
 	if (p_Reader.IsEmptyElement)
 	{
 	    p_Reader.ReadElementString();
+	    return;
 	}
 
 	// The container name comes from the input, and the same name ends the loop.
@@ -79,6 +80,10 @@ public class Projektdaten : IProjektdaten, IXmlSerializable
 			break;
 		}
 	    }
+	}
+	if (p_Reader.NodeType == XmlNodeType.EndElement)
+	{
+	    p_Reader.ReadEndElement();
 	}
     }
 
