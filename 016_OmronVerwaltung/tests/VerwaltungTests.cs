@@ -163,6 +163,13 @@ namespace omron.verwaltung.Tests
             Assert.Contains(service.GetBenutzerPvModulDatenbank().Daten, p_M => p_M.Name == "Eigen 250");
             Assert.False(container.Resolve<Auslegung>().Loading);
             Assert.NotNull(service.LadeAuslegung());
+
+            // A file with an element this version does not know, in the generator, its site and each roof, opens all the same
+            string neuer = Path.Combine(ordner, "neuer.pvp");
+            File.WriteAllText(neuer, File.ReadAllText(datei).Replace("<GeneratorStandort>", "<Neu>1</Neu><GeneratorStandort><Neu>1</Neu>").Replace("<Teilgenerator>", "<Teilgenerator><Neu>1</Neu>"));
+            var neu = Starte(ordner).Resolve<IVerwaltungsService>();
+            Assert.True(System.Threading.Tasks.Task.Run(() => neu.OeffneProjekt(neuer)).Wait(TimeSpan.FromSeconds(30)), "no end");
+            Assert.Equal(new object[] { "501", 20, 12 }, new object[] { neu.LadeStandort(), neu.LadeTeilgenerator(1).Modulanzahl, neu.LadeTeilgenerator(2).Modulanzahl });
         }
 
         // V4: die Nachfrage, wie das Schließen des Hauptfensters sie stellt (false hält es offen): ein gerade

@@ -46,6 +46,7 @@ public class Teilgenerator : ITeilgenerator, IXmlSerializable
 	if (p_Reader.IsEmptyElement)
 	{
 	    p_Reader.ReadElementString();
+	    return;
 	}
 
 	var elementName = p_Reader.LocalName;
@@ -78,6 +79,12 @@ public class Teilgenerator : ITeilgenerator, IXmlSerializable
 		    // The module reads its own subtree.
 		    Modul = UnityContainer.Resolve<IPvModulM>();
 		    ((IXmlSerializable)Modul).ReadXml(p_Reader);
+		    break;
+		default:
+		    if (p_Reader.NodeType == XmlNodeType.Element)
+		    {
+			p_Reader.Skip();
+		    }
 		    break;
 	    }
 	}
