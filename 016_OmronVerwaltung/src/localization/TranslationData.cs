@@ -53,8 +53,6 @@ namespace omron.verwaltung.localization
         public TranslationData(string p_Key)
         {
             this.m_Key = p_Key;
-            // Every instance listens for language switches from construction on.
-            TranslationManager.LanguageChanged += this.TranslationManager_LanguageChanged;
         }
 
 
@@ -86,6 +84,11 @@ namespace omron.verwaltung.localization
                     // retries with the newer list.
                     current = System.Threading.Interlocked.CompareExchange<PropertyChangedEventHandler>(ref this.propertyChangedEvent, combined, expected);
                 } while (current != expected);
+                // The instance listens for language switches only while PropertyChanged has subscribers.
+                if (expected == null && combined != null)
+                {
+                    TranslationManager.LanguageChanged += this.TranslationManager_LanguageChanged;
+                }
             }
             remove
             {
@@ -97,6 +100,10 @@ namespace omron.verwaltung.localization
                     reduced = expected - value;
                     current = System.Threading.Interlocked.CompareExchange<PropertyChangedEventHandler>(ref this.propertyChangedEvent, reduced, expected);
                 } while (current != expected);
+                if (expected != null && reduced == null)
+                {
+                    TranslationManager.LanguageChanged -= this.TranslationManager_LanguageChanged;
+                }
             }
         }
 
