@@ -759,6 +759,11 @@ namespace omron.verwaltung.viewmodels
                 m_Zelltypen = new List<IZelltypVm>(response.Daten);
                 ZelltypenListe = new ListCollectionView(response.Daten.ToList());
             }
+            else
+            {
+                m_Zelltypen = new List<IZelltypVm>();
+                ZelltypenListe = new ListCollectionView(new List<IZelltypVm>());
+            }
 
         }
 
