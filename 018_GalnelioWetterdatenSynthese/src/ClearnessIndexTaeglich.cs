@@ -62,7 +62,8 @@ namespace Galnelio.WetterdatenSynthese
             double varianzDerReihe;
 
             // A whole month is redrawn until its spread reaches the target variance and the mean
-            // ratio is within 0.01 of 1; the loop has no cap, so unreachable targets never end it.
+            // ratio is within 0.01 of 1; the loop has no cap, but stops after one pass when the
+            // 0.05 floor alone keeps every ratio above 1.01.
             do
             {
                 double summe = 0.0;
@@ -117,8 +118,8 @@ namespace Galnelio.WetterdatenSynthese
                     // day that can take the excess.
                     verhaeltnis[index] = (kdTaeglich[index] * extraterrestrisch) / clearSky.E_G_clear_hor_day_global;
                     summe += x;
-                    // Skipped for a zero monthly index; the variance then stays 0 and the outer
-                    // loop cannot end, because varianz is never below 0.01.
+                    // Skipped for a zero monthly index; the variance then stays 0, and the outer
+                    // loop ends only through the floor condition, because varianz is never below 0.01.
                     if (p_MonatlichenClearnesIndex != 0.0)
                     {
                         quadratsumme += Math.Pow((kdTaeglich[index] / p_MonatlichenClearnesIndex) - 1.0, 2.0);
@@ -127,7 +128,7 @@ namespace Galnelio.WetterdatenSynthese
                 mittelwert = summe / tageImMonat;
                 varianzDerReihe = quadratsumme / tageImMonat;
             }
-            while ((varianzDerReihe < varianz) || (Math.Abs(1.0 - mittelwert) > 0.01));
+            while (((varianzDerReihe < varianz) || (Math.Abs(1.0 - mittelwert) > 0.01)) && (p_MonatlichenClearnesIndex * 1.01 >= 0.05));
 
             for (int index = 0; index < tageImMonat; index++)
             {

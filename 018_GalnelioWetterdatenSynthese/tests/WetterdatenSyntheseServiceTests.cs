@@ -73,6 +73,15 @@ namespace Galnelio.WetterdatenSynthese.Tests
             double nord = service.GetJahresSummeEinstrahlung(Zeitschritte(30, 0), EinstrahlungsdatenDarstellung.Zeitschritte);
             Assert.True(sued > 1.05 * flach, sued + " <= " + flach);
             Assert.True(nord < flach, nord + " >= " + flach);
+
+            // A site in the far north with no sun in December and January: the year ends and keeps its sum.
+            ZeitschritteUebergabe polar = Zeitschritte(0, 180);
+            polar.Rohdaten.Breitengrad = 70;
+            double[] polarMonate = { 0, 5, 30, 80, 130, 160, 150, 100, 45, 15, 1, 0 };
+            polar.Rohdaten.Einstrahlungsdaten = (double[])polarMonate.Clone();
+            var jahr = System.Threading.Tasks.Task.Run(() => service.GetJahresSummeEinstrahlung(polar, EinstrahlungsdatenDarstellung.Zeitschritte));
+            Assert.True(jahr.Wait(TimeSpan.FromSeconds(60)), "no end");
+            Assert.InRange(jahr.Result, 0.97 * polarMonate.Sum(), 1.02 * polarMonate.Sum());
         }
 
         [Fact]
