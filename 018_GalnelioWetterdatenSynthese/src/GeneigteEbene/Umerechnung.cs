@@ -272,7 +272,7 @@ namespace Galnelio.WetterdatenSynthese.GeneigteEbene
                 GBTiltH = 0;
             }
 
-            double Faktor_1 = F11 + F12 * delta + F13 * SunZenithalFormula;
+            double Faktor_1 = System.Math.Max(0, F11 + F12 * delta + F13 * SunZenithalFormula);
             double Faktor_2 = F21 + F22 * delta + F23 * SunZenithalFormula;
 
             // A surface facing away from the sun gets no circumsolar contribution. Faktor_1 and
