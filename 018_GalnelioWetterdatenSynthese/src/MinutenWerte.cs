@@ -224,7 +224,12 @@ namespace Galnelio.WetterdatenSynthese {
                 } else if (p_Diffus_Fraction[i].Sonnenstand.Sonnenhoeh > 0 &
                             p_Diffus_Fraction[i + 1].Sonnenstand.Sonnenhoeh == 0 & i > 0) {
 
-                    rtm = p_Diffus_Fraction[i - 1].G_G_hor_global / p_Diffus_Fraction[i - 1].G_G_clear_hor_global;
+                    rtm = 0;
+                    if (p_Diffus_Fraction[i - 1].G_G_clear_hor_global > 0) {
+                        rtm = p_Diffus_Fraction[i - 1].G_G_hor_global / p_Diffus_Fraction[i - 1].G_G_clear_hor_global;
+                    } else if (p_Diffus_Fraction[i].G_G_clear_hor_global > 0) {
+                        rtm = p_Diffus_Fraction[i].G_G_hor_global / p_Diffus_Fraction[i].G_G_clear_hor_global;
+                    }
 
                     // A current hour without measured global reuses the previous hour's ratio.
                     if (p_Diffus_Fraction[i].G_G_hor_global > 0) {
@@ -233,7 +238,7 @@ namespace Galnelio.WetterdatenSynthese {
                         rt = rtm;
                     }
 
-                    p = p_Diffus_Fraction[i - 1].G_G_hor_global / p_Diffus_Fraction[i - 1].G_G_clear_hor_global;
+                    p = rtm;
 
                     if (rtm > 1.5) {
                         rtm = 1.5;
@@ -343,7 +348,7 @@ namespace Galnelio.WetterdatenSynthese {
                 sortiert[i] = t_ligoh[indexarr[i]];
             }
 
-            return t_ligoh;
+            return sortiert;
         }
 
         /// <summary>
@@ -583,7 +588,7 @@ namespace Galnelio.WetterdatenSynthese {
             double[] cg2 = new double[60];
             int gefunden = 0;
             int position = 1;
-            int wechsel = 0;
+            int wechsel = 1;
 
             double rt, u, r, i, p, rdn;
 
