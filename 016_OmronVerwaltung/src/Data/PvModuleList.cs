@@ -100,6 +100,10 @@ namespace omron.verwaltung.data
                             ((IXmlSerializable)model).ReadXml(p_Reader);
                             List.Add(model);
                             break;
+
+                        default:
+                            p_Reader.Skip();
+                            break;
                     }
                 }
             }
