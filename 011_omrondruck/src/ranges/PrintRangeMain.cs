@@ -501,11 +501,11 @@ namespace omron.druck.ranges
                 IAntwortObjekt<IPvModulM> pvModul = m_GeneratorService.GetPvModul(teilgenerator.PvModulSolSArtNr);
                 IAntwortObjekt<IHerstellerM> hersteller = m_GeneratorService.GetHersteller(teilgenerator.PvModulHersteller);
 
-                // When a lookup fails this sub-array is left out, so the section still comes to an
-                // end.
+                // When a lookup fails or finds nothing this sub-array is left out, so the section
+                // still comes to an end.
                 if (m_GeneratorStandort == null ||
-                    !pvModul.Erfolgreich ||
-                    !hersteller.Erfolgreich)
+                    !pvModul.Erfolgreich || pvModul.Daten == null ||
+                    !hersteller.Erfolgreich || hersteller.Daten == null)
                 {
                     continue;
                 }

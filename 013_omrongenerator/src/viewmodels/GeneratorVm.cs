@@ -671,7 +671,7 @@ namespace omron.generator.viewmodels
                     return String.Empty;
                 }
                 var antwort = m_GeneratorService.GetPvModul(m_Model.ModulTyp);
-                if (!antwort.Erfolgreich)
+                if (!antwort.Erfolgreich || antwort.Daten == null)
                 {
                     return String.Empty;
                 }
@@ -699,7 +699,7 @@ namespace omron.generator.viewmodels
                 }
 
                 antwortObj = m_GeneratorService.GetPvModul(m.ArtNr);
-                if (!antwortObj.Erfolgreich)
+                if (!antwortObj.Erfolgreich || antwortObj.Daten == null)
                 {
                     return String.Empty;
                 }
