@@ -271,14 +271,14 @@ namespace Galnelio.Artikel
     }
 
     /// <summary>
-    /// Hash rests on ID alone, yet ID is ignored by Equals; two equal articles with different IDs
-    /// hash differently. A null ID gives 0.
+    /// Hash rests on the SolS article number, which equal articles share; ID takes no part, as in
+    /// Equals. A missing number gives 0.
     /// </summary>
     public override int GetHashCode()
     {
-      if (ID != null)
+      if (Artikelnummer != null && Artikelnummer.ArtikelnummerSolS != null)
       {
-        return ID.GetHashCode();
+        return Artikelnummer.ArtikelnummerSolS.GetHashCode();
       }
 
       return 0;

@@ -134,10 +134,10 @@ namespace Galnelio.Artikel
         }
 
         /// <summary>
-        /// This hides object.Equals rather than overriding it, so a call made through an object
-        /// reference does not reach this comparison.
+        /// Overrides the inherited Equals, so calls made through an object reference also compare
+        /// the junction box properties.
         /// </summary>
-        public new bool Equals(object p)
+        public override bool Equals(object p)
         {
             return Modulverteiler.Equals(this, p);
         }

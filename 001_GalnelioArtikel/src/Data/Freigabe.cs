@@ -152,7 +152,7 @@ namespace Galnelio.Artikel.Data {
         /// Gibt den von der aktuellen Object-Instanz generierten Hashcode zurück.
         /// </summary>
         public override int GetHashCode() {
-            return base.GetHashCode();
+            return Freigegeben.GetHashCode();
         }
 
         #endregion

@@ -225,7 +225,7 @@ Namespace Kombination
         End Function
 
         Public Overrides Function GetHashCode() As Integer
-            Return MyBase.GetHashCode()
+            Return m_ModulVariationDurchgefuert.GetHashCode()
         End Function
 
         ''' <summary>

@@ -127,8 +127,7 @@ namespace Galnelio.Artikel.PVM.Data
         /// <returns>Hash-Code des Objektes</returns>
         public override int GetHashCode()
         {
-            // The hash code is based on identity, not on MaxSystemspannung or MaxRueckstrom.
-            return base.GetHashCode();
+            return ((object)MaxSystemspannung == null) ? 0 : MaxSystemspannung.GetHashCode();
         }
 
         #endregion

@@ -190,7 +190,7 @@ namespace Galnelio.Artikel.PVM.Data
 
         public override int GetHashCode()
         {
-            return base.GetHashCode();
+            return ((object)InReihe == null) ? 0 : InReihe.GetHashCode();
         }
 
         public bool Equals(ModelParameter other)

@@ -164,7 +164,7 @@ namespace Galnelio.Artikel.PVM.Data {
         /// Gibt den von der aktuellen Object-Instanz generierten Hashcode zurück.
         /// </summary>
         public override int GetHashCode() {
-            return base.GetHashCode();
+            return ( PotentialPositivZulaessig ? 1 : 0 ) | ( PotentialNegativZulaessig ? 2 : 0 ) | ( PotentialWechselndZulaessig ? 4 : 0 ) | ( PotentialWechselndBisPDCWRZulaessig ? 8 : 0 );
         }
 
         /// <summary>

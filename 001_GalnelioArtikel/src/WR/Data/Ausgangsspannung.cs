@@ -168,7 +168,7 @@ namespace Galnelio.Artikel.WR.Data
 		/// <inheritdoc/>
 		public override int GetHashCode()
 		{
-			return base.GetHashCode();
+			return ((object)UNenn == null) ? 0 : UNenn.GetHashCode();
 		}
 
 		

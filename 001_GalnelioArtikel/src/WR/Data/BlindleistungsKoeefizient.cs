@@ -146,8 +146,7 @@ namespace Galnelio.Artikel.WR.Data
         /// <returns>Hash-Code des Objektes</returns>
         public override int GetHashCode()
         {
-            // The hash code reflects object identity only.
-            return base.GetHashCode();
+            return ((object)CosPhiUebererregt == null) ? 0 : CosPhiUebererregt.GetHashCode();
         }
 
         #endregion

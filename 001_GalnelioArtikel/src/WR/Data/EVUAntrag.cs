@@ -188,8 +188,7 @@ namespace Galnelio.Artikel.WR.Data
         /// <returns>Hash-Code des Objektes</returns>
         public override int GetHashCode()
         {
-            // The hash code depends on the instance identity, not on the compared fields.
-            return base.GetHashCode();
+            return Pulszahl;
         }
 
         #endregion

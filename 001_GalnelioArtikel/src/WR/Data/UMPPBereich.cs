@@ -146,8 +146,7 @@ namespace Galnelio.Artikel.WR.Data
         /// <returns>Hash-Code des Objektes</returns>
         public override int GetHashCode()
         {
-            // The hash code comes from object identity and is not derived from UmppMin or UmppMax.
-            return base.GetHashCode();
+            return ((object)UmppMin == null) ? 0 : UmppMin.GetHashCode();
         }
 
         #endregion

@@ -159,7 +159,7 @@ namespace Galnelio.Artikel.WR.Data {
         /// Gibt den von der aktuellen Object-Instanz generierten Hashcode zurück.
         /// </summary>
         public override int GetHashCode() {
-            return base.GetHashCode();
+            return ((object)Eigenverbrauch == null) ? 0 : Eigenverbrauch.GetHashCode();
         }
 
         /// <summary>

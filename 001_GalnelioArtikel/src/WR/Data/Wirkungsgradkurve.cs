@@ -180,7 +180,7 @@ namespace Galnelio.Artikel.WR.Data
 		/// <returns>Der ermittelte HashCode</returns>
 		public override int GetHashCode()
 		{
-			return base.GetHashCode();
+			return ((object)UEingang == null) ? 0 : UEingang.GetHashCode();
 		}
 		#endregion
 
