@@ -34,7 +34,6 @@ namespace omron.generator.localization
 		public TranslationData(string p_Key)
 		{
 			this.m_Key = p_Key;
-			TranslationManager.LanguageChanged += new TranslationManager.LanguageChangedHandler(this.TranslationManager_LanguageChanged);
 		}
 
 		private void TranslationManager_LanguageChanged()
@@ -43,12 +42,31 @@ namespace omron.generator.localization
 		}
 
 		#region INotifyPropertyChanged Members
-		public event PropertyChangedEventHandler PropertyChanged;
+		private PropertyChangedEventHandler m_PropertyChanged;
+
+		/// <summary>
+		/// The instance listens for language switches only while this event has subscribers.
+		/// </summary>
+		public event PropertyChangedEventHandler PropertyChanged
+		{
+			add
+			{
+				if (this.m_PropertyChanged == null && value != null)
+					TranslationManager.LanguageChanged += new TranslationManager.LanguageChangedHandler(this.TranslationManager_LanguageChanged);
+				this.m_PropertyChanged += value;
+			}
+			remove
+			{
+				this.m_PropertyChanged -= value;
+				if (this.m_PropertyChanged == null)
+					TranslationManager.LanguageChanged -= new TranslationManager.LanguageChangedHandler(this.TranslationManager_LanguageChanged);
+			}
+		}
 
 		protected virtual void RaisePropertyChanged(string p_PropertyName)
 		{
-			if (this.PropertyChanged != null)
-				this.PropertyChanged(this, new PropertyChangedEventArgs(p_PropertyName));
+			if (this.m_PropertyChanged != null)
+				this.m_PropertyChanged(this, new PropertyChangedEventArgs(p_PropertyName));
 		}
 
 		protected virtual void RaisePropertyChanged<T>(Expression<System.Func<T>> p_PropertyExpression)

@@ -55,8 +55,6 @@ namespace omron.update.localization {
         /// <param name="p_Key">unique localization key</param>
         public TranslationData(string p_Key) {
             m_Key = p_Key;
-            TranslationManager.LanguageChanged += TranslationManager_LanguageChanged;
-
         }
 
         void TranslationManager_LanguageChanged() {
@@ -69,10 +67,24 @@ namespace omron.update.localization {
 
         #region INotifyPropertyChanged Members
 
+        private PropertyChangedEventHandler m_PropertyChanged;
+
         /// <summary>
-        /// Occurs when a property value changes.
+        /// Occurs when a property value changes. The instance listens for language switches only
+        /// while this event has subscribers.
         /// </summary>
-        public event PropertyChangedEventHandler PropertyChanged;
+        public event PropertyChangedEventHandler PropertyChanged {
+            add {
+                if (m_PropertyChanged == null && value != null)
+                    TranslationManager.LanguageChanged += TranslationManager_LanguageChanged;
+                m_PropertyChanged += value;
+            }
+            remove {
+                m_PropertyChanged -= value;
+                if (m_PropertyChanged == null)
+                    TranslationManager.LanguageChanged -= TranslationManager_LanguageChanged;
+            }
+        }
 
         /// <summary>
         /// Notifies clients that a property value has changed.
@@ -80,8 +92,8 @@ namespace omron.update.localization {
         /// <param name="p_PropertyName">Name of the property.</param>
         protected virtual void RaisePropertyChanged(string p_PropertyName) {
             // The event is null until a handler subscribes.
-            if (this.PropertyChanged != null)
-                this.PropertyChanged(this, new PropertyChangedEventArgs(p_PropertyName));
+            if (this.m_PropertyChanged != null)
+                this.m_PropertyChanged(this, new PropertyChangedEventArgs(p_PropertyName));
         }
 
         /// <summary>
