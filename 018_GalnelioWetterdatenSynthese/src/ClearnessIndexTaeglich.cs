@@ -112,7 +112,7 @@ namespace Galnelio.WetterdatenSynthese
                             x = kdTaeglich[index] / p_MonatlichenClearnesIndex;
                         }
                     }
-                    Clear_Sky_Taeglich_Data clearSky = (Clear_Sky_Taeglich_Data)Clear_Sky.Clear_Sky_Taeglich(p_Truebungszone, p_TruebungFourier, p_HoeheNN, p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, tagMonatsAnfang + index);
+                    Clear_Sky_Taeglich_Data clearSky = Clear_Sky.Clear_Sky_Taeglich(p_Truebungszone, p_TruebungFourier, p_HoeheNN, p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, tagMonatsAnfang + index);
                     double extraterrestrisch = extraterrestrischen_Horizontalstrahlung.BerechneTagesWert(p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, tagMonatsAnfang + index);
                     // Ratio of the daily global value to the clear-sky value, used later to pick a
                     // day that can take the excess.
@@ -132,16 +132,16 @@ namespace Galnelio.WetterdatenSynthese
 
             for (int index = 0; index < tageImMonat; index++)
             {
-                Clear_Sky_Taeglich_Data data2 = (Clear_Sky_Taeglich_Data)Clear_Sky.Clear_Sky_Taeglich(p_Truebungszone, p_TruebungFourier, p_HoeheNN, p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, tagMonatsAnfang + index);
-                double num17 = extraterrestrischen_Horizontalstrahlung.BerechneTagesWert(p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, tagMonatsAnfang + index);
-                data.E_G_clear_hor_day_global[index] = data2.E_G_clear_hor_day_global;
+                Clear_Sky_Taeglich_Data clearSky = Clear_Sky.Clear_Sky_Taeglich(p_Truebungszone, p_TruebungFourier, p_HoeheNN, p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, tagMonatsAnfang + index);
+                double extraterrestrisch = extraterrestrischen_Horizontalstrahlung.BerechneTagesWert(p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, tagMonatsAnfang + index);
+                data.E_G_clear_hor_day_global[index] = clearSky.E_G_clear_hor_day_global;
                 // Days above the clear-sky maximum are reset to the clear-sky value plus a small
                 // random spread, and the excess is moved to one other day so that the monthly sum
                 // keeps its value.
-                if (kdTaeglich[index] > data2.kd_max_global)
+                if (kdTaeglich[index] > clearSky.kd_max_global)
                 {
                     double alterWert = kdTaeglich[index];
-                    kdTaeglich[index] = ((1.0 + Functions.Gleich_in_Normal(0.025)) * data2.E_G_clear_hor_day_global) / num17;
+                    kdTaeglich[index] = ((1.0 + Functions.Gleich_in_Normal(0.025)) * clearSky.E_G_clear_hor_day_global) / extraterrestrisch;
                     double differenz = alterWert - kdTaeglich[index];
                     double versuche = 0.0;
                     bool flag = false;
@@ -150,15 +150,15 @@ namespace Galnelio.WetterdatenSynthese
                         // Target ratio drawn between 0.70 and 0.90; a day within ±2.5 % of it
                         // takes the whole excess.
                         double grenze = ((20.0 * Functions.Rnd.NextDouble()) + 70.0) / 100.0;
-                        for (int num21 = 0; num21 < tageImMonat; num21++)
+                        for (int tag = 0; tag < tageImMonat; tag++)
                         {
                             // The flag limits the transfer to the first matching day in this pass.
-                            if (!flag && ((verhaeltnis[num21] > (0.975 * grenze)) && (verhaeltnis[num21] < (1.025 * grenze))))
+                            if (!flag && ((verhaeltnis[tag] > (0.975 * grenze)) && (verhaeltnis[tag] < (1.025 * grenze))))
                             {
-                                kdTaeglich[num21] += differenz;
+                                kdTaeglich[tag] += differenz;
                                 // The recipient's ratio is updated with the capped day's
                                 // extraterrestrial and clear-sky values, not its own.
-                                verhaeltnis[num21] = (kdTaeglich[num21] * num17) / data2.E_G_clear_hor_day_global;
+                                verhaeltnis[tag] = (kdTaeglich[tag] * extraterrestrisch) / clearSky.E_G_clear_hor_day_global;
                                 flag = true;
                             }
                         }
@@ -173,9 +173,9 @@ namespace Galnelio.WetterdatenSynthese
 
             for (int index = 0; index < tageImMonat; index++)
             {
-                double num17 = extraterrestrischen_Horizontalstrahlung.BerechneTagesWert(p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, tagMonatsAnfang + index);
+                double extraterrestrisch = extraterrestrischen_Horizontalstrahlung.BerechneTagesWert(p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, tagMonatsAnfang + index);
                 data.kd_global_Taeglich_Im_Monat[index] = kdTaeglich[index];
-                data.E_G_hor_day_global_ImMonat[index] = kdTaeglich[index] * num17;
+                data.E_G_hor_day_global_ImMonat[index] = kdTaeglich[index] * extraterrestrisch;
             }
             return data;
         }
