@@ -10,7 +10,7 @@ namespace Galnelio.Artikel.Tests
 {
     public class ArtikelTests
     {
-        // L2: an article list written compressed and encrypted is read back equal; other settings cannot read it.
+        // An article list written compressed and encrypted is read back equal; other settings cannot read it.
         [Fact]
         public void Serialisierer_VerschluesseltUndKomprimiert_LiestDieListeGleichZurueck()
         {

@@ -12,7 +12,7 @@ using Xunit;
 
 namespace omron.common.Tests
 {
-    /// <summary>The catalogue articles wrapped as the design and the results page (E1, E2, E4, E7) use them.</summary>
+    /// <summary>The catalogue articles wrapped as the design and the results page use them.</summary>
     public class VerschaltungsTests
     {
         static WertMitEinheit W(double p_Wert, Unit p_Einheit) { return new WertMitEinheit(p_Wert, p_Einheit); }

@@ -94,11 +94,11 @@ namespace omron.druck.Tests
                            .Select(m => new[] { int.Parse(m.Groups[1].Value), int.Parse(m.Groups[2].Value), int.Parse(m.Groups[3].Value) }).ToList();
         }
 
-        // D1: Drucken aus dem Menü, wie das Modul den Dienst registriert: erst gespeichert, dann jede Seite mit Kopf und
+        // Drucken aus dem Menü, wie das Modul den Dienst registriert: erst gespeichert, dann jede Seite mit Kopf und
         // Fußzeile (Seite i von n, n = gedruckte Seiten), die Teile des Berichts in Reihenfolge, über Seitengrenzen
         // fortgesetzt: Standort, beide Dächer, die Auslegung mit ihrem Wechselrichter und der Ertrag des Projekts.
         [Fact]
-        public void D1_ProjektberichtDrucken()
+        public void ProjektberichtDrucken()
         {
             var ereignisse = new List<string>();
             IUnityContainer container = Starte(ereignisse);
@@ -136,10 +136,10 @@ namespace omron.druck.Tests
             Assert.NotEqual(texte[texte.IndexOf("Max. PV-Spannung") + 1], texte[texte.IndexOf("Max. MPP-Spannung") + 1]);
         }
 
-        // D1 Vorschau aus dem Menü: die Vorschau zeigt den Bericht, "Drucken" darin druckt ihn; beide
+        // Vorschau aus dem Menü: die Vorschau zeigt den Bericht, "Drucken" darin druckt ihn; beide
         // Durchgänge zählen ihre Seiten für sich (die Gesamtzahl verdoppelt sich nicht).
         [Fact]
-        public void D1_DruckvorschauUndDrucken()
+        public void DruckvorschauUndDrucken()
         {
             IUnityContainer container = Starte(new List<string>());
             var konfiguration = container.Resolve<IDruckKonfiguration>();
@@ -168,7 +168,7 @@ namespace omron.druck.Tests
         // Ist der Standort nicht zu finden, gibt GetStandort eine Warnung statt einer Ausnahme, und der Bericht lässt
         // die Projektdaten weg; Dächer, Ertrag und Auslegung bleiben.
         [Fact]
-        public void D1_OhneStandort()
+        public void OhneStandort()
         {
             IUnityContainer container = Starte(new List<string>());
             container.Resolve<IVerwaltungsService>().SpeichereStandort("999");

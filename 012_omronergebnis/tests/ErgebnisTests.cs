@@ -78,7 +78,7 @@ namespace omron.ergebnis.Tests
         }
 
         [Fact]
-        public void E1_AuslegungUeberZweiDaecher()
+        public void AuslegungUeberZweiDaecher()
         {
             var container = Starte(NeuerOrdner());
             Projekt(container);
@@ -94,7 +94,7 @@ namespace omron.ergebnis.Tests
         }
 
         [Fact]
-        public void E1_ErsatzverschaltungWennNichtsPasst()
+        public void ErsatzverschaltungWennNichtsPasst()
         {
             var container = Starte(NeuerOrdner());
             Projekt(container, 1, 1);
@@ -111,7 +111,7 @@ namespace omron.ergebnis.Tests
         }
 
         [Fact]
-        public void E2_ErtragUndPerformanceRatio()
+        public void ErtragUndPerformanceRatio()
         {
             var container = Starte(NeuerOrdner());
             Projekt(container);
@@ -126,7 +126,7 @@ namespace omron.ergebnis.Tests
         }
 
         [Fact]
-        public void E3_Anlagensummen()
+        public void Anlagensummen()
         {
             var container = Starte(NeuerOrdner());
             Projekt(container);
@@ -143,7 +143,7 @@ namespace omron.ergebnis.Tests
         }
 
         [Fact]
-        public void E4_BetriebsbereichWarnung()
+        public void BetriebsbereichWarnung()
         {
             var container = Starte(NeuerOrdner());
             Projekt(container);
@@ -165,7 +165,7 @@ namespace omron.ergebnis.Tests
         }
 
         [Fact]
-        public void E5_KennlinienPunkte()
+        public void KennlinienPunkte()
         {
             var container = Starte(NeuerOrdner());
             Projekt(container);
@@ -188,7 +188,7 @@ namespace omron.ergebnis.Tests
         }
 
         [Fact]
-        public void E6_NachverschaltungBerechnetErtragNeu()
+        public void NachverschaltungBerechnetErtragNeu()
         {
             var container = Starte(NeuerOrdner());
             Projekt(container);
@@ -230,7 +230,7 @@ namespace omron.ergebnis.Tests
         // Nach gruppieren() liegen gleiche Verschaltungen nicht nebeneinander (A, B, A gibt 2, 1, 0):
         // das Zurückschreiben ersetzt beide A und lässt B stehen.
         [Fact]
-        public void E6_ZurueckschreibenNachGruppieren()
+        public void ZurueckschreibenNachGruppieren()
         {
             var container = Starte(NeuerOrdner());
             IVerwaltungsService service = Projekt(container);
@@ -260,7 +260,7 @@ namespace omron.ergebnis.Tests
         }
 
         [Fact]
-        public void E7_AuslegungUndErtragImProjekt()
+        public void AuslegungUndErtragImProjekt()
         {
             string ordner = NeuerOrdner();
             string datei = Path.Combine(ordner, "dach.pvp");

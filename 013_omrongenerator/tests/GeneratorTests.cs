@@ -67,10 +67,10 @@ namespace omron.generator.Tests
             p_Liste.MoveCurrentTo(p_Liste.Cast<T>().Single(p_Bedingung));
         }
 
-        // G1: ein Dach mit Hersteller, Modul, Anzahl oder Leistung, Neigung und Ausrichtung; ein Dünnschichtmodul
+        // Ein Dach mit Hersteller, Modul, Anzahl oder Leistung, Neigung und Ausrichtung; ein Dünnschichtmodul
         // warnt; beim Verlassen geht das Dach ins Projekt und kommt beim Öffnen zurück.
         [Fact]
-        public void G1_DachImProjekt()
+        public void DachImProjekt()
         {
             string ordner = NeuerOrdner();
             var container = Starte(ordner, true);
@@ -103,11 +103,11 @@ namespace omron.generator.Tests
             Assert.True(geoeffnet.Resolve<IVerwaltungsService>().LadeTeilgenerator(1).Modul.TkLeerlaufspannungMvProK < 0);
         }
 
-        // G2: Standort, Land, cos phi, Grenzen, Schieflast, Temperaturen und Einstrahlungsanpassung gehen beim Verlassen
+        // Standort, Land, cos phi, Grenzen, Schieflast, Temperaturen und Einstrahlungsanpassung gehen beim Verlassen
         // der Seite ins Projekt; Dänemark setzt das
         // minimale Leistungsverhältnis auf 25 % und "kp 100 L", ein anderes Land nimmt beides (und die Meldung) zurück.
         [Fact]
-        public void G2_GeneratorseiteUndDaenemark()
+        public void GeneratorseiteUndDaenemark()
         {
             var container = Starte(NeuerOrdner(), true);
             var nachrichten = new List<string>();

@@ -71,10 +71,10 @@ namespace omron.mitteilung.Tests
             ereignis.GetType().GetMethod("Publish").Invoke(ereignis, new[] { p_Daten });
         }
 
-        // M1: der Fokus auf einem Feld gibt dessen Hilfetext (in der gewählten Sprache); jede Seite füllt das
+        // Der Fokus auf einem Feld gibt dessen Hilfetext (in der gewählten Sprache); jede Seite füllt das
         // Hilfefenster mit ihrer Hilfe, das Fenster wird neben dem Hauptfenster gezeigt und versteckt, Schließen versteckt.
         [Fact]
-        public void M1_KontexthilfeUndHilfefenster()
+        public void KontexthilfeUndHilfefenster()
         {
             var container = Starte();
             var events = container.Resolve<IEventAggregator>();
@@ -109,10 +109,10 @@ namespace omron.mitteilung.Tests
             Assert.True(fenster.IsVisible);
         }
 
-        // M2: die Übersicht zeigt Land und Ort, die Dächer mit Modul und Anzahl (auch die der Auslegung) und die Warnungen,
+        // Die Übersicht zeigt Land und Ort, die Dächer mit Modul und Anzahl (auch die der Auslegung) und die Warnungen,
         // Nachrichten und den Fortschritt, die die anderen Module senden, und löscht sie wieder.
         [Fact]
-        public void M2_UebersichtZeigtUndLoescht()
+        public void UebersichtZeigtUndLoescht()
         {
             var container = Starte();
             var events = container.Resolve<IEventAggregator>();

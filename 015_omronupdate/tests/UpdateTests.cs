@@ -91,12 +91,12 @@ namespace omron.update.Tests
             return fehler;
         }
 
-        // U1: über den eingestellten Proxy (nur über ihn ist der Server erreichbar) findet der Dialog eine neuere
+        // Über den eingestellten Proxy (nur über ihn ist der Server erreichbar) findet der Dialog eine neuere
         // Wechselrichter-Datenbank (Zeile im md5sum-Format zählt nicht, Hash ohne Groß-/Kleinschreibung) und ein neueres
         // Programm; OK lädt beides, Schließen übernimmt die Datenbank und lädt die Datenbanken neu (das Setup wird hier
         // nicht installiert: der Haken ist wieder aus).
         [Fact]
-        public void U1_DatenbankUndProgrammUeberProxy()
+        public void DatenbankUndProgrammUeberProxy()
         {
             MitServer((container, service, ordner, programm) =>
             {
@@ -139,7 +139,7 @@ namespace omron.update.Tests
         // Server mit einem Fehler, bleibt die installierte Datenbank, und kein Setup wird angeboten. Der Dialog fängt
         // danach jeweils neu an.
         [Fact]
-        public void U1_OhneOkUndServerfehler()
+        public void OhneOkUndServerfehler()
         {
             MitServer((container, service, ordner, programm) =>
             {

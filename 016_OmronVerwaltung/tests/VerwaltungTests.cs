@@ -84,10 +84,10 @@ namespace omron.verwaltung.Tests
             return namen;
         }
 
-        // V1: ein neues Projekt fragt nach dem Speichern des geänderten; Abbrechen behält es, Nein verwirft es
+        // Ein neues Projekt fragt nach dem Speichern des geänderten; Abbrechen behält es, Nein verwirft es
         // (die Datei bleibt), das neue ist leer und meldet einen leeren Namen.
         [Fact]
-        public void V1_NeuesProjekt()
+        public void NeuesProjekt()
         {
             string ordner = NeuerOrdner();
             string datei = Path.Combine(ordner, "halle.pvp");
@@ -113,10 +113,10 @@ namespace omron.verwaltung.Tests
             Assert.Contains("Halle 4", File.ReadAllText(datei));
         }
 
-        // V2: "Speichern unter" schlägt den Projektnamen vor, schreibt die gewählte Datei und meldet ihren Namen;
+        // "Speichern unter" schlägt den Projektnamen vor, schreibt die gewählte Datei und meldet ihren Namen;
         // ein abgebrochener Dialog schreibt und meldet nichts.
         [Fact]
-        public void V2_SpeichernUnter()
+        public void SpeichernUnter()
         {
             string ordner = NeuerOrdner();
             string datei = Path.Combine(ordner, "halle.pvp");
@@ -138,7 +138,7 @@ namespace omron.verwaltung.Tests
         }
 
         [Fact]
-        public void V3_ProjektOeffnen()
+        public void ProjektOeffnen()
         {
             string ordner = NeuerOrdner();
             string datei = Path.Combine(ordner, "halle.pvp");
@@ -172,11 +172,11 @@ namespace omron.verwaltung.Tests
             Assert.Equal(new object[] { "501", 20, 12 }, new object[] { neu.LadeStandort(), neu.LadeTeilgenerator(1).Modulanzahl, neu.LadeTeilgenerator(2).Modulanzahl });
         }
 
-        // V4: die Nachfrage, wie das Schließen des Hauptfensters sie stellt (false hält es offen): ein gerade
+        // Die Nachfrage, wie das Schließen des Hauptfensters sie stellt (false hält es offen): ein gerade
         // gespeichertes Projekt fragt nicht, Abbrechen hält offen, Ja speichert in die Datei des Projekts; bei einem
         // nie gespeicherten Projekt hält ein abgebrochener Dialog "Speichern unter" offen.
         [Fact]
-        public void V4_NachfrageBeimBeenden()
+        public void NachfrageBeimBeenden()
         {
             string ordner = NeuerOrdner();
             string datei = Path.Combine(ordner, "halle.pvp");
@@ -198,7 +198,7 @@ namespace omron.verwaltung.Tests
         }
 
         [Fact]
-        public void V5_StandortMitWetterdaten()
+        public void StandortMitWetterdaten()
         {
             var standorte = Starte(NeuerOrdner()).Resolve<IStandortService>();
 
@@ -217,7 +217,7 @@ namespace omron.verwaltung.Tests
         }
 
         [Fact]
-        public void V6_EigenePvModule()
+        public void EigenePvModule()
         {
             string ordner = NeuerOrdner();
             var container = Starte(ordner);
@@ -243,7 +243,7 @@ namespace omron.verwaltung.Tests
         }
 
         [Fact]
-        public void V6_ModulPruefungWeistLeereUndUngueltigeFelderAb()
+        public void ModulPruefungWeistLeereUndUngueltigeFelderAb()
         {
             var uebersicht = Starte(NeuerOrdner()).Resolve<IPvModulUebersichtService>();
             Assert.True(uebersicht.UeberpruefeEigenesModul(Modul("8001", "Gut")));
@@ -259,7 +259,7 @@ namespace omron.verwaltung.Tests
         }
 
         [Fact]
-        public void V7_Sprachwechsel()
+        public void Sprachwechsel()
         {
             var container = Starte(NeuerOrdner());
             var menue = container.Resolve<IMenueService>();
@@ -278,7 +278,7 @@ namespace omron.verwaltung.Tests
         }
 
         [Fact]
-        public void V8_InfoVersionUndNutzungsbedingungen()
+        public void InfoVersionUndNutzungsbedingungen()
         {
             var info = Starte(NeuerOrdner()).Resolve<IAboutVm>();
             Assert.Equal(Assembly.GetEntryAssembly().GetName().Version.ToString(), info.Version);

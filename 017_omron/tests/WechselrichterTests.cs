@@ -51,10 +51,10 @@ namespace omron.wechselrichter.Tests
             return p_Liste.Select(p_Wr => p_Wr.GetModel().Artikelnummer).ToArray();
         }
 
-        // W1: Frankfurt (Deutschland) und Kopenhagen (Dänemark) zeigen nur die dort freigegebenen Wechselrichter;
+        // Frankfurt (Deutschland) und Kopenhagen (Dänemark) zeigen nur die dort freigegebenen Wechselrichter;
         // der Filter nach MPP-Trackern grenzt die Liste ein.
         [Fact]
-        public void W1_FreigegebeneWechselrichterUndMpptFilter()
+        public void FreigegebeneWechselrichterUndMpptFilter()
         {
             var service = Starte(NeuerOrdner()).Resolve<IWechselrichterOberflaecheService>();
 
@@ -72,10 +72,10 @@ namespace omron.wechselrichter.Tests
             Assert.Equal(new[] { "WR-C-3680-2", "WR-D-5000-2" }, Artikel(deutschland.Where(p_Wr => service.LadeWechselrichterFilter("141")[1].Filter(p_Wr))));
         }
 
-        // W1: die Auswahl meldet sich (012 plant neu), geht ins Projekt und kommt beim Öffnen zurück; keine Auswahl
+        // Die Auswahl meldet sich (012 plant neu), geht ins Projekt und kommt beim Öffnen zurück; keine Auswahl
         // (null) lässt die gespeicherte stehen, eine leere Auswahl leert sie.
         [Fact]
-        public void W1_AuswahlImProjekt()
+        public void AuswahlImProjekt()
         {
             string ordner = NeuerOrdner();
             string datei = Path.Combine(ordner, "halle.pvp");

@@ -56,9 +56,9 @@ namespace omron.shell.Tests
             }
         }
 
-        // S1: Container mit den Prism-Diensten und den Diensten der Module; der Titel folgt dem Projektnamen.
+        // Container mit den Prism-Diensten und den Diensten der Module; der Titel folgt dem Projektnamen.
         [Fact]
-        public void S1_Start()
+        public void Start()
         {
             var container = Starte();
             Assert.Same(container.Resolve<IEventAggregator>(), container.Resolve<IEventAggregator>());
