@@ -1,7 +1,7 @@
 // Stand-in for WPF's PresentationCore (System.Windows.Input.Cursor, Cursors.Wait, Mouse.OverrideCursor)
 // under Mono, which has no PresentationCore: the services beneath the views set the wait cursor
 // (omron.common.CustomCursor), so tests that run them under Mono install this first. Only the members
-// CustomCursor calls, and System.Windows.Visibility, which the view models of 012 and 017 name; the
+// CustomCursor calls, and System.Windows.Visibility, which the view models of omron.ergebnis and omron.wechselrichter name; the
 // cursor set is remembered and read back, nothing is shown.
 using System;
 using System.Reflection;

@@ -1,4 +1,4 @@
-// Stand-in for the program's update server (http://updates.example/download.php, see 015 UpdateService):
+// Stand-in for the program's update server (http://updates.example/download.php, see omron.update UpdateService):
 // a small HTTP server on 127.0.0.1 that answers the update protocol from a folder.
 // A request GET .../download.php?product=..&productversion=..[&folder=<dir>]&f=<file> is answered with the
 // raw body of <folder root>/<dir>/<file> (200), or 404 when there is no such file. The request target may be
