@@ -54,11 +54,12 @@ namespace Galnelio.Artikel
     }
 
     /// <summary>
-    /// Throws when ID is null, unlike the base version, which returns 0.
+    /// Equal rails have equal base data, which the base hash rests on; ID takes no part, as in
+    /// Equals.
     /// </summary>
     public override int GetHashCode()
     {
-      return ID.GetHashCode();
+      return base.GetHashCode();
     }
 
     public static bool Equals(Schiene p_ObjA, Schiene p_ObjB)
