@@ -269,16 +269,7 @@ namespace omron.generator.services
 				}
 
 				// Hole Benutzerdefinierte Module
-				if(m_BenutzerModule == null || m_BenutzerModule.Count == 0)
-				{
-					var modulListe = m_VerwaltungsService.GetBenutzerPvModulDatenbank();
-					if (modulListe.Erfolgreich && modulListe.Daten != null)
-					{
-						m_BenutzerModule = new List<IPvModulM>(modulListe.Daten);
-					}
-					else
-						m_BenutzerModule = new List<IPvModulM>();
-				}
+				LadeBenutzerModule();
 
 				// User modules are appended after database modules of the same manufacturer.
 				var modulQuery = from pvm in m_BenutzerModule
@@ -295,6 +286,23 @@ namespace omron.generator.services
 			}
 
 			return antwortObjekt;
+		}
+
+		/// <summary>
+		/// Fills the user module cache when it is empty; a failed read leaves it empty.
+		/// </summary>
+		private void LadeBenutzerModule()
+		{
+			if(m_BenutzerModule == null || m_BenutzerModule.Count == 0)
+			{
+				var modulListe = m_VerwaltungsService.GetBenutzerPvModulDatenbank();
+				if (modulListe.Erfolgreich && modulListe.Daten != null)
+				{
+					m_BenutzerModule = new List<IPvModulM>(modulListe.Daten);
+				}
+				else
+					m_BenutzerModule = new List<IPvModulM>();
+			}
 		}
 
 		public IAntwortObjekt<IHerstellerVm> GetHerstellerVm(IHerstellerM p_HerstellerM)
@@ -369,11 +377,8 @@ namespace omron.generator.services
 				// Hole zuerst das PV-Modul aus der SolS Datenbank
 				PVModul modul = module.SingleOrDefault(p_M => p_M.Artikelnummer.ArtikelnummerSolS.Equals(p_ModulArtNr));
 				// Wenn das PV_Modul aus SolS null ist, dann ist es vermutlich ein Benutzerdefinierter Artikel, hole diesen
-				if (modul == null && (m_BenutzerModule == null || m_BenutzerModule.Count == 0))
-				{
-					var modulListe = m_VerwaltungsService.GetBenutzerPvModulDatenbank();
-					m_BenutzerModule = modulListe.Erfolgreich && modulListe.Daten != null ? new List<IPvModulM>(modulListe.Daten) : new List<IPvModulM>();
-				}
+				if (modul == null)
+					LadeBenutzerModule();
 				IPvModulM ret = modul != null ? ConvertModul(modul) : m_BenutzerModule.SingleOrDefault(p_Um => p_Um.ArtNr.Equals(p_ModulArtNr));
 
 				antwortObjekt = m_AntwortHelperService.GetAntwortObjekt(true, ret);
