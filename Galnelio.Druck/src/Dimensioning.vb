@@ -63,10 +63,13 @@ Public Module Dimensioning
 
         ' The filled head goes through a region built from the closed triangle. The brush fills
         ' its interior, and no outline is added.
-        p_printEngine.doPrintRegion(p_brushArrowHead _
-                                  , New Region(getGraphicsPathDimensionArrowHead(p_ptArrowHead, p_DimensionArrowHeadDirection, p_widthArrowHead_mm, p_lengthArrowHead_mm) _
-                                               ) _
-                                    )
+        Using gpathArrowHead As GraphicsPath = getGraphicsPathDimensionArrowHead(p_ptArrowHead, p_DimensionArrowHeadDirection, p_widthArrowHead_mm, p_lengthArrowHead_mm)
+            Using rgnArrowHead As New Region(gpathArrowHead)
+                p_printEngine.doPrintRegion(p_brushArrowHead _
+                                          , rgnArrowHead _
+                                            )
+            End Using
+        End Using
 
     End Sub
 
