@@ -102,7 +102,7 @@ Public Class PrintPreviewDialog
         ' This looks up the field by name through reflection. It returns Nothing when the field is
         ' missing or anything throws, so callers must handle Nothing.
         Try
-            Dim fieldInfo As Reflection.FieldInfo = GetType(PrintPreviewDialog).GetField("closeButton", _
+            Dim fieldInfo As Reflection.FieldInfo = GetType(System.Windows.Forms.PrintPreviewDialog).GetField("closeButton", _
                                                                  Reflection.BindingFlags.Instance Or _
                                                                  Reflection.BindingFlags.Public Or _
                                                                  Reflection.BindingFlags.NonPublic)
@@ -139,7 +139,7 @@ Public Class PrintPreviewDialog
     Private Function GetCloseToolStripButton() As ToolStripButton
 
         Try
-            Dim fieldInfo As Reflection.FieldInfo = GetType(PrintPreviewDialog).GetField("printToolButton", _
+            Dim fieldInfo As Reflection.FieldInfo = GetType(System.Windows.Forms.PrintPreviewDialog).GetField("printToolButton", _
                                                                  Reflection.BindingFlags.Instance Or _
                                                                  Reflection.BindingFlags.Public Or _
                                                                  Reflection.BindingFlags.NonPublic)
@@ -170,7 +170,7 @@ Public Class PrintPreviewDialog
     Private Function GetToolStrip() As ToolStrip
 
         Try
-            Dim fieldInfo As Reflection.FieldInfo = GetType(PrintPreviewDialog).GetField("toolStrip", _
+            Dim fieldInfo As Reflection.FieldInfo = GetType(System.Windows.Forms.PrintPreviewDialog).GetField("toolStrip", _
                                                                  Reflection.BindingFlags.Instance Or _
                                                                  Reflection.BindingFlags.Public Or _
                                                                  Reflection.BindingFlags.NonPublic)
