@@ -170,6 +170,7 @@ Partial Public Class PosterDruck
             End If
         Next q
 
+        grafik.Dispose()
         Return KnickPositionsGrafik
     End Function
 
@@ -203,7 +204,9 @@ Partial Public Class PosterDruck
 
             If q = p_SeiteAktuell Then
                 'markiere das feld
-                Call grafik.FillRectangle(New SolidBrush(Color.FromArgb(125, 255, 255, 255)), New Rectangle(i, j, SeitenLaengeGrafik, SeitenHoeheGrafik))
+                Using markierung As New SolidBrush(Color.FromArgb(125, 255, 255, 255))
+                    Call grafik.FillRectangle(markierung, New Rectangle(i, j, SeitenLaengeGrafik, SeitenHoeheGrafik))
+                End Using
 
                 If Spalte <> Me.SeitenAnzahlX Then
                     Call grafik.DrawLine(Pens.Black, i + SeitenLaengeGrafik - 3, mittePositionY - 3, i + SeitenLaengeGrafik + 3, mittePositionY + 3)
@@ -214,7 +217,9 @@ Partial Public Class PosterDruck
                 End If
             End If
 
-            Call grafik.DrawString(CStr(q), New Font("Arial", 8), Brushes.Black, mittePositionX - radius, mittePositionY - radius + 10 - 15)
+            Using schrift As New Font("Arial", 8)
+                Call grafik.DrawString(CStr(q), schrift, Brushes.Black, mittePositionX - radius, mittePositionY - radius + 10 - 15)
+            End Using
 
             ' After the last column, drawing moves one cell height down and back to the left
             ' margin.
@@ -225,6 +230,7 @@ Partial Public Class PosterDruck
             End If
         Next
 
+        grafik.Dispose()
         Return PositionsrasterGrafik
     End Function
 
