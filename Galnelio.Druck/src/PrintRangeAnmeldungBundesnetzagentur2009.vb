@@ -733,7 +733,6 @@ Public Class PrintRangeAnmeldungBundesnetzagentur2009
 		p_printingArea = Me.PrintEngine.transformRectangleF(p_printingArea, 0, 8)
 		
 		Me.PrintEngine.doPrintText("Straße, ggfs. Nummer", Me.m_fontArial9Regular, New RectangleF(p_printingArea.Left + 5, p_printingArea.Top + 4, CSng(m_SpaceLeft), CSng(m_Hoehe)), Alignment.LeftTop)
-		Me.PrintEngine.doPrintText("Name, Vorname, ggf. Titel", Me.m_fontArial6Regular, New RectangleF(p_printingArea.Left + 5, p_printingArea.Top + 8, CSng(m_SpaceLeft), CSng(m_Hoehe)), Alignment.LeftTop)
 		Me.PrintEngine.doPrintRectangle(Me.m_brush, p_printingArea.Left + 61, p_printingArea.Top + 4, 101, 7)
 		If p_AktuellerKundeStrasse IsNot Nothing Then
 			Me.PrintEngine.doPrintText(p_AktuellerKundeStrasse, Me.m_fontArial9Regular, New RectangleF(p_printingArea.Left + 61, p_printingArea.Top + 4, 101, 7), Alignment.LeftMiddle)
@@ -825,6 +824,7 @@ Public Class PrintRangeAnmeldungBundesnetzagentur2009
 		                                p_hoeheKaestchen_mm)
 		
 		Me.PrintEngine.doPrintRectangle(m_checkpen, m_CheckboxRect)
+		m_checkpen.Dispose()
 		
 		If (p_angekreuzt) Then
 			' The cross is drawn corner to corner with half the box pen's width, for example
@@ -834,6 +834,7 @@ Public Class PrintRangeAnmeldungBundesnetzagentur2009
 			                           m_CheckboxRect.Right, m_CheckboxRect.Bottom)
 			Me.PrintEngine.doPrintLine(m_penKreuz, m_CheckboxRect.Left, m_CheckboxRect.Bottom, _
 			                           m_CheckboxRect.Right, m_CheckboxRect.Top)
+			m_penKreuz.Dispose()
 		End If
 		
 		' Rechteck für den Text einstellen
