@@ -358,11 +358,11 @@ Public Class PrintRangeAnmeldungBundesnetzagentur2011
                     singleNumberOffset = numberOffset
                 End If
 
-                textSize = Me.PrintEngine.MeasureString(currText, Me.m_fontArial11)
+                textSize = Me.PrintEngine.MeasureString(currText, Me.m_fontArial11, Me.PrintEngine.PrintingArea.Width - PrintRangeAnmeldungBundesnetzagentur2011.INDENT_NUMMERIERT - singleNumberOffset)
                 currHeight = textSize.Height
 
                 Me.PrintEngine.doPrintText(currText, Me.m_fontArial11, _
-                                           New RectangleF(Me.PrintEngine.PrintingArea.Left + PrintRangeAnmeldungBundesnetzagentur2011.INDENT_NUMMERIERT + singleNumberOffset, currentHeight_mm, Me.PrintEngine.PrintingArea.Width, currHeight), _
+                                           New RectangleF(Me.PrintEngine.PrintingArea.Left + PrintRangeAnmeldungBundesnetzagentur2011.INDENT_NUMMERIERT + singleNumberOffset, currentHeight_mm, Me.PrintEngine.PrintingArea.Width - PrintRangeAnmeldungBundesnetzagentur2011.INDENT_NUMMERIERT - singleNumberOffset, currHeight), _
                                            PrintEngine.Alignment.LeftTop)
                 currentHeight_mm += currHeight
             Next
@@ -660,7 +660,7 @@ Public Class PrintRangeAnmeldungBundesnetzagentur2011
 
             RectDims.X = .PrintEngine.PrintingArea.Left
 
-            ' The rectangle height is set here and kept for the fax lines that follow.
+            ' The rectangle height is set here for the call-time line.
             addressSize = .PrintEngine.MeasureString(.m_TelefonischZeit, .m_fontArial09, RectDims.Width)
             RectDims.Height = addressSize.Height
 
@@ -675,6 +675,7 @@ Public Class PrintRangeAnmeldungBundesnetzagentur2011
             'Fax-Formatierung
             currentHeight_mm = currentHeight_mm + textSize.Height * 1.5
             RectDims.Y = currentHeight_mm
+            RectDims.Height = .PrintEngine.MeasureString(String.Format("{0} {1}", .m_Fax, PrintRangeAnmeldungBundesnetzagentur2011.KONTAKT_FAX), .m_fontArial11Fett, RectDims.Width).Height
 
             .PrintEngine.doPrintText(String.Format("{0} {1}", .m_Fax, PrintRangeAnmeldungBundesnetzagentur2011.KONTAKT_FAX), .m_fontArial11Fett, _
                                      RectDims, _
