@@ -1,3 +1,5 @@
+Imports System.Linq
+
 ''' <summary>
 ''' Prints one sample sheet per print run: the solid fill, then every hatch style, then four linear
 ''' gradients. Each page continues where the previous one stopped.
@@ -101,6 +103,7 @@ Public Class PrintRangeBrushes
                     PrintEngine.doPrintRectangle(brush, x, y, dx, dy)
 
                     PrintEngine.doPrintText("SolidBrush", m_font, New System.Drawing.RectangleF(x, y + dy + 1, dx, 9), Galnelio.Druck.PrintEngine.Alignment.LeftTop)
+                    brush.Dispose()
 
                     ' The counter advances before the overflow check, so a full page after the
                     ' solid fill resumes with the hatch styles.
@@ -112,13 +115,13 @@ Public Class PrintRangeBrushes
                         y += dy + size
                         x = p_printingArea.Left
 
-                        If y >= p_printingArea.Bottom Then
+                        If y + dy + size > p_printingArea.Bottom Then
                             Return bPrinting
                         End If
                     End If
 
                 Case 2
-                    For Each hs In System.Enum.GetValues(GetType(System.Drawing.Drawing2D.HatchStyle))
+                    For Each hs In System.Enum.GetValues(GetType(System.Drawing.Drawing2D.HatchStyle)).Cast(Of System.Drawing.Drawing2D.HatchStyle)().Distinct()
                         ' After a page break, hatch styles are skipped up to m_lastHS. That style
                         ' ran out of space and was not drawn, so it is drawn first on the new
                         ' page.
@@ -137,7 +140,7 @@ Public Class PrintRangeBrushes
                             y += dy + size
                             x = p_printingArea.Left
 
-                            If y >= p_printingArea.Bottom Then
+                            If y + dy + size > p_printingArea.Bottom Then
                                 m_lastHS = hs
                                 m_neueSeite = True
                                 bPrinting = True
@@ -150,7 +153,8 @@ Public Class PrintRangeBrushes
                         ' HATCH BRUSH
                         PrintEngine.doPrintRectangle(brush, x, y, dx, dy)
 
-                        PrintEngine.doPrintText(ChrW(8220) & hs.ToString(), m_font, New System.Drawing.RectangleF(x, y + dy + 1, dx, 9), Galnelio.Druck.PrintEngine.Alignment.LeftTop)
+                        PrintEngine.doPrintText(hs.ToString(), m_font, New System.Drawing.RectangleF(x, y + dy + 1, dx, 9), Galnelio.Druck.PrintEngine.Alignment.LeftTop)
+                        brush.Dispose()
 
                         x += dx + size
 
@@ -171,7 +175,7 @@ Public Class PrintRangeBrushes
                             r.X = x
                             r.Y = y
 
-                            If y >= p_printingArea.Bottom Then
+                            If y + dy + size > p_printingArea.Bottom Then
                                 y = p_printingArea.Top
                                 bPrinting = True
                                 ' Here m_neueSeite only carries the page-full state out of the
@@ -186,6 +190,7 @@ Public Class PrintRangeBrushes
                                 brush = New System.Drawing.Drawing2D.LinearGradientBrush(r, m_color1, m_color2, System.Drawing.Drawing2D.LinearGradientMode.Vertical)
                                 PrintEngine.doPrintRectangle(brush, r)
                                 PrintEngine.doPrintText("LinearGradient", m_font, New System.Drawing.RectangleF(x, y + dy + 1, dx, 9), Galnelio.Druck.PrintEngine.Alignment.LeftTop)
+                                brush.Dispose()
                                 x += dx + size
                                 r.X = x
                                 m_aktualGradient += 1
@@ -193,6 +198,7 @@ Public Class PrintRangeBrushes
                                 brush = New System.Drawing.Drawing2D.LinearGradientBrush(r, m_color1, m_color2, System.Drawing.Drawing2D.LinearGradientMode.Horizontal)
                                 PrintEngine.doPrintRectangle(brush, r)
                                 PrintEngine.doPrintText("LinearGradient Horizontal", m_font, New System.Drawing.RectangleF(x, y + dy + 1, dx, 9), Galnelio.Druck.PrintEngine.Alignment.LeftTop)
+                                brush.Dispose()
                                 x += dx + size
                                 r.X = x
                                 m_aktualGradient += 1
@@ -200,6 +206,7 @@ Public Class PrintRangeBrushes
                                 brush = New System.Drawing.Drawing2D.LinearGradientBrush(r, m_color1, m_color2, System.Drawing.Drawing2D.LinearGradientMode.BackwardDiagonal)
                                 PrintEngine.doPrintRectangle(brush, r)
                                 PrintEngine.doPrintText("LinearGradient BackwardDiagonal", m_font, New System.Drawing.RectangleF(x, y + dy + 1, dx, 9), Galnelio.Druck.PrintEngine.Alignment.LeftTop)
+                                brush.Dispose()
                                 x += dx + size
                                 r.X = x
                                 m_aktualGradient += 1
@@ -207,6 +214,7 @@ Public Class PrintRangeBrushes
                                 brush = New System.Drawing.Drawing2D.LinearGradientBrush(r, m_color1, m_color2, System.Drawing.Drawing2D.LinearGradientMode.ForwardDiagonal)
                                 PrintEngine.doPrintRectangle(brush, r)
                                 PrintEngine.doPrintText("LinearGradient ForwardDiagonal", m_font, New System.Drawing.RectangleF(x, y + dy + 1, dx, 9), Galnelio.Druck.PrintEngine.Alignment.LeftTop)
+                                brush.Dispose()
                                 ' This is the last gradient, so x is not advanced. The loop ends
                                 ' once m_aktualGradient reaches 5.
                                 m_aktualGradient += 1

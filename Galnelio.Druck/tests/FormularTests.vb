@@ -49,7 +49,9 @@ Public Class FormularTests
         Assert.Equal("SolidBrush", muster.First())
         Assert.Equal("LinearGradient ForwardDiagonal", muster.Last())
         For Each hs As Drawing2D.HatchStyle In [Enum].GetValues(GetType(Drawing2D.HatchStyle))
-            Assert.Contains(ChrW(8220) & hs.ToString(), muster)
+            Assert.Contains(hs.ToString(), muster)
         Next
+        ' Styles that share a value are drawn once.
+        Assert.Equal(muster.Count, muster.Distinct().Count())
     End Sub
 End Class
