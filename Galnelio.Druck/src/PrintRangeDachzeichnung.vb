@@ -266,6 +266,9 @@ Public MustInherit Class PrintRangeDachzeichnung
 
             ' wenn der Text groesser ist als ein Item, muss der Text kleiner gedruckt werden
             Do While (fontsize >= 1.0)
+                If (Not fontDruck Is fontAkt) Then
+                    fontDruck.Dispose()
+                End If
                 fontDruck = New Font(fontAkt.FontFamily, fontsize, fontAkt.Style)
                 sizeText = Me.PrintEngine.MeasureString(p_nameObject, fontDruck, rectf_Text.Width)
 
@@ -281,6 +284,11 @@ Public MustInherit Class PrintRangeDachzeichnung
             If (textPasst) Then
                 Call Me.PrintEngine.doPrintText(p_nameObject, fontDruck, Brushes.Black, rectf_ObjektBounds, Galnelio.Druck.PrintEngine.Alignment.CenterMiddle)
             End If
+
+            If (Not fontDruck Is fontAkt) Then
+                fontDruck.Dispose()
+            End If
+            fontAkt.Dispose()
 
         End If
 
@@ -440,7 +448,9 @@ Public MustInherit Class PrintRangeDachzeichnung
                 End If
             End If
 
-            Call drucke_Dachzeichnung_Objekt(p_startPT, p_faktor, path_item, nameObjekt, New SolidBrush(p_arrFarben.Item(iZaehl)), New Pen(Color.Black, 0.5F), p_arrDachpunkte, p_checkSchnittmenge)
+            Using brushItem As New SolidBrush(p_arrFarben.Item(iZaehl)), penItem As New Pen(Color.Black, 0.5F)
+                Call drucke_Dachzeichnung_Objekt(p_startPT, p_faktor, path_item, nameObjekt, brushItem, penItem, p_arrDachpunkte, p_checkSchnittmenge)
+            End Using
         Next
 
     End Sub
@@ -1063,17 +1073,23 @@ Public MustInherit Class PrintRangeDachzeichnung
         If (mitGefuelltenPfeilen) Then
             path_PfeilUrsprungX = New GraphicsPath()
             path_PfeilUrsprungX.AddPolygon(New PointF() {New PointF(p_ptUrsprung.X + richtungX * pfeilLaenge, p_ptZiel.Y - pfeilBreite), New PointF(p_ptUrsprung.X, p_ptZiel.Y), New PointF(p_ptUrsprung.X + richtungX * pfeilLaenge, p_ptZiel.Y + pfeilBreite)})
-            Call Me.PrintEngine.doPrintRegion(brushSchnittpunktzeichen, New Region(path_PfeilUrsprungX))
+            Using regPfeil As New Region(path_PfeilUrsprungX)
+                Call Me.PrintEngine.doPrintRegion(brushSchnittpunktzeichen, regPfeil)
+            End Using
+            path_PfeilUrsprungX.Dispose()
 
             path_PfeilZielX = New GraphicsPath()
             path_PfeilZielX.AddPolygon(New PointF() {New PointF(p_ptZiel.X - richtungX * pfeilLaenge, p_ptZiel.Y - pfeilBreite), New PointF(p_ptZiel.X, p_ptZiel.Y), New PointF(p_ptZiel.X - richtungX * pfeilLaenge, p_ptZiel.Y + pfeilBreite)})
 
             ' Outward arrows get an extra line of 1.5 * 2.5 = 3.75 units beyond the target.
             If (richtungX = -1) Then
-                Call Me.PrintEngine.doPrintLine(penMasslinien, p_ptZiel.X, p_ptZiel.Y, CInt(p_ptZiel.X + 1.5 * pfeilLaenge), p_ptZiel.Y)
+                Call Me.PrintEngine.doPrintLine(penMasslinien, p_ptZiel.X, p_ptZiel.Y, CSng(p_ptZiel.X + 1.5 * pfeilLaenge), p_ptZiel.Y)
             End If
 
-            Call Me.PrintEngine.doPrintRegion(brushSchnittpunktzeichen, New Region(path_PfeilZielX))
+            Using regPfeil As New Region(path_PfeilZielX)
+                Call Me.PrintEngine.doPrintRegion(brushSchnittpunktzeichen, regPfeil)
+            End Using
+            path_PfeilZielX.Dispose()
         Else
             Call Me.PrintEngine.doPrintLine(penMasslinien, p_ptUrsprung.X + richtungX * pfeilLaenge, p_ptZiel.Y - pfeilBreite, p_ptUrsprung.X, p_ptZiel.Y)
             Call Me.PrintEngine.doPrintLine(penMasslinien, p_ptUrsprung.X + richtungX * pfeilLaenge, p_ptZiel.Y + pfeilBreite, p_ptUrsprung.X, p_ptZiel.Y)
@@ -1119,20 +1135,33 @@ Public MustInherit Class PrintRangeDachzeichnung
             path_PfeilZielY.AddPolygon(New PointF() {New PointF(p_ptZiel.X - pfeilBreite, p_ptZiel.Y + richtungY * pfeilLaenge), New PointF(p_ptZiel.X, p_ptZiel.Y), New PointF(p_ptZiel.X + pfeilBreite, p_ptZiel.Y + richtungY * pfeilLaenge)})
 
             If (richtungY = -1) Then
-                Call Me.PrintEngine.doPrintLine(penMasslinien, p_ptZiel.X, p_ptZiel.Y, p_ptZiel.X, CInt(p_ptZiel.Y - 1.5 * pfeilLaenge))
+                Call Me.PrintEngine.doPrintLine(penMasslinien, p_ptZiel.X, p_ptZiel.Y, p_ptZiel.X, CSng(p_ptZiel.Y - 1.5 * pfeilLaenge))
             End If
 
-            Call Me.PrintEngine.doPrintRegion(brushSchnittpunktzeichen, New Region(path_PfeilZielY))
+            Using regPfeil As New Region(path_PfeilZielY)
+                Call Me.PrintEngine.doPrintRegion(brushSchnittpunktzeichen, regPfeil)
+            End Using
+            path_PfeilZielY.Dispose()
 
             path_PfeilUrsprungY = New GraphicsPath()
             path_PfeilUrsprungY.AddPolygon(New PointF() {New PointF(p_ptZiel.X - pfeilBreite, p_ptUrsprung.Y - richtungY * pfeilLaenge), New PointF(p_ptZiel.X, p_ptUrsprung.Y), New PointF(p_ptZiel.X + pfeilBreite, p_ptUrsprung.Y - richtungY * pfeilLaenge)})
-            Call Me.PrintEngine.doPrintRegion(brushSchnittpunktzeichen, New Region(path_PfeilUrsprungY))
+            Using regPfeil As New Region(path_PfeilUrsprungY)
+                Call Me.PrintEngine.doPrintRegion(brushSchnittpunktzeichen, regPfeil)
+            End Using
+            path_PfeilUrsprungY.Dispose()
         Else
             Call Me.PrintEngine.doPrintLine(penMasslinien, p_ptZiel.X, p_ptZiel.Y, p_ptZiel.X - pfeilBreite, p_ptZiel.Y + richtungY * pfeilLaenge)
             Call Me.PrintEngine.doPrintLine(penMasslinien, p_ptZiel.X, p_ptZiel.Y, p_ptZiel.X + pfeilBreite, p_ptZiel.Y + richtungY * pfeilLaenge)
             Call Me.PrintEngine.doPrintLine(penMasslinien, p_ptZiel.X, p_ptUrsprung.Y, p_ptZiel.X - pfeilBreite, p_ptUrsprung.Y - richtungY * pfeilLaenge)
             Call Me.PrintEngine.doPrintLine(penMasslinien, p_ptZiel.X, p_ptUrsprung.Y, p_ptZiel.X + pfeilBreite, p_ptUrsprung.Y - richtungY * pfeilLaenge)
         End If
+
+        penMasslinien.Dispose()
+        brushSchnittpunktzeichen.Dispose()
+        brushMasstext.Dispose()
+        brushHintergrundfarbe.Dispose()
+        fontMasstext.Dispose()
+        strFormat.Dispose()
 
     End Sub
 
