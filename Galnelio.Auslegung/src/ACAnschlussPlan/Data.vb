@@ -948,7 +948,7 @@ Public Class Data
             uvarraywert = UV_array(uvarrayindex)
             If uvarraywert = 0 Then
                 If Me.getHauptsicherungInUV(uvarraywert) > vorsicherung_max Then
-                    vorsicherung_max = Me.getMaximaleWRsicherunginUV(uvarraywert)
+                    vorsicherung_max = Me.getHauptsicherungInUV(uvarraywert)
                 End If
             Else
                 If Me.getHauptsicherungInUV(uvarraywert) > vorsicherung_max Then
