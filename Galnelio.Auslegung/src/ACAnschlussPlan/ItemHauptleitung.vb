@@ -76,9 +76,10 @@ Namespace ACAnschlussPlan
                     reader.ReadEndElement()
                 End If
             Catch ex As Exception
-                ' Any exception is only written to the console and not passed on, so the caller
-                ' gets no signal and keeps whatever fields were read up to that point.
+                ' Any exception is written to the console and then passed on, so the caller
+                ' learns that the object was not read completely.
                 Console.WriteLine(XElementNaNxException + ": " + ex.Message + "|" + ex.StackTrace)
+                Throw
             End Try
         End Sub
 
