@@ -43,9 +43,9 @@ Namespace ACAnschlussPlan
                 End While
                 reader.ReadEndElement()
             Catch e As Exception
-                ' Exceptions are only written to the console and are not rethrown, so the caller
-                ' may get a partly read item.
+                ' Exceptions are written to the console and then rethrown to the caller.
                 Console.WriteLine("Fehler: " & e.Message & " - " & e.StackTrace)
+                Throw
             End Try
         End Sub
 
