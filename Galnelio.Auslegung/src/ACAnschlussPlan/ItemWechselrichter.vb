@@ -121,7 +121,8 @@ Public Class ItemWechselrichter
         If (objA Is Nothing AndAlso objB IsNot Nothing) Then Return False
 
         ' Inverters are compared by article number, not by instance.
-        If (CType(objA.Wechselrichter, IArtikel).Artikelnummer <> CType(objB.Wechselrichter, IArtikel).Artikelnummer) Then Return False
+        If ((objA.Wechselrichter Is Nothing) <> (objB.Wechselrichter Is Nothing)) Then Return False
+        If (objA.Wechselrichter IsNot Nothing AndAlso CType(objA.Wechselrichter, IArtikel).Artikelnummer <> CType(objB.Wechselrichter, IArtikel).Artikelnummer) Then Return False
         If (objA.ID <> objB.ID) Then Return False
 
         If (objA.Dachname <> objB.Dachname) Then Return False
