@@ -107,6 +107,8 @@ Namespace Anschlussklemme
                 End If
                 m_PVModul = DirectCast(actualtype.InvokeMember(Nothing, Reflection.BindingFlags.CreateInstance, Nothing, Nothing, Nothing), IPVModul)
                 DirectCast(Me.m_PVModul, IXmlSerializable).ReadXml(reader)
+            Else
+                reader.Skip()
             End If
 
             Return True
