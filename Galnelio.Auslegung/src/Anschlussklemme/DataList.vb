@@ -193,22 +193,26 @@ Namespace Anschlussklemme
                 Return m_arrAnschlussklemmen
             End Get
             Set(ByVal Value As Data())
-                ' The array is stored as passed, without copying, and m_AnzahlModule keeps its
-                ' value. Call getAnzahlModule(True) after replacing the terminals.
+                ' The array is stored as passed, without copying, and the cached m_AnzahlModule
+                ' is reset.
                 m_arrAnschlussklemmen = Value
+                m_AnzahlModule = -1
             End Set
         End Property
 
         Public Function alleKlemmenGleichVerschaltet() As Boolean
             Dim objK As Data
+            Dim objErste As Data = Nothing
             If Not m_arrAnschlussklemmen Is Nothing Then
                 For Each objK In m_arrAnschlussklemmen
                     If Not objK Is Nothing Then
                         If objK.getAnzahlModule > 0 Then
-                            ' Every wired terminal is compared with slot 0, even when slot 0
-                            ' itself has no modules. Nothing slots and terminals without modules
+                            ' Every wired terminal is compared with the first wired terminal.
+                            ' Nothing slots and terminals without modules
                             ' are skipped. A Nothing array counts as uniformly wired.
-                            If Not Data.Equals(m_arrAnschlussklemmen(0), objK) Then
+                            If objErste Is Nothing Then
+                                objErste = objK
+                            ElseIf Not Data.Equals(objErste, objK) Then
                                 Return False
                             End If
                         End If
@@ -658,15 +662,17 @@ Namespace Anschlussklemme
             For i = 0 To m_arrAnschlussklemmen.GetLength(0) - 1
                 ' Strings are numbered consecutively across terminals in array order. Example:
                 ' terminal 0 with 2 strings of 10 and terminal 1 with 3 strings of 8 give strings
-                ' 0 and 1 with 10 modules, strings 2 to 4 with 8, and 0 for string 5. Every slot
-                ' must be non-Nothing here, and terminals with strings but no modules still use up
+                ' 0 and 1 with 10 modules, strings 2 to 4 with 8, and 0 for string 5. Nothing
+                ' slots are skipped, and terminals with strings but no modules still use up
                 ' numbers.
-                For moduleIndex = 0 To m_arrAnschlussklemmen(i).AnzahlStrings - 1
-                    If moduleStrang = p_Strang Then
-                        Return m_arrAnschlussklemmen(i).AnzahlModuleProString
-                    End If
-                    moduleStrang = moduleStrang + 1
-                Next
+                If Not m_arrAnschlussklemmen(i) Is Nothing Then
+                    For moduleIndex = 0 To m_arrAnschlussklemmen(i).AnzahlStrings - 1
+                        If moduleStrang = p_Strang Then
+                            Return m_arrAnschlussklemmen(i).AnzahlModuleProString
+                        End If
+                        moduleStrang = moduleStrang + 1
+                    Next
+                End If
             Next
             Return 0
         End Function
@@ -759,13 +765,16 @@ Namespace Anschlussklemme
                 objListB = CType(x2, DataList)
                 ' Terminal arrays of different lengths are never equal, even if the extra slots
                 ' are empty.
+                If objListA.m_arrAnschlussklemmen Is Nothing OrElse objListB.m_arrAnschlussklemmen Is Nothing Then
+                    Return objListA.m_arrAnschlussklemmen Is objListB.m_arrAnschlussklemmen
+                End If
                 If objListA.m_arrAnschlussklemmen.Length <> objListB.m_arrAnschlussklemmen.Length Then
                     Return False
                 End If
 
                 ' Both lists are sorted by the same six fields before a pairwise comparison, so
                 ' equality does not depend on terminal order. PVModul is not part of the sort key.
-                ' Both arrays must be non-Nothing and free of Nothing slots, because the key
+                ' Both arrays must be free of Nothing slots, because the key
                 ' selectors read every element.
                 objAskListA = objListA.m_arrAnschlussklemmen.OrderBy(Function(k As Data) k.AnzahlModuleProString).ThenBy(Function(k As Data) k.AnzahlStrings).ThenBy(Function(k As Data) k.Ausrichtung).ThenBy(Function(k As Data) k.InterneVerschaltungsIndex).ThenBy(Function(k As Data) k.MPPT).ThenBy(Function(k As Data) k.Neigung).ToList()
                 objAskListB = objListB.m_arrAnschlussklemmen.OrderBy(Function(k As Data) k.AnzahlModuleProString).ThenBy(Function(k As Data) k.AnzahlStrings).ThenBy(Function(k As Data) k.Ausrichtung).ThenBy(Function(k As Data) k.InterneVerschaltungsIndex).ThenBy(Function(k As Data) k.MPPT).ThenBy(Function(k As Data) k.Neigung).ToList()
