@@ -61,6 +61,7 @@ Public Class Auslegungsgrenzen
                 p_reader.ReadEndElement()
             End If
         Catch Ex As Exception
+            Throw
         End Try
     End Sub
 
