@@ -76,6 +76,8 @@ Namespace Global.Galnelio.Artikel
 
                                         tmp(i) = elem
                                         i = (i + 1)
+                                    Else
+                                        reader.Skip()
                                     End If
                                 ElseIf Not reader.Read() Then
                                     Exit Do
@@ -88,7 +90,7 @@ Namespace Global.Galnelio.Artikel
                         Else
                             ' Any other element is skipped whole, so unknown content does not stop
                             ' the read.
-                            reader.ReadElementString()
+                            reader.Skip()
                         End If
                     ElseIf Not reader.Read() Then
                         Return
@@ -96,9 +98,10 @@ Namespace Global.Galnelio.Artikel
                 Loop
 
             Catch ex As System.Exception
-                ' A failed read is only written to the console. The list keeps what it held
-                ' before, because it is only assigned after the read completes.
+                ' A failed read is written to the console and passed on to the caller. The list
+                ' keeps what it held before, because it is only assigned after the read completes.
                 Console.WriteLine("[ERROR]: " & ex.Message & " - " & ex.StackTrace)
+                Throw
 
             End Try
         End Sub
@@ -107,9 +110,9 @@ Namespace Global.Galnelio.Artikel
             writer.WriteStartElement("SteckerBuchseListe")
             ' count is the array length, so UBound 2 writes count 3. ReadXml uses this value to
             ' size its array.
-            writer.WriteAttributeString("count", (UBound(m_arrSteckerBuchseListe, 1) + 1).ToString)
+            writer.WriteAttributeString("count", (If(m_arrSteckerBuchseListe Is Nothing, 0, UBound(m_arrSteckerBuchseListe, 1) + 1)).ToString)
 
-            For Each elem_2 As Galnelio.Auslegung.Stufe.SteckerBuchse In m_arrSteckerBuchseListe
+            For Each elem_2 As Galnelio.Auslegung.Stufe.SteckerBuchse In If(m_arrSteckerBuchseListe, New Galnelio.Auslegung.Stufe.SteckerBuchse() {})
                 writer.WriteStartElement("SteckerBuchse")
                 elem_2.WriteXml(writer)
                 writer.WriteEndElement()
@@ -197,6 +200,9 @@ Namespace Global.Galnelio.Artikel
         End Function
 
         Public Function getLength() As Integer
+            If m_arrSteckerBuchseListe Is Nothing Then
+                Return 0
+            End If
             Return m_arrSteckerBuchseListe.GetLength(0)
         End Function
 
