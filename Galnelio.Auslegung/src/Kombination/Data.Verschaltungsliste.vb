@@ -258,6 +258,9 @@ Namespace Kombination
 
             Dim AnzahlWrVariante As Integer = 0
 
+            If Me.m_listVerschaltungen Is Nothing Then
+                Return 0
+            End If
 
             For x As Integer = 0 To Me.m_listVerschaltungen.Count - 1
 
