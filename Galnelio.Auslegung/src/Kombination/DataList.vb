@@ -74,7 +74,7 @@ Public Class DataList
                     ' yields an empty list, and earlier contents of this instance are discarded.
                     If reader.IsEmptyElement Then
                         reader.ReadElementString()
-                        Return
+                        Continue Do
                     End If
 
                     v_ZaehlerKombinationen = 0
