@@ -201,6 +201,7 @@ Partial Public Module ModHochskallieren
                 ' Here the target count must be an exact multiple of the wired count. For example,
                 ' 12 Mod 4 = 0 passes and 10 Mod 4 = 2 rejects. Both being zero is also accepted.
                 If (fm.fg(fl) > 0 AndAlso
+                        bal.getAnzahlModuleAufInternerVerschaltungen(fk) > 0 AndAlso
                         fm.fg(fl) Mod bal.getAnzahlModuleAufInternerVerschaltungen(fk) = 0 OrElse
                         fm.fg(fl) = 0 AndAlso
                         bal.getAnzahlModuleAufInternerVerschaltungen(fk) = 0) AndAlso
@@ -215,6 +216,7 @@ Partial Public Module ModHochskallieren
 
             Public Function fo(bal As Verschaltung) As Boolean
                 If (fm.fg(fl) > 0 AndAlso
+                        bal.getAnzahlModuleAufInternerVerschaltungen(fk) > 0 AndAlso
                         fm.fg(fl) Mod bal.getAnzahlModuleAufInternerVerschaltungen(fk) = 0 OrElse
                         fm.fg(fl) = 0 AndAlso
                         bal.getAnzahlModuleAufInternerVerschaltungen(fk) = 0) AndAlso
@@ -229,6 +231,7 @@ Partial Public Module ModHochskallieren
 
             Public Function fp(bal As Verschaltung) As Boolean
                 If (fm.fg(fl) > 0 AndAlso
+                        bal.getAnzahlModuleAufInternerVerschaltungen(fk) > 0 AndAlso
                         fm.fg(fl) Mod bal.getAnzahlModuleAufInternerVerschaltungen(fk) = 0 OrElse
                         fm.fg(fl) = 0 AndAlso
                         bal.getAnzahlModuleAufInternerVerschaltungen(fk) = 0) AndAlso
