@@ -2,15 +2,15 @@ Namespace MehrereDaecher
 Partial Public Module ModHochskallieren
 
     ''' <summary>
-    ''' Only tasks that ran to completion are counted. The merge below runs once, on the call where
+    ''' Every finished task is counted, whatever its end state. The merge below runs once, on the call where
     ''' the count reaches m_OpCount.
     ''' </summary>
     Private Sub OnCompleted(p_Task)
         'Perform required processing here.
 
-        If CType(p_Task, Task).Status = TaskStatus.RanToCompletion Then
-            ' Only tasks ending in RanToCompletion raise the counter. Faulted or cancelled tasks
-            ' are not counted, so the count falls short of m_OpCount.
+        If CType(p_Task, Task).IsCompleted Then
+            ' Tasks ending in RanToCompletion, Faulted or Canceled all raise the counter, so the
+            ' count reaches m_OpCount once every task has ended.
             m_Counter += 1
         End If
 
