@@ -334,7 +334,7 @@ Namespace MehrereDaecher
                 ' roof is dropped before Mod could divide by zero. ToList runs the query at once,
                 ' so each pass narrows the previous result; tempi gives the query its own copy of
                 ' the index.
-                filteredList = (From verSuchliste In filteredList Where verSuchliste.getAnzahlModuleAufInternerVerschaltungen(ListeDachInfo.Item(tempi).DachID) <> 0 AndAlso ListeDachInfo.Item(0).AnzahlModule Mod verSuchliste.getAnzahlModuleAufInternerVerschaltungen(ListeDachInfo.Item(tempi).DachID) = 0).ToList
+                filteredList = (From verSuchliste In filteredList Where verSuchliste.getAnzahlModuleAufInternerVerschaltungen(ListeDachInfo.Item(tempi).DachID) <> 0 AndAlso ListeDachInfo.Item(tempi).AnzahlModule Mod verSuchliste.getAnzahlModuleAufInternerVerschaltungen(ListeDachInfo.Item(tempi).DachID) = 0).ToList
             Next
 
 
@@ -380,7 +380,7 @@ Namespace MehrereDaecher
 
                 For i = 0 To ListeDachInfo.Count - 1
                     Dim tempi As Integer = i
-                    filteredList = (From verSuchliste In filteredList Where verSuchliste.getAnzahlModuleAufInternerVerschaltungen(ListeDachInfo.Item(tempi).DachID) <> 0 AndAlso ListeDachInfo.Item(0).AnzahlModule Mod verSuchliste.getAnzahlModuleAufInternerVerschaltungen(ListeDachInfo.Item(tempi).DachID) = 0).ToList
+                    filteredList = (From verSuchliste In filteredList Where verSuchliste.getAnzahlModuleAufInternerVerschaltungen(ListeDachInfo.Item(tempi).DachID) <> 0 AndAlso ListeDachInfo.Item(tempi).AnzahlModule Mod verSuchliste.getAnzahlModuleAufInternerVerschaltungen(ListeDachInfo.Item(tempi).DachID) = 0).ToList
                 Next
 
                 For Each ver In filteredList
