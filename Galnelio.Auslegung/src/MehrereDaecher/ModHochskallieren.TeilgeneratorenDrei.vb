@@ -249,6 +249,7 @@ Partial Public Module ModHochskallieren
                                                             End If
 
                                                             Dim listAnzahlModuleNachSkallierungNetto As List(Of Integer) = New List(Of Integer)
+                                                            lKombinationOK = True
                                                             'Alle Möglichkeiten Skalieren
                                                             For lLaufindexDach = 0 To lNettoModuleJeDach.Count - 1
 
@@ -305,8 +306,8 @@ Partial Public Module ModHochskallieren
                                                                 Dim lVerschaltung_PV3 =
                                                                         findePassendeVerschaltung_KompletteRestAnzahlenABgedeckt(
                                                                         CType(p_SKV, SkalierungsVerwaltung).getVerschaltungsliste(listStrTeilverschaltungenOK),
-                                                                        p_ListeDachInfo,
-                                                                        listAnzahlModuleNachSkallierungNetto,
+                                                                        p_ListeDachInfo.Where(Function(Dach As UebergabeParameter.DachInfo, lIndex As Integer) listAnzahlModuleNachSkallierungNetto(lIndex) > 0).ToList,
+                                                                        listAnzahlModuleNachSkallierungNetto.Where(Function(Anzahl) Anzahl > 0).ToList,
                                                                         lAnzahlTeilgeneratoren_Innere_SkallierungMitVersatz,
                                                                         r_TypVerschaltung.getLeistungsverhaeltnis_prozent(True, False, p_VerschiebungsFaktor),
                                                                         p_maximaleDifferenzZwischenLeistungsverhaeltnissen_prozent,
@@ -326,19 +327,19 @@ Partial Public Module ModHochskallieren
                                                                             Continue For
                                                                         End If
 
-                                                                        ' The Integer / Integer result is a Double that is
-                                                                        ' rounded on assignment. A roof where the third
+                                                                        ' The Integer \ Integer division floors, so only
+                                                                        ' whole copies are counted. A roof where the third
                                                                         ' circuit has no modules was skipped above, so the
                                                                         ' first covered roof sets the reference count.
-                                                                        If lAnzahlTeilgeneratorenVerschaltung3 < 0 Then lAnzahlTeilgeneratorenVerschaltung3 = listAnzahlModuleNachSkallierungNetto(lLaufindexDach) /
+                                                                        If lAnzahlTeilgeneratorenVerschaltung3 < 0 Then lAnzahlTeilgeneratorenVerschaltung3 = listAnzahlModuleNachSkallierungNetto(lLaufindexDach) \
                                                                                                                                                                 lAnzahlModule_je_Verschaltung_intern_DIV_3
 
-                                                                        ' Both sides are rounded Integer quotients, not
+                                                                        ' Both sides are floored Integer quotients, not
                                                                         ' exact divisions, so 9 modules at 4 per roof counts
                                                                         ' as 2, the same as 10 at 5. The third circuit must
                                                                         ' come out at the same rounded count on every roof
                                                                         ' it covers.
-                                                                        If lAnzahlTeilgeneratorenVerschaltung3 <> CInt(listAnzahlModuleNachSkallierungNetto(lLaufindexDach) / lAnzahlModule_je_Verschaltung_intern_DIV_3) Then
+                                                                        If lAnzahlTeilgeneratorenVerschaltung3 <> listAnzahlModuleNachSkallierungNetto(lLaufindexDach) \ lAnzahlModule_je_Verschaltung_intern_DIV_3 Then
                                                                             lKombinationOK = False
                                                                             Exit For
                                                                         End If
@@ -555,10 +556,10 @@ Partial Public Module ModHochskallieren
                     For lAnzahlTeilgeneratorenUebertragenVonV_PV2 As Integer = lMinAnzahlModuleWRAlleDaecher_Div To lAnzahlTeilgeneratorenMaxVerschaltung1 Step -1
 
                         lAnzahlDurchlaeufeTeilgeneratoren = lAnzahlDurchlaeufeTeilgeneratoren + 1
-                        ' When this limit is reached, the function returns 0 rather than the
-                        ' number of combinations added so far.
+                        ' When this limit is reached, the function returns the number of
+                        ' combinations added so far.
                         If lAnzahlDurchlaeufeTeilgeneratoren > p_MaxAnazahlSchleifendurchlaeufe Then
-                            Return 0
+                            Return lAnzahlHinzugefuegterKombinationen
                         End If
 
                         For Each lV_PV4 As Verschaltung In lVerschaltungsListe2
@@ -667,10 +668,10 @@ Partial Public Module ModHochskallieren
 
                                             Dim lAnzahlModule_je_Verschaltung_intern_DIV3 As Integer = lV_PV3.getAnzahlModuleAufInternerVerschaltungen(p_ListeDachInfo(lLaufindexDachTeilverschaltungKquivalent).DachID)
                                             ' Same rounding as in the unsymmetric variant: the
-                                            ' Double quotient is rounded into an Integer, so a
+                                            ' quotient is floored to whole copies, so a
                                             ' remainder that does not divide evenly can still
                                             ' match another roof's count.
-                                            Dim lAnzahlTeilgeneratoren_V_PV3_je_dach As Integer = lListRestwerte(lLaufindexDachTeilverschaltungKquivalent) / lAnzahlModule_je_Verschaltung_intern_DIV3
+                                            Dim lAnzahlTeilgeneratoren_V_PV3_je_dach As Integer = lListRestwerte(lLaufindexDachTeilverschaltungKquivalent) \ lAnzahlModule_je_Verschaltung_intern_DIV3
 
 
                                             If lAnzahlTeilgeneratorenV_PV3 < 0 Then
@@ -792,13 +793,13 @@ Partial Public Module ModHochskallieren
                         ' A circuit passes only if it has at least one module on every roof and no
                         ' more than that roof's remaining count. So any roof with 0 remaining
                         ' modules leaves this pass empty.
-                        If Not lListPvVerschaltung Is Nothing Then lListPvVerschaltung = lListPvVerschaltung.Where(Function(Verschaltung) Verschaltung.getAnzahlModuleAufInternerVerschaltungen(lDachID) > 0 AndAlso Verschaltung.getAnzahlModuleAufInternerVerschaltungen(lDachID) <= p_ModulAnzahlen(lLaufindexDach))
+                        If Not lListPvVerschaltung Is Nothing Then lListPvVerschaltung = lListPvVerschaltung.Where(Function(Verschaltung) Verschaltung.getAnzahlModuleAufInternerVerschaltungen(lDachID) > 0 AndAlso Verschaltung.getAnzahlModuleAufInternerVerschaltungen(lDachID) <= p_ModulAnzahlen(lLaufindexDach)).ToList
                     Case 2
                         ' Pass 2 only keeps circuits that fit at least twice into every remaining
                         ' count, for example at most 7 per roof when 15 modules remain.
-                        If Not lListPvVerschaltung Is Nothing Then lListPvVerschaltung = lListPvVerschaltung.Where(Function(Verschaltung) Verschaltung.getAnzahlModuleAufInternerVerschaltungen(lDachID) > 0 AndAlso Verschaltung.getAnzahlModuleAufInternerVerschaltungen(lDachID) <= p_ModulAnzahlen(lLaufindexDach) \ 2)
+                        If Not lListPvVerschaltung Is Nothing Then lListPvVerschaltung = lListPvVerschaltung.Where(Function(Verschaltung) Verschaltung.getAnzahlModuleAufInternerVerschaltungen(lDachID) > 0 AndAlso Verschaltung.getAnzahlModuleAufInternerVerschaltungen(lDachID) <= p_ModulAnzahlen(lLaufindexDach) \ 2).ToList
                     Case 3
-                        If Not lListPvVerschaltung Is Nothing Then lListPvVerschaltung = lListPvVerschaltung.Where(Function(Verschaltung) Verschaltung.getAnzahlModuleAufInternerVerschaltungen(lDachID) > 0 AndAlso Verschaltung.getAnzahlModuleAufInternerVerschaltungen(lDachID) <= p_ModulAnzahlen(lLaufindexDach) \ 3)
+                        If Not lListPvVerschaltung Is Nothing Then lListPvVerschaltung = lListPvVerschaltung.Where(Function(Verschaltung) Verschaltung.getAnzahlModuleAufInternerVerschaltungen(lDachID) > 0 AndAlso Verschaltung.getAnzahlModuleAufInternerVerschaltungen(lDachID) <= p_ModulAnzahlen(lLaufindexDach) \ 3).ToList
                 End Select
 
                 If lListPvVerschaltung Is Nothing OrElse lListPvVerschaltung.Count = 0 Then Exit For
