@@ -76,15 +76,16 @@ Namespace MehrereDaecher
                 ' Reached when the first pass found at most c_MaximaleWiederholungDesSelbenWRs1
                 ' combinations or p_BeachteMaxAnzahlBeiHochskallieren is False. The list is
                 ' refiltered from the full input, so exact matches from the first pass also pass
-                ' the Mod test here, with a repeat count of 1.
+                ' the Mod test here unless they are left out by the filter below.
                 tmpVerschaltungsliste = p_Verschaltungsliste
                 If tmpVerschaltungsliste IsNot Nothing Then
                     tmpVerschaltungsliste = (From curV In tmpVerschaltungsliste _
-                                             Where curV.ArrAnschlussklemmen.getAnzahlModule <> 0).ToList
+                                             Where curV.ArrAnschlussklemmen.getAnzahlModule <> 0 AndAlso _
+                                                   curV.ArrAnschlussklemmen.getAnzahlModule <> p_Modulanzahl).ToList
                 End If
 
-                ' A null input, or one with only zero-module layouts, ends the search here with
-                ' the first-pass count.
+                ' A null input, or one with only zero-module or exact-match layouts, ends the
+                ' search here with the first-pass count.
                 If tmpVerschaltungsliste Is Nothing OrElse tmpVerschaltungsliste.Count = 0 Then Return anzGefundeneKombinationen
 
                 For Each curTmpVerschaltung As Verschaltung In tmpVerschaltungsliste
@@ -385,10 +386,9 @@ Namespace MehrereDaecher
 
                             'die restlichen Module werden auf zwei weitere Verschaltungen aufgeteilt
                             Dim anzahlVerschaltungB As Integer = 0
-                            ' tieferVerschaltungB and C start as New instances, not Nothing, so
-                            ' the callee stops after its first tier. That tier only pairs layouts
-                            ' of A's inverter type and manufacturer. A call without a hit leaves B
-                            ' and C as they were.
+                            ' The callee first tries layouts of A's inverter type and
+                            ' manufacturer and loosens the tier only when no pair is found. A call
+                            ' without a hit leaves B and C as they were.
                             If istModulanzahlVerschaltbarAufZweiVerschaltungen(newModulAnzahlVerschaltung,
                                                                                p_Verschaltungsliste,
                                                                                anzahlVerschaltungB,
@@ -524,7 +524,7 @@ Namespace MehrereDaecher
 
                                 Dim cur_PVLeistungsverhaeltnisGegensatz As Double = curVerschaltungGegensatz.getGesamtPVLeistung_W(False)
 
-                                Dim Mischleistungsverhaeltniss As Double = (i * ersterWREinspeiseverhaeltnis_prozent * i * curModulAnzahlPVLeistung + curVerschaltungGegensatz.getLeistungsverhaeltnis_prozent(False, False, p_VerschiebungsFaktor) * cur_PVLeistungsverhaeltnisGegensatz) /
+                                Dim Mischleistungsverhaeltniss As Double = (ersterWREinspeiseverhaeltnis_prozent * i * curModulAnzahlPVLeistung + curVerschaltungGegensatz.getLeistungsverhaeltnis_prozent(False, False, p_VerschiebungsFaktor) * cur_PVLeistungsverhaeltnisGegensatz) /
                                                            (i * curModulAnzahlPVLeistung + cur_PVLeistungsverhaeltnisGegensatz)
 
                                 If maxleistungsverhaeltnisMitAnzModulVerdoppelt < Mischleistungsverhaeltniss Then
@@ -540,11 +540,9 @@ Namespace MehrereDaecher
                 Next
 
 
-                ' Both ByRef layouts count as found once they are not Nothing. When the caller
-                ' passes New instances, this returns after the first tier whether or not a pair
-                ' was found. Tiers 2 and 3 run only for callers that pass Nothing and got no hit
-                ' in tier 1.
-                If p_VerschaltungB IsNot Nothing AndAlso p_VerschaltungA IsNot Nothing Then
+                ' Returns as soon as a tier found a pair; otherwise the next, looser tier is
+                ' searched.
+                If istVerschaltbar Then
 
                     Return istVerschaltbar
 
