@@ -248,6 +248,9 @@ Namespace MehrereDaecher
                     ' verschaltungsliste is passed ByRef, so VerschalteMultiMPP may create it and
                     ' appends its results to the list used for all inverters.
                     VerschalteMultiMPP(verschaltungsliste, verschaltungsgrenzen, p_ListeDachinfo, p_Einstrahlung_kWhproQm, p_UmgebungsTemperatur_Celsius, p_generatroInstallation, p_AuslegungCancel, p_VerschiebungsFaktor, p_AuselgungsVariante, p_Einstrahlung_W_pro_qm, p_minTemperatur_gradFuerMpp, p_maxTemperatur_grad, p_DebugstringTechnischMoeglicheVerschaltungen, p_schreibeDebugstringTechnischMoeglicheVerschaltungen)
+                    If CType(p_AuslegungCancel, UebergabeParameter.AuslegungCancel).Cancel = True Then
+                        Return Nothing
+                    End If
                 End If
 
             Next
@@ -426,6 +429,7 @@ Namespace MehrereDaecher
                                 End If
 
                                 If p_Verschaltungsgrenzen(Dachnummer).AuslegungsVariante = Auslegung.Enum.AuslegungsVariante.SputnikMTSerie Then
+                                    summeAllerLeistungenAufEinemMPPTracker = 0
                                     ' The limit is the DC maximum that getPdcMax_W returns for
                                     ' this tracker index.
                                     If iAnzahlModuleString * iAnzahlString * PVModulAufEinemMPPTracker.Pmpp_W > Controller.WechselrichterController.getPdcMax_W(MPPTracker, aktuellerWechselrichter) Then
