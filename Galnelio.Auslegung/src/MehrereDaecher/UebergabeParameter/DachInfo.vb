@@ -153,7 +153,7 @@ Namespace MehrereDaecher.UebergabeParameter
                 Return False
             End If
             If Not TypeOf p1 Is DachInfo Then
-                Return True
+                Return p1.Equals(p2)
             End If
             dach1 = DirectCast(p1, DachInfo)
             dach2 = DirectCast(p2, DachInfo)
