@@ -317,6 +317,7 @@ Namespace MehrereDaecher
                                                         If l_HochskalierungsDurchlaeufe > m_MaxAnazahlSchleifendurchlaeufe Then Return
 
                                                         Dim l_anzahlModule2 As New List(Of Integer)
+                                                        l_GehtUnSymetrischeAufteilungAufteDachTeilfelderAuf2 = True
 
                                                         For lv_Counter As Integer = 0 To l_ModulArray2.Count() - 1
 
