@@ -293,7 +293,7 @@ Namespace MehrereDaecher
                                 found = True
                                 '  Test, ob Mischungsverhältnis sinnvoll ist
                                 Dim _PVLeistungW_B As Double = ver_B.getGesamtPVLeistung_W
-                                Dim _leistungsverhaeltnis_prozent_einmischung As Double = (j * _leistungsverhaeltnis_prozent * j * _PVLeistungW + ver_B.getLeistungsverhaeltnis_prozent(False, False, p_VerschiebungsFaktor) * _PVLeistungW_B) / (j * _PVLeistungW + _PVLeistungW_B)
+                                Dim _leistungsverhaeltnis_prozent_einmischung As Double = (j * _leistungsverhaeltnis_prozent * _PVLeistungW + ver_B.getLeistungsverhaeltnis_prozent(False, False, p_VerschiebungsFaktor) * _PVLeistungW_B) / (j * _PVLeistungW + _PVLeistungW_B)
                                 ' Among all fitting pairs, only the one with the highest mixed
                                 ' power ratio is handed back through the ByRef parameters.
                                 If krasseste < _leistungsverhaeltnis_prozent_einmischung Then ' nur diese nehmen, da dort den größten Schritt macht!
@@ -310,7 +310,7 @@ Namespace MehrereDaecher
                         Next
                     Next
                 Next
-                If Not p_VerschaltungB Is Nothing AndAlso Not p_VerschaltungA Is Nothing Then
+                If found Then
 
                     Return found
                 End If
