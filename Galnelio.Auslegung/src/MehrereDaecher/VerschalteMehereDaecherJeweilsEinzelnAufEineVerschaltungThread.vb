@@ -232,7 +232,7 @@ Public Class VerschalteMehereDaecherJeweilsEinzelnAufEineVerschaltungThread
 
             If liste IsNot Nothing Then
                 liste = (From bal In p_Verschaltungsliste
-                         Where id Mod bal.ArrAnschlussklemmen.getAnzahlModule(False) = 0).ToList
+                         Where bal.ArrAnschlussklemmen.getAnzahlModule(False) > 0 AndAlso id Mod bal.ArrAnschlussklemmen.getAnzahlModule(False) = 0).ToList
             End If
 
             If liste Is Nothing OrElse liste.Count = 0 Then
@@ -257,7 +257,8 @@ Public Class VerschalteMehereDaecherJeweilsEinzelnAufEineVerschaltungThread
 
                 'hier 2. Prüfung auf Kombinationen bei denen mehre Module in einem String verschaltet werden
 
-                If heinrich > 0 AndAlso id Mod heinrich = 0 Then
+                If heinrich > 0 AndAlso id Mod heinrich = 0 AndAlso
+                   Not (heinrich = id AndAlso verschaltungEintrag.ArrAnschlussklemmen.getAnzahlModule(True) = id) Then
                     ' Integer division is exact here because the remainder was checked to be zero.
                     Dim anzahlStringsProMpp = id \ heinrich
                     Dim kombidata As Kombination.Data = New Kombination.Data
