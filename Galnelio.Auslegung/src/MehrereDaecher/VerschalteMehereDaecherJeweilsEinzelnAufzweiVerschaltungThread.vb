@@ -247,7 +247,7 @@ Namespace MehrereDaecher
 
                     xLim = 1
                     ' Pass 1 allows only the same inverter type, pass 2 the same maker, pass 3 any
-                    ' inverter. Later passes also contain the candidates of earlier ones.
+                    ' inverter. Later passes leave out the candidates of earlier ones.
                     For x = 1 To 3
                         ' Ermittelt die Anzahl WR-Typ B
                         For b = p_MaxAnzVerschaltungB To xLim Step -1
@@ -279,7 +279,8 @@ Namespace MehrereDaecher
                                                             bal.ArrAnschlussklemmen.getAnzahlModule(False) <= Modulaenzahl_B AndAlso _
                                                             bal.ArrAnschlussklemmen.getAnzahlModule(False) * b + sumGenutzteModuleA = p_Modulanzahl AndAlso _
                                                             Math.Abs(Leistungsverhaeltnis_prozent_A - bal.getLeistungsverhaeltnis_prozent(True, False, p_VerschiebungsFaktor)) <= p_MaximaleDifferenzZwischenLeistungsverhaeltnissenProzent AndAlso _
-                                                            DirectCast(bal.Wechselrichter, IArtikel).Hersteller = hersteller_A _
+                                                            DirectCast(bal.Wechselrichter, IArtikel).Hersteller = hersteller_A AndAlso _
+                                                            DirectCast(bal.Wechselrichter, IArtikel).Typ <> typ_A _
                                                             )).ToList
                                 Case 3
                                     ' beliebiger WR
@@ -288,7 +289,8 @@ Namespace MehrereDaecher
                                                             Modulaenzahl_B Mod bal.ArrAnschlussklemmen.getAnzahlModule(False) = 0 AndAlso _
                                                             bal.ArrAnschlussklemmen.getAnzahlModule(False) <= Modulaenzahl_B AndAlso _
                                                             bal.ArrAnschlussklemmen.getAnzahlModule(False) * b + sumGenutzteModuleA = p_Modulanzahl AndAlso _
-                                                            Math.Abs(Leistungsverhaeltnis_prozent_A - bal.getLeistungsverhaeltnis_prozent(True, False, p_VerschiebungsFaktor)) <= p_MaximaleDifferenzZwischenLeistungsverhaeltnissenProzent _
+                                                            Math.Abs(Leistungsverhaeltnis_prozent_A - bal.getLeistungsverhaeltnis_prozent(True, False, p_VerschiebungsFaktor)) <= p_MaximaleDifferenzZwischenLeistungsverhaeltnissenProzent AndAlso _
+                                                            DirectCast(bal.Wechselrichter, IArtikel).Hersteller <> hersteller_A _
                                                             )).ToList
                             End Select
 
