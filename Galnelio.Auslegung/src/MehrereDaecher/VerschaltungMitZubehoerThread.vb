@@ -160,6 +160,8 @@ Namespace MehrereDaecher
                 End If
             Next
 
+            If Me.m_AuslegungCancel.Cancel() Then Return
+
             ' Freischalter setzen
             If Me.m_ListeVonFreischaltern IsNot Nothing Then
                 ' Disconnectors are only added when a list is supplied, the parameters ask for
