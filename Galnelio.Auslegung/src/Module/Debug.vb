@@ -437,7 +437,6 @@ Namespace [Module]
             p_Debugstring.Append("Max Anzahl Knotenpunkte Strangkoppelleitung: " & objekt.MaxAnzahlKnotenpunkteStrangkoppelleitung & vbNewLine)
 
             objekt = Nothing
-            p_Debugstring.Append("min Anzahl Stk: " & p_DachID & vbNewLine)
 
         End Sub
 #End Region
