@@ -127,7 +127,7 @@ Public Module ModHochskallieren
                             ' m_MaxAnzahlGleicherModulanzahlenInFlacherTabelle bounds how many
                             ' alternatives are kept per module count, and m_anz marks wirings that
                             ' already cover the whole request.
-                            fillHashtable(p_UebergabeParameter_getKombinationen.m_SymmetrischeEinspeisungErforderlich, 1, .m_MaxAnzahlGleicherModulanzahlenInFlacherTabelle, m_htab, m_verschaltung, m_UebergabeParameter_getVerschaltungen.m_VerschiebungsFaktor, m_AuslegungsVariante, p_UebergabeParameter_getKombinationen.m_anz, .m_AuslegungCancel)
+                            fillHashtable(p_UebergabeParameter_getKombinationen.m_SymmetrischeEinspeisungErforderlich, 1, .m_MaxAnzahlGleicherModulanzahlenInFlacherTabelle, m_htab, m_verschaltung, CType(p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen, UebergabeParameter.UebergabeParameter_getVerschaltungen).m_VerschiebungsFaktor, m_AuslegungsVariante, p_UebergabeParameter_getKombinationen.m_anz, .m_AuslegungCancel)
                         Next
 
                         If p_UebergabeParameter_getKombinationen.m_schreibeDebugstringVerschaltungenInFlacherTabelle = True Then
@@ -146,7 +146,7 @@ Public Module ModHochskallieren
                                                                              , p_UebergabeParameter_getKombinationen.m_wieVieleLeistungsverhaeltinsseSchlechter _
                                                                              , p_UebergabeParameter_getKombinationen.m_MaxAnzahlErgebnisse _
                                                                              , p_UebergabeParameter_getKombinationen.m_BeachteMaxAnzahlBeiHochskallieren _
-                                                                             , m_UebergabeParameter_getVerschaltungen.m_VerschiebungsFaktor, p_UebergabeParameter_getKombinationen.m_AuslegungCancel) ' Hochskallieren kann bis zu 1 Minute in Anspruch nehmen.
+                                                                             , CType(p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen, UebergabeParameter.UebergabeParameter_getVerschaltungen).m_VerschiebungsFaktor, p_UebergabeParameter_getKombinationen.m_AuslegungCancel) ' Hochskallieren kann bis zu 1 Minute in Anspruch nehmen.
                         'Die letzten Kombinationen von einem Wechselrichterhesteller küren
                         If (Not m_d Is Nothing) AndAlso (Not m_d.getKombinationen Is Nothing) AndAlso (m_d.getKombinationen.Count > 0) AndAlso (Not p_UebergabeParameter_getKombinationen.m_FiltereKombination Is Nothing) Then
                             ' The custom filter only sees non-empty results, and it receives the
@@ -373,7 +373,7 @@ Public Module ModHochskallieren
                 ElseIf Not Verschaltung.Equals(p_ver, CType(p_htab(key), Verschaltung)) Then
                     If p_AuslegungCancel.Cancel Then Return 'Auslegung Abbrechen
                     If p_position >= p_MaxPosition Then
-                        p_htab(key) = p_ver
+                        ' At the last position the stored, better wiring is kept and this one is dropped.
                         If p_AuslegungCancel.Cancel Then Return 'Auslegung Abbrechen
                     Else
                         fillHashtable(p_SymmetrischeEinspeisungErforderlich, p_position + 1, p_MaxPosition, p_htab, p_ver, p_VerschiebungsFaktor, p_auslegungVariante, p_MaxAnzahlModule, p_AuslegungCancel)
@@ -571,11 +571,10 @@ Public Module ModHochskallieren
 
                 ' Wirings with zero modules are skipped, since Mod by zero would throw.
                 If m_Modulanzahl > 0 Then
-                    If (p_Modulanzahl Mod m_Modulanzahl = 0) Then
+                    If (p_Modulanzahl Mod m_Modulanzahl = 0) AndAlso m_Modulanzahl <> p_Modulanzahl Then
                         Dim x As Integer
                         ' Example: 36 modules and a 12-module wiring give three copies of it.
-                        ' Exact matches also pass this test with x = 1 and are offered a second
-                        ' time.
+                        ' Exact matches were already offered above and are skipped here.
                         x = p_Modulanzahl \ m_Modulanzahl
 
                         Dim d2 As New Kombination.Data
@@ -897,7 +896,7 @@ Public Module ModHochskallieren
                             ErsteKorrekteVerschaltungGefunden = True
 
                             leistung_W = verschaltungB.getGesamtPVLeistung_W(False)
-                            LeistungsverhaeltnisVerschaltungBGes = ((anzahlWR_Typ_1 * LeistungsverhaeltnissVerschaltungA * anzahlWR_Typ_1 * ModVerA_Leistung_W + verschaltungB.getLeistungsverhaeltnis_prozent(False, False, p_VerschiebungsFaktor) * leistung_W) / (anzahlWR_Typ_1 * ModVerA_Leistung_W + leistung_W))
+                            LeistungsverhaeltnisVerschaltungBGes = ((LeistungsverhaeltnissVerschaltungA * anzahlWR_Typ_1 * ModVerA_Leistung_W + verschaltungB.getLeistungsverhaeltnis_prozent(False, False, p_VerschiebungsFaktor) * leistung_W) / (anzahlWR_Typ_1 * ModVerA_Leistung_W + leistung_W))
 
                             ' Among all fitting pairs, the one with the highest combined ratio
                             ' wins, and the earlier pair keeps a tie. A and B may be the same
