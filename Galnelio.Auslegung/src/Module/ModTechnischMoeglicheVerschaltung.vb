@@ -1076,6 +1076,9 @@ Module ModTechnischMoeglicheVerschaltung
                     ' The terminal count of tracker 0 limits how many strings beyond the fourth
                     ' still prefer tracker 0.
                     Dim li_StringVerteilung As List(Of Integer) = GetStringVerteilungsMatrixSMATP(li_Strings, li_Grenzen.maxAnzStringsProMPPTracker, li_Grenzen.Wechselrichter.ListMPPTracker.Count, li_Grenzen.Wechselrichter.ListMPPTracker(0).AnzahlAnschlussklemmen, li_StranglaengeGleich)
+                    If li_StringVerteilung.Count < li_Grenzen.Wechselrichter.ListMPPTracker.Count Then
+                        Continue For
+                    End If
 
                     Dim li_AktuelleVerschaltung As New Verschaltung
                     li_AktuelleVerschaltung.Wechselrichter = li_Grenzen.Wechselrichter
@@ -1092,12 +1095,12 @@ Module ModTechnischMoeglicheVerschaltung
                     Dim li_AnzahlModule As Integer = 0
 
                     For MppTracker As Integer = 0 To li_Grenzen.Wechselrichter.ListMPPTracker.Count - 1
-                        ' Total modules, e.g. "12:12" with 3 and 2 strings gives 12 * 3 + 12 * 2 =
+                        ' Total modules, e.g. "12;12" with 3 and 2 strings gives 12 * 3 + 12 * 2 =
                         ' 60.
                         li_AnzahlModule += CInt(modulprostring(MppTracker)) * li_StringVerteilung(MppTracker)
                     Next
 
-                    If CDbl(li_AnzahlModule * li_Grenzen.PVModul.Pmpp_W) <= li_LeistungDerModule * li_Grenzen.maxLeistungsverhaeltnis_prozent / 100.0 OrElse _
+                    If CDbl(li_AnzahlModule * li_Grenzen.PVModul.Pmpp_W) <= li_LeistungDerModule * li_Grenzen.maxLeistungsverhaeltnis_prozent / 100.0 AndAlso _
                        CDbl(li_AnzahlModule * li_Grenzen.PVModul.Pmpp_W) >= li_LeistungDerModule * li_Grenzen.minLeistungsverhaeltnis_prozent / 100.0 Then
                         li_IstGueltigeVerteilung = True
 
