@@ -129,7 +129,7 @@ Public Module Suche
                 End Select
 
                 For Each l_DCOptimiererKandidat As IDCOptimierer In CType(p_UebergabeParamerter_DCFSuche, UebergabeParamerter_DCOptimierer).m_listeVonDCOptimierer
-                    Dim l_MinAnzahl As Integer = Integer.MaxValue
+                    Dim l_MinAnzahl As Integer = Integer.MinValue
                     Dim l_MaxAnzahl As Integer = Integer.MinValue
 
                     ' Only phase counts 3 and 1 are checked. A per-string maximum of 0 means the
@@ -206,12 +206,12 @@ Public Module Suche
                             Continue For
                     End Select
 
-                    ' The candidate is kept only if the string's minimum module count is at most
-                    ' the optimizer's per-string minimum for the inverter's phase count. For a
-                    ' phase count other than 1 or 3, l_MinAnzahl is still Integer.MaxValue, so
-                    ' this check always passes.
+                    ' The candidate is kept only if the largest module count allowed at the
+                    ' inverter reaches the optimizer's per-string minimum for the inverter's
+                    ' phase count. For a phase count other than 1 or 3, l_MinAnzahl is still
+                    ' Integer.MinValue, so this check always passes.
                     Select Case CType(p_UebergabeParamerter_DCFSuche, UebergabeParamerter_DCOptimierer
-                    ).m_MinAnzahlModule > l_MinAnzahl
+                    ).m_MaxAnzahlModule < l_MinAnzahl
                         Case True
                             Continue For
                         Case False
