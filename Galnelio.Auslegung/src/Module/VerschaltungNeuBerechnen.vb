@@ -84,8 +84,9 @@ Public Module VerschaltungNeuBerechnen
                     Return Nothing
                 End If
 
-                ' The steps run in this order, and each one receives the same list. A cancel check
-                ' after every step stops the run before the next one. Unlike
+                ' The steps run in this order, except that the Y-connector steps follow the
+                ' distributor steps when distributors are preferred, and each one receives the same
+                ' list. A cancel check after every step stops the run before the next one. Unlike
                 ' getListeVerschaltungenMitZubehoer, this path has no distributor with two-stage Y
                 ' step, no two-stage distributors and no DC disconnect switches.
                 zubehoerObj.SetzeKlemmenOhneZubehoer(p_NeueVerschaltungen, p_PrinzipVerschaltung, VarianteAusAnwendernSicht, p_AuslegungCancel)
@@ -95,6 +96,7 @@ Public Module VerschaltungNeuBerechnen
                     System.Diagnostics.Debug.WriteLine(DateTime.Now.ToString("HH:mm:ss.fff") & " " & "--> Abgebrochen 7 at VerschaltungNeuBerechnen")
                     Return Nothing
                 End If
+                If Not p_ModulverteilerBevorzugen Then
                 ' YStecker einbauen (Einstufig)
                 zubehoerObj.SetzeYSteckerEinstufig(p_NeueVerschaltungen, p_PrinzipVerschaltung, p_ListeVonVerbindern, VarianteAusAnwendernSicht, p_UbergabeParameter.m_getYStecker, versuch, p_AuslegungCancel)
 
@@ -112,6 +114,7 @@ Public Module VerschaltungNeuBerechnen
                     System.Diagnostics.Debug.WriteLine(DateTime.Now.ToString("HH:mm:ss.fff") & " " & "--> Abgebrochen 9 at VerschaltungNeuBerechnen")
                     Return Nothing
                 End If
+                End If
 
                 ' Modulvierteiler einbauen (einstufig)
                 zubehoerObj.SetzteEinstufigeModulVerteiler(p_NeueVerschaltungen, p_PrinzipVerschaltung, p_ListeVonModulverteilern, VarianteAusAnwendernSicht, p_UbergabeParameter.m_getModulverteiler, versuch, p_AuslegungCancel)
@@ -128,6 +131,15 @@ Public Module VerschaltungNeuBerechnen
                     'Verschaltung wurde abgebrochen
                     System.Diagnostics.Debug.WriteLine(DateTime.Now.ToString("HH:mm:ss.fff") & " " & "--> Abgebrochen 11 at VerschaltungNeuBerechnen")
                     Return Nothing
+                End If
+
+                If p_ModulverteilerBevorzugen Then
+                    ' YStecker einbauen (Einstufig)
+                    zubehoerObj.SetzeYSteckerEinstufig(p_NeueVerschaltungen, p_PrinzipVerschaltung, p_ListeVonVerbindern, VarianteAusAnwendernSicht, p_UbergabeParameter.m_getYStecker, versuch, p_AuslegungCancel)
+                    If p_AuslegungCancel.Cancel Then Return Nothing
+                    ' YStecker einbauen (Zweistufig)
+                    zubehoerObj.SetzeYSteckerZweistufig(p_NeueVerschaltungen, p_PrinzipVerschaltung, p_ListeVonVerbindern, VarianteAusAnwendernSicht, p_UbergabeParameter.m_getYStecker, versuch, p_AuslegungCancel)
+                    If p_AuslegungCancel.Cancel Then Return Nothing
                 End If
 
                 ' Strangkoppelleitung verschalten
