@@ -378,6 +378,8 @@ Partial Public Class Zubehoer
                     ' terminal across all trackers.
                     VerschaltungMitZubehoer.ModulverteilerStufe1 = New Stufe.Modulverteiler(ModulVerteilerStufe1, AnzahlStufe1Gesamt)
                     VerschaltungMitZubehoer.ModulverteilerStufe2 = New Stufe.Modulverteiler(ModulVerteilerStufe2, AnzahlStufe2Gesamt)
+                    VerschaltungMitZubehoer.ModulverteilerStufe1.AnzahlList = ListeAnzahlStufe1
+                    VerschaltungMitZubehoer.ModulverteilerStufe2.AnzahlList = ListeAnzahlStufe2
                     If p_ListeVerschaltungenMitZubehoer Is Nothing Then p_ListeVerschaltungenMitZubehoer = New List(Of Verschaltung)
                     p_ListeVerschaltungenMitZubehoer.Add(VerschaltungMitZubehoer)
                 End If
