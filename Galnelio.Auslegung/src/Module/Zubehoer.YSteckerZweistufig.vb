@@ -200,6 +200,7 @@ Namespace [Module]
                                                             Suche.getYStecker(TypDCAnschluss, Typ.Stecker.ABZWEIGBUCHSE, p_ListeVonVerbindern, possibleVerschaltung.Wechselrichter, possibleVerschaltung.PVModul, 2, p_Chance, p_getYStecker), _
                                                             anzahl_NeueYStecker2, _
                                                             anzahlModuleInStrings2)
+                    If p_AuslegungCancel.Cancel Then Exit Sub
 
                     'Verschaltung ist möglich
                     If Not (possibleVerschaltung.StufeYStecker1 Is Nothing OrElse possibleVerschaltung.StufeYStecker2 Is Nothing) Then
