@@ -257,11 +257,6 @@ Partial Public Class Zubehoer
                             Dim lAnzahlReihe As Integer = CInt(Math.Ceiling(lAnzahlStraengeProAnschlussklemme / (iPhase + 1)))
                             Dim lAnzahlParallel As Integer = CInt(Math.Ceiling(lAnzahlReihe / 2))
 
-                            ' Updated before the search, so splits without a matching distributor
-                            ' also raise the maxima.
-                            If lMaxPow < lAnzahlReihe Then lMaxPow = lAnzahlReihe
-                            If lMaxPovAuf2 < lAnzahlParallel Then lMaxPovAuf2 = lAnzahlParallel
-
                             If lAnzahlStraengeProAnschlussklemme > 0 Then
                                 lModulverteiler = Suche.getModulverteiler(lAnzahlParallel, p_ListeVonModulverteilern, lNewVerschaltungMitZweistufigenModulverteiler.Wechselrichter, lNewVerschaltungMitZweistufigenModulverteiler.PVModul, lAnzahlReihe, p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getMaxAnzahlModuleProString, 1, False, p_Chance, p_getModulverteiler)
                             Else
@@ -275,6 +270,10 @@ Partial Public Class Zubehoer
                             If Not lModulverteiler Is Nothing Then
 
                                 If lAnzahlStraengeProAnschlussklemme > 0 Then
+
+                                    ' Only splits with a matching distributor raise the maxima.
+                                    If lMaxPow < lAnzahlReihe Then lMaxPow = lAnzahlReihe
+                                    If lMaxPovAuf2 < lAnzahlParallel Then lMaxPovAuf2 = lAnzahlParallel
 
                                     ' Writes iPhase + 1 terminals. The rounding up in lAnzahlReihe
                                     ' ensures they take all remaining strings.
@@ -291,13 +290,17 @@ Partial Public Class Zubehoer
                                             lAnzahlStraengeMitModulverteilerAnschlussklemmen += Math.Floor(lAnzahlReihe / 2)
                                             lListeAnzahlInReihe.Add(Math.Ceiling(lAnzahlReihe / 2))
                                             lListeAnzahlStraenge.Add(1)
-                                        ElseIf lAnzahlStraengeProAnschlussklemme < lAnzahlReihe Then
+                                        ElseIf lAnzahlStraengeProAnschlussklemme < lAnzahlReihe AndAlso lAnzahlStraengeProAnschlussklemme > 0 Then
                                             lNewVerschaltungMitZweistufigenModulverteiler.ArrAnschlussklemmen.setAnschlussklemme(Controller.WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Wechselrichter), lanzahlAnschlussklemmen, p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(iMPPT).AnzahlModuleProString, lAnzahlStraengeProAnschlussklemme, iMPPT, lVerschaltungsIndex, lNeigungsIndex, lAusrichtungsIndex, lpvModul)
                                             lAnzahlStraengeMitModulverteilerAnschlussklemmen += Math.Floor(lAnzahlStraengeProAnschlussklemme / 2)
                                             lAnzahlModulverteiler2Stufen += 1
                                             lListeAnzahlInReihe.Add(Math.Ceiling(lAnzahlStraengeProAnschlussklemme / 2))
                                             lAnzahlStraengeProAnschlussklemme = 0
                                             lListeAnzahlStraenge.Add(1)
+                                        Else
+                                            lNewVerschaltungMitZweistufigenModulverteiler.ArrAnschlussklemmen.setAnschlussklemme(Controller.WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Wechselrichter), lanzahlAnschlussklemmen, 0, 0, iMPPT, lVerschaltungsIndex, lNeigungsIndex, lAusrichtungsIndex, lpvModul)
+                                            lListeAnzahlInReihe.Add(0)
+                                            lListeAnzahlStraenge.Add(0)
                                         End If
                                         lanzahlAnschlussklemmen += 1
 
@@ -325,10 +328,11 @@ Partial Public Class Zubehoer
                     If p_AuslegungCancel.Cancel Then Exit Sub
                 Next
 
-                ' Here the Y connectors are always searched as MC4. The single-tracker branch uses
-                ' the module's DC connector type instead.
-                lNewVerschaltungMitZweistufigenModulverteiler.StufeYStecker1 = New Stufe.YStecker(Suche.getYStecker(Anschluss.MC4, Stecker.ABZWEIGSTECKER, p_ListeVonVerbindern, lNewVerschaltungMitZweistufigenModulverteiler.Wechselrichter, lNewVerschaltungMitZweistufigenModulverteiler.PVModul, 1, p_Chance, p_getYStecker), _
-                                                                                       Suche.getYStecker(Anschluss.MC4, Stecker.ABZWEIGBUCHSE, p_ListeVonVerbindern, lNewVerschaltungMitZweistufigenModulverteiler.Wechselrichter, lNewVerschaltungMitZweistufigenModulverteiler.PVModul, 1, p_Chance, p_getYStecker), _
+                ' As in the single-tracker branch, the Y connectors are searched with the module's
+                ' DC connector type.
+                lDCAnschluss = lNewVerschaltungMitZweistufigenModulverteiler.PVModul.TypDCAnschluss
+                lNewVerschaltungMitZweistufigenModulverteiler.StufeYStecker1 = New Stufe.YStecker(Suche.getYStecker(lDCAnschluss, Stecker.ABZWEIGSTECKER, p_ListeVonVerbindern, lNewVerschaltungMitZweistufigenModulverteiler.Wechselrichter, lNewVerschaltungMitZweistufigenModulverteiler.PVModul, 1, p_Chance, p_getYStecker), _
+                                                                                       Suche.getYStecker(lDCAnschluss, Stecker.ABZWEIGBUCHSE, p_ListeVonVerbindern, lNewVerschaltungMitZweistufigenModulverteiler.Wechselrichter, lNewVerschaltungMitZweistufigenModulverteiler.PVModul, 1, p_Chance, p_getYStecker), _
                                                                                        lAnzahlStraengeMitModulverteilerAnschlussklemmen, _
                                                                                        lListeAnzahlInReihe)
 
