@@ -498,10 +498,11 @@ Namespace [Module]
 
                     Next
 
-                    ' Both stages are searched for MC4 connectors whatever the module's connector
-                    ' type is. The single-MPPT path uses the module's own type instead.
-                    VerschaltungAnlageMitZubehoer.StufeYStecker1 = New Auslegung.Stufe.YStecker(Suche.getYStecker(Anschluss.MC4, Galnelio.Typ.Stecker.ABZWEIGSTECKER, p_ListeVonVerbindern, VerschaltungAnlageMitZubehoer.Wechselrichter, VerschaltungAnlageMitZubehoer.PVModul, 1, p_Chance, p_getYStecker), Suche.getYStecker(Anschluss.MC4, Galnelio.Typ.Stecker.ABZWEIGBUCHSE, p_ListeVonVerbindern, VerschaltungAnlageMitZubehoer.Wechselrichter, VerschaltungAnlageMitZubehoer.PVModul, 1, p_Chance, p_getYStecker), AnzahlYStecker1, StringProModulverteiler)
-                    VerschaltungAnlageMitZubehoer.StufeYStecker2 = New Auslegung.Stufe.YStecker(Suche.getYStecker(Anschluss.MC4, Galnelio.Typ.Stecker.ABZWEIGSTECKER, p_ListeVonVerbindern, VerschaltungAnlageMitZubehoer.Wechselrichter, VerschaltungAnlageMitZubehoer.PVModul, 2, p_Chance, p_getYStecker), Suche.getYStecker(Anschluss.MC4, Galnelio.Typ.Stecker.ABZWEIGBUCHSE, p_ListeVonVerbindern, VerschaltungAnlageMitZubehoer.Wechselrichter, VerschaltungAnlageMitZubehoer.PVModul, 2, p_Chance, p_getYStecker), AnzahlYStecker2, StringProModulverteiler2Stufig)
+                    ' Both stages are searched for the module's own DC connector type, as in the
+                    ' single-MPPT path.
+                    Typ = VerschaltungAnlageMitZubehoer.PVModul.TypDCAnschluss
+                    VerschaltungAnlageMitZubehoer.StufeYStecker1 = New Auslegung.Stufe.YStecker(Suche.getYStecker(Typ, Galnelio.Typ.Stecker.ABZWEIGSTECKER, p_ListeVonVerbindern, VerschaltungAnlageMitZubehoer.Wechselrichter, VerschaltungAnlageMitZubehoer.PVModul, 1, p_Chance, p_getYStecker), Suche.getYStecker(Typ, Galnelio.Typ.Stecker.ABZWEIGBUCHSE, p_ListeVonVerbindern, VerschaltungAnlageMitZubehoer.Wechselrichter, VerschaltungAnlageMitZubehoer.PVModul, 1, p_Chance, p_getYStecker), AnzahlYStecker1, StringProModulverteiler)
+                    VerschaltungAnlageMitZubehoer.StufeYStecker2 = New Auslegung.Stufe.YStecker(Suche.getYStecker(Typ, Galnelio.Typ.Stecker.ABZWEIGSTECKER, p_ListeVonVerbindern, VerschaltungAnlageMitZubehoer.Wechselrichter, VerschaltungAnlageMitZubehoer.PVModul, 2, p_Chance, p_getYStecker), Suche.getYStecker(Typ, Galnelio.Typ.Stecker.ABZWEIGBUCHSE, p_ListeVonVerbindern, VerschaltungAnlageMitZubehoer.Wechselrichter, VerschaltungAnlageMitZubehoer.PVModul, 2, p_Chance, p_getYStecker), AnzahlYStecker2, StringProModulverteiler2Stufig)
 
                     ' One distributor type is searched for the whole wiring. The search uses the
                     ' maxima collected above, not a value for each input.
