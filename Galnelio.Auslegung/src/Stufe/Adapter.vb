@@ -62,6 +62,8 @@ Partial Public Class Adapter
                                 Me.m_AdapterStecker =
                                     CType(type_AdapterStecker.InvokeMember(Nothing, System.Reflection.BindingFlags.CreateInstance, Nothing, Nothing, Nothing), Galnelio.Interface.Elektrik.IVerbindung)
                                 Me.m_AdapterStecker.ReadXml(reader)
+                            Else
+                                reader.Skip()
                             End If
                         Case "AdapterBuchse"
                             strTypeAdapterbuchse = CStr(reader.GetAttribute("type"))
@@ -71,6 +73,8 @@ Partial Public Class Adapter
                                 Me.m_AdapterBuchse =
                                     CType(type_AdapterBuchse.InvokeMember(Nothing, System.Reflection.BindingFlags.CreateInstance, Nothing, Nothing, Nothing), Galnelio.Interface.Elektrik.IVerbindung)
                                 Me.m_AdapterBuchse.ReadXml(reader)
+                            Else
+                                reader.Skip()
                             End If
                         Case Else
                             ' Only elements with plain text content can be skipped this way;
