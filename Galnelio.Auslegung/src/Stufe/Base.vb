@@ -1,3 +1,4 @@
+Imports System.Linq
 Imports System.Xml.Serialization
 Namespace Stufe
 Partial Public Class Base
@@ -56,9 +57,10 @@ Partial Public Class Base
             ' read the closing element
             reader.ReadEndElement()
         Catch ex As Exception
-            ' Errors only go to the console, and fields read before the failure keep their new
-            ' values.
+            ' Errors are written to the console and passed on to the caller; fields read before
+            ' the failure keep their new values.
             Console.WriteLine(ex.Message & vbCrLf & ex.StackTrace)
+            Throw
         End Try
     End Sub
 
@@ -116,7 +118,7 @@ Partial Public Class Base
 
         'pass the test
         If (objA.AnzahlList IsNot Nothing) AndAlso (objB.AnzahlList IsNot Nothing) Then
-            If (objA.AnzahlList.Count <> objB.AnzahlList.Count) Then
+            If Not objA.AnzahlList.SequenceEqual(objB.AnzahlList) Then
                 Return False
             End If
         End If
@@ -127,7 +129,7 @@ Partial Public Class Base
 
     Public Overridable Function Copy() As Base
         Try
-            Dim Clone As New Base(Me.Anzahl, Me.AnzahlList)
+            Dim Clone As New Base(Me.Anzahl, If(Me.AnzahlList Is Nothing, Nothing, New List(Of Int32)(Me.AnzahlList)))
             Return Clone
 
         Catch ex As Exception
