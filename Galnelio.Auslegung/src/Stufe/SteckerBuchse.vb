@@ -67,7 +67,7 @@ Namespace Stufe
                                 ' Unknown elements are read and discarded so the loop always moves
                                 ' forward.
                                 Case Else
-                                    reader.ReadElementString()
+                                    reader.Skip()
                             End Select
                         Else
                             ' Whitespace and other non-element nodes are stepped over. At the end
@@ -147,7 +147,7 @@ Namespace Stufe
                 ElseIf Not objA.Stecker Is Nothing And objB.Stecker Is Nothing Then
                     Return False
                 ElseIf objA.Stecker Is Nothing And objB.Stecker Is Nothing Then
-                    Return True
+                    ' Both plugs missing: the sockets are compared next.
                 ElseIf Not objA.Stecker Is Nothing And Not objB.Stecker Is Nothing Then
                     If Not objA.Stecker.Equals(objB.Stecker) Then
                         Return False
@@ -159,7 +159,7 @@ Namespace Stufe
                 ElseIf Not objA.Buchse Is Nothing And objB.Buchse Is Nothing Then
                     Return False
                 ElseIf objA.Buchse Is Nothing And objB.Buchse Is Nothing Then
-                    Return True
+                    ' Both sockets missing: the ID and quantity are compared next.
                 ElseIf Not objA.Buchse Is Nothing And Not objB.Buchse Is Nothing Then
                     If Not objA.Buchse.Equals(objB.Buchse) Then
                         Return False
@@ -177,7 +177,7 @@ Namespace Stufe
 
         Public Overridable Function Copy() As SteckerBuchse
             If Me Is Nothing Then Return Nothing
-            Return New SteckerBuchse()
+            Return New SteckerBuchse(m_buchse, m_stecker, m_PereferieID, m_Anzahl)
 
 
         End Function
