@@ -25,7 +25,7 @@ Namespace Stufe.Strangkoppelleitung
         End Function
         ''' <summary>
         ''' Reads the wrapper element itself, while WriteXml writes only the content. Any exception
-        ''' is written to the console and leaves the fields as far as they were read.
+        ''' is written to the console and then passed on to the caller.
         ''' </summary>
         Public Sub ReadXml(ByVal reader As System.Xml.XmlReader) Implements IXmlSerializable.ReadXml
             Dim strXMLSelf As String
@@ -120,6 +120,7 @@ Namespace Stufe.Strangkoppelleitung
 
             Catch ex As Exception
                 Console.WriteLine(ex.Message & ex.StackTrace)
+                Throw
             End Try
 
 
@@ -166,7 +167,7 @@ Namespace Stufe.Strangkoppelleitung
             ElseIf objA Is Nothing OrElse objB Is Nothing Then
                 Return False
             ElseIf objA.IStrangkoppelleitung Is Nothing AndAlso objB.IStrangkoppelleitung Is Nothing Then
-                Return True
+                Return (objA.AnzahlKnoten = objB.AnzahlKnoten)
             ElseIf objA.IStrangkoppelleitung Is Nothing OrElse objB.IStrangkoppelleitung Is Nothing Then
                 Return False
             ElseIf (Not objA.IStrangkoppelleitung.Equals(objB.IStrangkoppelleitung)) Then
