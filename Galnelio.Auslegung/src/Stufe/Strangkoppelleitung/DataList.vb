@@ -32,7 +32,7 @@ Public Class DataList
                     m_StrangkoppelleitungData = New List(Of Strangkoppelleitung.Data)()
                     If reader.IsEmptyElement Then
                         reader.ReadElementString()
-                        Exit Sub
+                        Continue Do
                     End If
                     Dim i As Integer = 0
                     Dim elementNameP As String = reader.LocalName
@@ -148,7 +148,7 @@ Public Class DataList
             If Me Is Nothing Then
                 Return Nothing
             End If
-            Return New DataList(m_StrangkoppelleitungData)
+            Return New DataList(If(m_StrangkoppelleitungData Is Nothing, Nothing, New List(Of Strangkoppelleitung.Data)(m_StrangkoppelleitungData)))
         Catch ex As Exception
             Console.WriteLine(ex.Message + My.Resources.Strings.Strings_1118 + ex.StackTrace)
             Return Nothing
