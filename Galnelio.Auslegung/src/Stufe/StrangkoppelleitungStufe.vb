@@ -86,9 +86,9 @@ Namespace Stufe
 
             Catch ex As Exception
 
-                ' Read errors are only written to the console and not rethrown, so the stage may
-                ' be left partly filled.
+                ' Read errors are written to the console and then rethrown to the caller.
                 Console.WriteLine(ex.Message + "\n" + ex.StackTrace)
+                Throw
 
             End Try
 
@@ -136,7 +136,7 @@ Namespace Stufe
             End If
 
             If p_objA.StrangkoppelleitungDataList Is Nothing AndAlso p_objB.StrangkoppelleitungDataList Is Nothing Then
-                Return True
+                Return p_objA.Anzahl = p_objB.Anzahl
             End If
 
             If Not Stufe.Strangkoppelleitung.DataList.Equals(p_objA.StrangkoppelleitungDataList, p_objB.StrangkoppelleitungDataList) Then
