@@ -138,8 +138,8 @@ Namespace Stufe
 				Return False
 			End If
 			' AnzahlList is not part of equality.
-			If objA.YSteckerStecker.Equals(objB.YSteckerStecker) Then Else Return False
-			If objA.YSteckerBuchse.Equals(objB.YSteckerBuchse) Then Else Return False
+			If Object.Equals(objA.YSteckerStecker, objB.YSteckerStecker) Then Else Return False
+			If Object.Equals(objA.YSteckerBuchse, objB.YSteckerBuchse) Then Else Return False
 			If objA.Anzahl = objB.Anzahl Then Else Return False
 			Return True
 		End Function
