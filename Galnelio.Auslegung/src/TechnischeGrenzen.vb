@@ -198,13 +198,13 @@ Partial Public Class TechnischeGrenzen
                     m_maxAnzModuleProString(i) = Math.Min(geeigneterOptimierer.DCO_pro_Strang_Max_3Phasig, anzModuleProStringMaxD3ph)
                     m_minAnzModuleProString(i) = geeigneterOptimierer.DCO_pro_Strang_Min_3Phasig
                     'Begrenzng der Anzahl der Strings auf den Stromstärken des Wechselrichters
-                    m_maxAnzStrings = WechselrichterController.getIdcMax_A(m_Wechselrichter) / (geeigneterOptimierer.Strangleistung_Max_3Phasig / (m_maxAnzModuleProString(i) * p_PVModul.Umpp_V))
+                    m_maxAnzStrings = Math.Floor(WechselrichterController.getIdcMax_A(m_Wechselrichter) / (geeigneterOptimierer.Strangleistung_Max_3Phasig / (m_maxAnzModuleProString(i) * p_PVModul.Umpp_V)))
                 Else
                     anzModuleProStringMaxD1ph = Math.Floor(geeigneterOptimierer.Strangleistung_Max_1Phasig / p_PVModul.Pmpp_W)
                     m_maxAnzModuleProString(i) = Math.Min(geeigneterOptimierer.DCO_pro_Strang_Max_1Phasig, anzModuleProStringMaxD1ph)
                     m_minAnzModuleProString(i) = geeigneterOptimierer.DCO_pro_Strang_Min_1Phasig
                     'Begrenzng der Anzahl der Strings auf den Stromstärken des Wechselrichters
-                    m_maxAnzStrings = WechselrichterController.getIdcMax_A(m_Wechselrichter) / (geeigneterOptimierer.Strangleistung_Max_1Phasig / (m_maxAnzModuleProString(i) * p_PVModul.Umpp_V))
+                    m_maxAnzStrings = Math.Floor(WechselrichterController.getIdcMax_A(m_Wechselrichter) / (geeigneterOptimierer.Strangleistung_Max_1Phasig / (m_maxAnzModuleProString(i) * p_PVModul.Umpp_V)))
                 End If
             End If
 
