@@ -69,9 +69,9 @@ Namespace Verkabelung
                 reader.ReadEndElement()
 
             Catch e As Exception
-                ' Errors are only written to the console. The caller gets whatever was read before
-                ' the failure.
+                ' Errors are written to the console and passed on to the caller.
                 Console.WriteLine(My.Resources.constReadErr & e.Message & My.Resources.constStackTrace & e.StackTrace)
+                Throw
             End Try
         End Sub
 
