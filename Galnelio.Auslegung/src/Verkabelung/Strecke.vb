@@ -69,9 +69,10 @@ Namespace Verkabelung
                 reader.ReadEndElement()
 
             Catch ex As Exception
-                ' A failure is only written to the console, so fields read before it keep their
-                ' new values and the caller gets no exception.
+                ' A failure is written to the console and passed on to the caller. Fields read
+                ' before it keep their new values.
                 Console.WriteLine("Automatisch erzeugte Fehlermeldung: " & ex.Message & vbCrLf & ex.StackTrace)
+                Throw
             End Try
         End Sub
 
@@ -96,6 +97,8 @@ Namespace Verkabelung
                     If objType IsNot Nothing AndAlso GetType([Interface].Elektrik.IKabel).IsAssignableFrom(objType) AndAlso objType.IsClass AndAlso Not objType.IsAbstract Then
                         Me.m_Kabel = CType(objType.InvokeMember(Nothing, BindingFlags.CreateInstance, Nothing, Nothing, Nothing), [Interface].Elektrik.IKabel)
                         Me.m_Kabel.ReadXml(reader)
+                    Else
+                        reader.Skip()
                     End If
                 Case "EinfacheLaenge_m"
                     ' The value is read as Decimal, with 0 passed as the fallback, and stored as
