@@ -125,6 +125,7 @@ Public Class StreckeList
             reader.ReadEndElement()
         Catch ex As Exception
             Console.WriteLine("Problems while reading the xml file." & ex.Message & vbCrLf & ex.StackTrace)
+            Throw
         End Try
 
     End Sub
@@ -136,13 +137,22 @@ Public Class StreckeList
     Sub WriteXml(ByVal writer As System.Xml.XmlWriter) Implements System.Xml.Serialization.IXmlSerializable.WriteXml
 
         writer.WriteStartElement(c_ItemsString)
-        writer.WriteAttributeString(c_countString, (UBound(m_arrVerkableungStreckeListe) + 1).ToString())
-        For Each Item As IStrecke In m_arrVerkableungStreckeListe
-            writer.WriteStartElement(c_typString)
-            writer.WriteAttributeString(c_Name, Item.gettyp.AssemblyQualifiedName)
-            Item.WriteXml(writer)
-            writer.WriteEndElement()
-        Next
+        Dim anzahl As Integer = 0
+        If m_arrVerkableungStreckeListe IsNot Nothing Then
+            For Each Item As IStrecke In m_arrVerkableungStreckeListe
+                If Item IsNot Nothing Then anzahl += 1
+            Next
+        End If
+        writer.WriteAttributeString(c_countString, anzahl.ToString())
+        If m_arrVerkableungStreckeListe IsNot Nothing Then
+            For Each Item As IStrecke In m_arrVerkableungStreckeListe
+                If Item Is Nothing Then Continue For
+                writer.WriteStartElement(c_typString)
+                writer.WriteAttributeString(c_Name, Item.gettyp.AssemblyQualifiedName)
+                Item.WriteXml(writer)
+                writer.WriteEndElement()
+            Next
+        End If
         writer.WriteElementString(c_end, XmlConvert.ToString(m_endIndex))
         writer.WriteElementString(c_start, XmlConvert.ToString(m_startIndex))
         writer.WriteEndElement()
@@ -151,6 +161,7 @@ Public Class StreckeList
 #End Region
 
     Function getLength() As Integer
+        If m_arrVerkableungStreckeListe Is Nothing Then Return 0
         Return m_arrVerkableungStreckeListe.GetLength(0)
     End Function
 
