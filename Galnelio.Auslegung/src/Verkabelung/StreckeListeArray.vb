@@ -51,7 +51,7 @@ Namespace Verkabelung
                             If reader.IsEmptyElement Then
                                 reader.ReadElementString()
                                 m_arrVerkableungStreckeListeArr = auslegungstreckenlisteArray
-                                Exit Sub
+                                Continue While
                             End If
 
                             intIndex = 0
@@ -104,7 +104,7 @@ Namespace Verkabelung
             Dim auslegungstreckenlisteArray() As StreckeList = m_arrVerkableungStreckeListeArr
             Dim intIndex As Integer = 0
 
-            While intIndex < auslegungstreckenlisteArray.Length
+            While auslegungstreckenlisteArray IsNot Nothing AndAlso intIndex < auslegungstreckenlisteArray.Length
                 Dim auslegungstreckenListe As StreckeList = auslegungstreckenlisteArray(intIndex)
                 writer.WriteStartElement("UNREADABLE_ITEM_ELEMENT")
                 auslegungstreckenListe.WriteXml(writer)
