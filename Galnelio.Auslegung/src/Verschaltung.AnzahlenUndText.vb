@@ -122,6 +122,10 @@ Partial Public Class Verschaltung
 
         strReturn = String.Empty
 
+        If Me.m_arrAnschlussklemmen Is Nothing OrElse Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
+            Return strReturn
+        End If
+
         strReturn = strReturn & Me.m_arrAnschlussklemmen.getAnzahlModule(False).ToString("") & ";"
 
         For Each dataItem As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
@@ -194,6 +198,10 @@ Partial Public Class Verschaltung
         Dim strReturn As String
 
         strReturn = String.Empty
+
+        If Me.m_arrAnschlussklemmen Is Nothing OrElse Me.m_arrAnschlussklemmen.ArrAnschlussklemmen Is Nothing Then
+            Return strReturn
+        End If
 
         strReturn = strReturn & Me.m_arrAnschlussklemmen.getAnzahlModule(False).ToString("") & ";"
 
