@@ -114,7 +114,7 @@ Partial Public Class Verschaltung
       pdecl = System.Convert.ToDouble(Me.Wechselrichter.PdcNenn_W)
     End If
 
-    Leistungsverhaeltnis = getGeneratorLeistungDerInternerVerschaltungen_kW(p_InternerVerschaltungsindex) * 1000 / (pdecl * Math.Cos(p_CosPhi) / p_AnzahlVonLeistungsteilenGesamt * p_AnzahlVonBenutzetenLeistungsteilen)
+    Leistungsverhaeltnis = getGeneratorLeistungDerInternerVerschaltungen_kW(p_InternerVerschaltungsindex) * 1000 / (pdecl * p_CosPhi / p_AnzahlVonLeistungsteilenGesamt * p_AnzahlVonBenutzetenLeistungsteilen)
 
     Return Leistungsverhaeltnis
 
