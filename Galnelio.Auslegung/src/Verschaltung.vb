@@ -277,9 +277,9 @@ Partial Public Class Verschaltung
 
         Catch ex As Exception
             ' Any exception ends the read here. Fields set before it keep their new values,
-            ' later ones keep their old values, the caller is not informed, and the reader
-            ' stays wherever it stopped.
+            ' later ones keep their old values, and the exception is passed on to the caller.
             Console.WriteLine("Kann nicht aufgerufen werden: " & ex.Message & vbCrLf & ex.StackTrace)
+            Throw
         End Try
     End Sub
 
