@@ -23,7 +23,7 @@ Public Class Controller
         ' The open-circuit limit is the lower of the inverter's DC maximum and the module's system
         ' maximum.
         Dim maxSpannung As Double = CDbl(Math.Min(wechselrichter.UdcMax_V, pvModul.UmaxSystem_V))
-        ' The current limit of tracker 0 is used for every tracker.
+        ' The current limit is taken from each tracker in turn inside the loop.
         Dim maxStromMppt As Double = CDbl(wechselrichter.ListMPPTracker(0).IdcMax_A)
         Dim maxAnzahlMppt As Integer = wechselrichter.ListMPPTracker.Count
         Dim tkUmpp As Double = CDbl(pvModul.TK_Umpp_VproK)
@@ -70,6 +70,7 @@ Public Class Controller
             ' Parallel strings add their currents, for example 3 strings × 9 A = 27 A. Isc is used
             ' without temperature correction.
             strom.Wert = isc * listOfAnzahlStraenge(mppt)
+            maxStromMppt = CDbl(wechselrichter.ListMPPTracker(mppt).IdcMax_A)
             If strom.Wert > maxStromMppt AndAlso listOfAnzahlModuleProString(mppt) > 0 AndAlso listOfAnzahlStraenge(mppt) > 0 Then
                 strom.Status = Status.FEHLER
             End If
