@@ -94,9 +94,11 @@ Public Module Dimensioning
 
         ' The outlined head draws the same triangle with the pen, so the pen width widens the head
         ' on every side beyond the computed points.
-        p_printEngine.doPrintPolygon(p_penArrowHead _
-                                  , getGraphicsPathDimensionArrowHead(p_ptArrowHead, p_DimensionArrowHeadDirection, p_widthArrowHead_mm, p_lengthArrowHead_mm) _
-                                    )
+        Using gpathArrowHead As GraphicsPath = getGraphicsPathDimensionArrowHead(p_ptArrowHead, p_DimensionArrowHeadDirection, p_widthArrowHead_mm, p_lengthArrowHead_mm)
+            p_printEngine.doPrintPolygon(p_penArrowHead _
+                                      , gpathArrowHead _
+                                        )
+        End Using
 
     End Sub
 

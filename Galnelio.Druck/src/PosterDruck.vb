@@ -129,6 +129,7 @@ Partial Public Class PosterDruck
 
         KnickPositionsGrafik = New Bitmap(120, 50)
         grafik = Graphics.FromImage(KnickPositionsGrafik)
+        Dim schrift As New Font("Arial", 8)
 
         ' Only the page equal to p_SeiteAktuell draws anything. A number outside 1 to X*Y returns
         ' an empty bitmap.
@@ -145,8 +146,8 @@ Partial Public Class PosterDruck
                         Call grafik.DrawLine(Pens.Black, 35, 12, 35, 25)
                         Call grafik.DrawLine(Pens.Black, 38, 15, 35, 12)
                     End If
-                    Call grafik.DrawString("" & CStr(Zeile), New Font("Arial", 8), Brushes.Black, 40, 10)
-                    Call grafik.DrawString("" & CStr(Spalte), New Font("Arial", 8), Brushes.Black, 65, 25)
+                    Call grafik.DrawString("" & CStr(Zeile), schrift, Brushes.Black, 40, 10)
+                    Call grafik.DrawString("" & CStr(Spalte), schrift, Brushes.Black, 65, 25)
                 End If
 
                 ' Any column but the last has a sheet to its right, so the right edge and an arrow
@@ -156,20 +157,21 @@ Partial Public Class PosterDruck
                     Call grafik.DrawLine(Pens.Black, 57, 29, 60, 32)
                     Call grafik.DrawLine(Pens.Black, 50, 32, 60, 32)
                     Call grafik.DrawLine(Pens.Black, 57, 35, 60, 32)
-                    Call grafik.DrawString("" & CStr(Zeile), New Font("Arial", 8), Brushes.Black, 40, 10)
-                    Call grafik.DrawString("" & CStr(Spalte), New Font("Arial", 8), Brushes.Black, 65, 25)
+                    Call grafik.DrawString("" & CStr(Zeile), schrift, Brushes.Black, 40, 10)
+                    Call grafik.DrawString("" & CStr(Spalte), schrift, Brushes.Black, 65, 25)
                 End If
 
                 ' The last sheet of the first row gets a blank picture with only its numbers. The
                 ' fill wipes every line drawn above, so it has to stay after those blocks.
                 If q = Me.SeitenAnzahlX Then
                     Call grafik.FillRectangle(Brushes.White, 0, 0, KnickPositionsGrafik.Size.Width, KnickPositionsGrafik.Size.Height)
-                    Call grafik.DrawString("" & CStr(Zeile), New Font("Arial", 8), Brushes.Black, 40, 10)
-                    Call grafik.DrawString("" & CStr(Spalte), New Font("Arial", 8), Brushes.Black, 65, 25)
+                    Call grafik.DrawString("" & CStr(Zeile), schrift, Brushes.Black, 40, 10)
+                    Call grafik.DrawString("" & CStr(Spalte), schrift, Brushes.Black, 65, 25)
                 End If
             End If
         Next q
 
+        schrift.Dispose()
         grafik.Dispose()
         Return KnickPositionsGrafik
     End Function

@@ -121,7 +121,7 @@ Public Class PrintPreviewDialog
     Public Function GetPageCounter() As NumericUpDown
 
         Try
-            Dim fieldInfo As Reflection.FieldInfo = GetType(PrintPreviewDialog).GetField("pageCounter", _
+            Dim fieldInfo As Reflection.FieldInfo = GetType(System.Windows.Forms.PrintPreviewDialog).GetField("pageCounter", _
                                                                  Reflection.BindingFlags.Instance Or _
                                                                  Reflection.BindingFlags.Public Or _
                                                                  Reflection.BindingFlags.NonPublic)
