@@ -336,6 +336,7 @@ Public Class TechnischMoeglicheVerschaltungThread
                                     End If
                                 End If
                                 If m_Verschaltungsgrenzen(c_DachIndex).AuslegungsVariante = AuslegungsVariante.SputnikMTSerie Then
+                                    c_MaxStrang = 0
                                     If CDbl(c_modulImString * c_stringNr * c_PVModul.Pmpp_W) > WechselrichterController.getPdcMax_W(i, m_Wechselrichter) Then
                                         Continue For
                                     End If
