@@ -261,7 +261,7 @@ Partial Public Class Verschaltung
 		If x1 Is Nothing Then Return False
 		If x2 Is Nothing Then Return False
 		If x1.GetType.Equals(x2.GetType) = False Then Return False
-		If Not TypeOf x1 Is Verschaltung Then Return True
+		If Not TypeOf x1 Is Verschaltung Then Return x1.Equals(x2)
 
 		Dim objA As Verschaltung = CType(x1, Verschaltung)
 		Dim objB As Verschaltung = CType(x2, Verschaltung)

@@ -177,7 +177,7 @@ Namespace Anschlussklemme
             If x1 Is Nothing Then Return False
             If x2 Is Nothing Then Return False
             If x1.GetType().Equals(x2.GetType()) = False Then Return False
-            If Not TypeOf x1 Is Data Then Return True
+            If Not TypeOf x1 Is Data Then Return x1.Equals(x2)
 
             Dim objData1 As Data = DirectCast(x1, Data)
             Dim objData2 As Data = DirectCast(x2, Data)

@@ -116,7 +116,7 @@ Namespace Kombination
                 Return False
             End If
             If Not TypeOf x1 Is Data Then
-                Return True
+                Return x1.Equals(x2)
             End If
 
             Dim tmpData0 As Data = CType(x1, Data)
