@@ -111,6 +111,38 @@ Public Class AuslegungTests
         Next
     End Sub
 
+    Private Shared Function EinTracker(ByVal p_WR As TestWechselrichter, ByVal p_ModuleProString As Integer, ByVal p_Strings As Integer) As Verschaltung
+        ' One terminal on roof 0, so the wiring is filed under the key "0".
+        Dim l_Verschaltung As New Verschaltung With {.Wechselrichter = p_WR, .PVModul = Modul(), .ArrAnschlussklemmen = New Anschlussklemme.DataList}
+        l_Verschaltung.ArrAnschlussklemmen.setAnschlussklemme(1, 0, p_ModuleProString, p_Strings, 0, 0, 30, 0, Modul())
+        Return l_Verschaltung
+    End Function
+
+    <Fact>
+    Public Sub DachWirdAufEineZweiOderDreiVerschaltungenAufgeteilt()
+        ' One wiring: 18 modules as 2 x 9 exactly or 1 x 9 twice; with room for two options both are offered.
+        Dim l_X As TestWechselrichter = Wechselrichter("WR-X", 1, 5000D)
+        Dim l_Eine As New VerschalteMehereDaecherJeweilsEinzelnAufEineVerschaltungThread(New List(Of DachInfo) From {Dach(0, 18, 30, 0)}, 4.6,
+            New List(Of Verschaltung) From {EinTracker(l_X, 9, 2), EinTracker(l_X, 9, 1)}, 20.0, True, 2, New AuslegungCancel, Nothing)
+        l_Eine.Berechne()
+        Assert.Equal(2, l_Eine.Ergebnis().getKombinationen().Count)
+
+        ' Two wirings: 9 + 9 on WR-X, or WR-X with WR-Z of another maker; both are offered, not X + X twice.
+        ' (The test inverters compare alike, so WR-Z has another layout.)
+        Dim l_Z As TestWechselrichter = Wechselrichter("WR-Z", 1, 2500D)
+        l_Z.Hersteller = "Andere"
+        Dim l_Zwei As New VerschalteMehereDaecherJeweilsEinzelnAufzweiVerschaltungThread(New List(Of DachInfo) From {Dach(0, 18, 30, 0)}, 4.6,
+            New List(Of Verschaltung) From {EinTracker(Wechselrichter("WR-X", 1, 2500D), 9, 1), EinTracker(l_Z, 3, 3)}, 5, 20.0, 1.0, 2, New AuslegungCancel, Nothing)
+        l_Zwei.Berechne()
+        Assert.Equal(2, l_Zwei.Ergebnis().getKombinationen().Count)
+
+        ' Three wirings: 30 modules; 2 x 9 on WR-X (the best ratio) leaves 12, which only 6 + 6 on WR-Y fill.
+        Dim l_Drei As New VerschalteMehereDaecherJeweilsEinzelnAufDreiVerschaltungThread(New List(Of DachInfo) From {Dach(0, 30, 30, 0)}, 4.6,
+            New List(Of Verschaltung) From {EinTracker(l_X, 9, 2), EinTracker(Wechselrichter("WR-Y", 1, 2000D), 6, 1)}, 5, 20.0, 0, 1.0, 50, New AuslegungCancel, Nothing)
+        l_Drei.Berechne()
+        Assert.Equal(30, l_Drei.Ergebnis().getKombination(0).getAnzahlPVModule(True))
+    End Sub
+
     <Fact>
     Public Sub ModulanzahlOhnePassendenWechselrichterGibtKeineKombination()
         ' Three modules stay below the MPP window at any string length.

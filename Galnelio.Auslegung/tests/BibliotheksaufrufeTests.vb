@@ -103,18 +103,24 @@ Public Class BibliotheksaufrufeTests
         Assert.Equal({True, False}, l_Fehler(l_Ergebnis.Strom))
         Assert.Equal(412.0, l_Ergebnis.MPPSpannungBeiTemp1(0).Wert, 3)
         Assert.Equal(961.4, l_Ergebnis.LeerlaufSpannung(1).Wert, 3)
+        ' Each tracker's current is checked against its own limit: tracker 1's string of 9.8 A over 8 A.
+        DirectCast(l_Verschaltung.Wechselrichter.ListMPPTracker(1), TestMPPTracker).IdcMax_A = 8D
+        Assert.Equal({True, True}, l_Fehler(VerschaltungBerechnung.Controller.berechne(New VerschaltungBerechnung.Parameter With {.Verschaltung = l_Verschaltung}).Strom))
     End Sub
+
+    Private Shared Function EinDach(ByVal p_Module As Integer, ByVal ParamArray p_WR() As IWechselrichter) As UebergabeParameter.UebergabeParameter_getKombinationen
+        Return New UebergabeParameter.UebergabeParameter_getKombinationen With {
+            .m_PVModul = AuslegungTests.Modul(), .m_Wechselrichter = p_WR.ToList(), .m_anz = p_Module, .m_Neigung = 30, .m_Ausrichtung = 0,
+            .m_minTemperatur_grad = -10, .m_maxTemperatur_grad = 70, .m_minLeistungsverhaeltinss_prozent = 80, .m_maxLeistungsverhaeltinss_prozent = 120,
+            .m_StringsNurPrinzipiellAufAnschlussklemmenVerteilen = True, .m_ModulverteilerBevorzugen = True, .m_MaxAnzahlKnotenpunkteStrangkoppelleitung = -1,
+            .m_AbWievielStringsProASKModulverteilerNotwendig = p_WR.ToDictionary(Function(w) w.Artikelnummer, Function(w) 1)}
+    End Function
 
     <Fact>
     Public Sub EinDachAuslegungSkaliertWechselrichterAufModulanzahl()
         ' One inverter with one tracker and one with two (whose per-tracker module counts are joined and split again).
         Dim l_WR As TestWechselrichter = AuslegungTests.Wechselrichter("WR-5000-1", 1, 5000D)
-        Dim l_Parameter As New UebergabeParameter.UebergabeParameter_getKombinationen With {
-            .m_PVModul = AuslegungTests.Modul(), .m_Wechselrichter = New List(Of IWechselrichter) From {l_WR, AuslegungTests.Wechselrichter("WR-5000-2", 2, 5000D)}, .m_anz = 36, .m_Neigung = 30, .m_Ausrichtung = 0,
-            .m_minTemperatur_grad = -10, .m_maxTemperatur_grad = 70, .m_minLeistungsverhaeltinss_prozent = 80, .m_maxLeistungsverhaeltinss_prozent = 120,
-            .m_StringsNurPrinzipiellAufAnschlussklemmenVerteilen = True, .m_ModulverteilerBevorzugen = True, .m_MaxAnzahlKnotenpunkteStrangkoppelleitung = -1,
-            .m_AbWievielStringsProASKModulverteilerNotwendig = New Dictionary(Of String, Integer) From {{"WR-5000-1", 1}, {"WR-5000-2", 1}}}
-        Dim l_Ergebnis As Kombination.DataList = Galnelio.Auslegung.Module.ModHochskallieren.getKombinationen(l_Parameter)
+        Dim l_Ergebnis As Kombination.DataList = Galnelio.Auslegung.Module.ModHochskallieren.getKombinationen(EinDach(36, l_WR, AuslegungTests.Wechselrichter("WR-5000-2", 2, 5000D)))
 
         Assert.NotEmpty(l_Ergebnis.getKombinationen())
         ' 36 modules of 300 W on 5000 VA inverters within 80 to 120 %: two inverters.
@@ -122,6 +128,16 @@ Public Class BibliotheksaufrufeTests
             Assert.Equal(36, l_Kombination.getAnzahlPVModule(True))
             Assert.Equal(2, l_Kombination.getAnzahlWechselrichter())
         Next
+    End Sub
+
+    <Fact>
+    Public Sub EinDachAuslegungTripowerMitEinemStrangAmErstenTracker()
+        ' The first tracker takes one string only: the even splits of two strings that it can't take are left out.
+        Dim l_TP As TestWechselrichter = AuslegungTests.Wechselrichter("WR-5000-TP", 2, 5000D)
+        DirectCast(l_TP.ListMPPTracker(0), TestMPPTracker).IdcMax_A = 12D
+        Dim l_Parameter = EinDach(18, l_TP)
+        l_Parameter.Uebergabe_getVerschaltungen.m_AuselgungsVariante = New Dictionary(Of String, Galnelio.Auslegung.Enum.AuslegungsVariante) From {{"WR-5000-TP", Galnelio.Auslegung.Enum.AuslegungsVariante.Tripower}}
+        Assert.NotEmpty(Galnelio.Auslegung.Module.ModHochskallieren.getKombinationen(l_Parameter).getKombinationen())
     End Sub
 
 End Class
