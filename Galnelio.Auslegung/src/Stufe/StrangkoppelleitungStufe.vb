@@ -170,7 +170,7 @@ Namespace Stufe
 
                 End If
 
-                Return New StrangkoppelleitungStufe(m_StrangkoppelleitungDataList)
+                Return New StrangkoppelleitungStufe(If(m_StrangkoppelleitungDataList Is Nothing, Nothing, m_StrangkoppelleitungDataList.Copy()))
 
             Catch ex As Exception
 
