@@ -42,6 +42,17 @@ Public Class BibliotheksaufrufeTests
                      l_Gelesen.m_arrACAnschlussplanWechselrichterItem.Select(Function(w) {w.AnPhase1, w.AnPhase2, w.AnPhase3}))
     End Sub
 
+    <Fact>
+    Public Sub HauptsicherungIstSelektivZurUnterverteilung()
+        Dim l_Plan As New ACAnschlussPlan.Data
+        For i As Integer = 1 To 3
+            l_Plan.addACAnschlussPlanWechselrichterItem(New ACAnschlussPlan.ItemWechselrichter With {.Wechselrichter = WR("WR-3000-1P-" & i, 3000D, 1), .Unterverteilung = 0, .AnPhase1 = True})
+        Next
+        ' 3 x 16 A on L1 of sub-board 0: its main fuse is 50 A, and the fuse before the meter is selective to it.
+        Assert.Equal(50.0, l_Plan.getMaxHauptSicherungInUVS())
+        Assert.Equal(80.0, l_Plan.getHauptACSicherungVorZaeler())
+    End Sub
+
     Private Shared Function Tagesgang(ByVal p_Tage As Integer, ByVal p_Tag_W As Double, ByVal p_Nacht_W As Double) As List(Of Double)
         ' Hourly values: day from 6 to 18 h.
         Return Enumerable.Range(0, 24 * p_Tage).Select(Function(h) If(h Mod 24 >= 6 AndAlso h Mod 24 < 18, p_Tag_W, p_Nacht_W)).ToList()

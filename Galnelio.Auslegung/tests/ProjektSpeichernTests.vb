@@ -23,8 +23,7 @@ Public Class ProjektSpeichernTests
         Return l_Gelesen
     End Function
 
-    <Fact>
-    Public Sub AuslegungWirdInXmlGeschriebenUndGleichGelesen()
+    Private Shared Function Auslegung() As Kombination.Data
         ' A design with one wiring: terminals on two trackers, module distributor and Y-plug stages, cabling.
         Dim l_WR As TestWechselrichter = AuslegungTests.Wechselrichter("WR-8000-2", 2, 8000D)
         Dim l_Verschaltung As New Verschaltung With {.Wechselrichter = l_WR, .PVModul = AuslegungTests.Modul(), .ArrAnschlussklemmen = New Anschlussklemme.DataList,
@@ -38,7 +37,12 @@ Public Class ProjektSpeichernTests
         l_Verschaltung.Verkabelung.KabelStreckeListeArr.addStreckeliste(l_Strecken)
         Dim l_Kombination As New Kombination.Data
         l_Kombination.addVerschaltung(l_Verschaltung, 3)
+        Return l_Kombination
+    End Function
 
+    <Fact>
+    Public Sub AuslegungWirdInXmlGeschriebenUndGleichGelesen()
+        Dim l_Kombination As Kombination.Data = Auslegung()
         Dim l_Gelesen As Kombination.Data = Lies(Schreibe(l_Kombination))
 
         Assert.True(Kombination.Data.Equals(l_Kombination, l_Gelesen))
@@ -68,6 +72,25 @@ Public Class ProjektSpeichernTests
 
         Dim l_Gelesen As Kombination.Data = Lies(l_Xml)
         Assert.Equal("WR-5000-1", l_Gelesen.getVerschaltungen(False).Single().Wechselrichter.Artikelnummer)
+    End Sub
+
+    <Fact>
+    Public Sub AuslegungMitUnbekanntemModulUndKabelUndYSteckerOhneBuchseWirdGelesen()
+        Dim l_Kombination As Kombination.Data = Auslegung()
+        l_Kombination.getVerschaltungen(False).Single().StufeYStecker1.YSteckerBuchse = Nothing
+        ' A file from a program with a module and a cable class this one does not know.
+        Dim l_Xml As String = Schreibe(l_Kombination)
+        Dim l_Typ As String = GetType(TestPVModul).AssemblyQualifiedName
+        Dim l_Stelle As Integer = l_Xml.IndexOf(l_Typ, l_Xml.IndexOf("IdmAnschlussklemmeValue"))
+        l_Xml = l_Xml.Substring(0, l_Stelle) & "Unbekannt.Modul, Unbekannt" & l_Xml.Substring(l_Stelle + l_Typ.Length)
+        l_Xml = l_Xml.Replace("<EinfacheLaenge_m>", "<Kabel Typ=""Unbekannt.Kabel, Unbekannt""><Artikelnummer>K</Artikelnummer></Kabel><EinfacheLaenge_m>")
+
+        Dim l_Lesen = Threading.Tasks.Task.Run(Function() Lies(l_Xml))
+        Assert.True(l_Lesen.Wait(TimeSpan.FromSeconds(30)), "no end")
+        Dim l_V As Verschaltung = l_Lesen.Result.getVerschaltungen(False).Single()
+        Assert.Equal(16, l_V.ArrAnschlussklemmen.getAnschlussklemme(0).AnzahlModuleProString)
+        Assert.Equal(12.5, l_V.Verkabelung.KabelStreckeListeArr.getkabelstreckenlistenarr().Single().m_arrVerkableungStreckeListe.Single().EinfacheLaenge_m)
+        Assert.True(Kombination.Data.Equals(l_Kombination, Lies(Schreibe(l_Kombination))))
     End Sub
 
 End Class
