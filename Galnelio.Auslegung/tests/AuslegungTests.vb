@@ -179,6 +179,24 @@ Public Class AuslegungTests
     End Sub
 
     <Fact>
+    Public Sub TechnischeGrenzenMitDcOptimierer()
+        ' Three-phase: 16 to 50 optimizers per string, at most 11250 W a string, so 37 modules of 300 W.
+        Dim l_Optimierer As New TestDCOptimierer With {.Artikelnummer = "DCO-350", .Eingangleistung_DC_Watt = 350, .Eingangspannung_Max_Volt = 60, .Eingangstrom_Max_Volt = 11,
+            .DCO_pro_Strang_Min_3Phasig = 16, .DCO_pro_Strang_Max_3Phasig = 50, .Strangleistung_Max_3Phasig = 11250}
+        ' 10 kVA takes 27 to 40 modules, 5 kVA 14 to 20: both reach the 16 optimizers of a string.
+        For Each l_WR In {Wechselrichter("WR-10000", 2, 10000D), Wechselrichter("WR-5000", 2, 5000D)}
+            For Each l_Tracker As TestMPPTracker In l_WR.ListMPPTracker
+                l_Tracker.IdcMax_A = 22D
+            Next
+            Dim l_Grenzen As New TechnischeGrenzen(Modul(), l_WR, 1000, -10, 70, 80, 120, True, False, Galnelio.Auslegung.Enum.AuslegungsVariante.SolarEdgeStandard, -1, 1, -10,
+                New List(Of IDCOptimierer) From {l_Optimierer}, Nothing)
+            Assert.Equal(16, l_Grenzen.minAnzModuleProString(0))
+            ' A string of 37 modules carries 11250 W / (37 x 32.5 V) = 9.36 A: 44 A take 4.7 strings, so 4.
+            Assert.Equal(4, l_Grenzen.maxAnzStrings)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub LeistungsverhaeltnisDerKombinationIstPvLeistungUeberAcBezugsleistung()
         ' Two strings of 9 x 300 W on a 5000 VA inverter: 5400 W over 5000 VA give 108 %, as the wiring's own ratio.
         Dim l_Verschaltung As New Verschaltung With {.Wechselrichter = Wechselrichter("WR-5000-1", 1, 5000D), .PVModul = Modul(), .ArrAnschlussklemmen = New Anschlussklemme.DataList}

@@ -270,6 +270,47 @@ Public Class TestSpeicher
 End Class
 
 ''' <summary>The article part all test devices share: article number, maker, type, and the article number in the project file.</summary>
+''' <summary>A DC optimizer with datasheet-like values.</summary>
+Public Class TestDCOptimierer
+    Inherits TestArtikel
+    Implements IDCOptimierer
+    Public Property Eingangleistung_DC_Watt As Double Implements IDCOptimierer.Eingangleistung_DC_Watt
+    Public Property Eingangspannung_Max_Volt As Double Implements IDCOptimierer.Eingangspannung_Max_Volt
+    Public Property Betriebsbereich_Mpp_Min_Volt As Double Implements IDCOptimierer.Betriebsbereich_Mpp_Min_Volt
+    Public Property Betriebsbereich_Mpp_Max_Volt As Double Implements IDCOptimierer.Betriebsbereich_Mpp_Max_Volt
+    Public Property Eingangstrom_Max_Volt As Double Implements IDCOptimierer.Eingangstrom_Max_Volt
+    Public Property Verpolungsschutz As Boolean Implements IDCOptimierer.Verpolungsschutz
+    Public Property Wirkungsgrad_Max_Proz As Double Implements IDCOptimierer.Wirkungsgrad_Max_Proz
+    Public Property Wirkungsgrad_EU_Proz As Double Implements IDCOptimierer.Wirkungsgrad_EU_Proz
+    Public Property Ausgangsstrom_Max_Ampere As Double Implements IDCOptimierer.Ausgangsstrom_Max_Ampere
+    Public Property Ausgangbetriebspannung_Min_Volt As Double Implements IDCOptimierer.Ausgangbetriebspannung_Min_Volt
+    Public Property Ausgangbetriebspannung_Max_Volt As Double Implements IDCOptimierer.Ausgangbetriebspannung_Max_Volt
+    Public Property Stringspannung_1Phasig_Max_Volt As Double Implements IDCOptimierer.Stringspannung_1Phasig_Max_Volt
+    Public Property Stringspannung_3Phasig_Max_Volt As Double Implements IDCOptimierer.Stringspannung_3Phasig_Max_Volt
+    Public Property OPA_mit_SEWR_Ausgangsstrom_Max_Ampere As Double Implements IDCOptimierer.OPA_mit_SEWR_Ausgangsstrom_Max_Ampere
+    Public Property OPA_mit_SEWR_Ausgangbetriebspannung_Min_Volt As Double Implements IDCOptimierer.OPA_mit_SEWR_Ausgangbetriebspannung_Min_Volt
+    Public Property OPA_mit_SEWR_Ausgangbetriebspannung_Max_Volt As Double Implements IDCOptimierer.OPA_mit_SEWR_Ausgangbetriebspannung_Max_Volt
+    Public Property OPA_mit_SEWR_Stringspannung_1Phasig_Max_Volt As Double Implements IDCOptimierer.OPA_mit_SEWR_Stringspannung_1Phasig_Max_Volt
+    Public Property OPA_mit_SEWR_Stringspannung_3Phasig_Max_Volt As Double Implements IDCOptimierer.OPA_mit_SEWR_Stringspannung_3Phasig_Max_Volt
+    Public Property Sicherheit_Ausgangspannung_proDCO_Volt As Double Implements IDCOptimierer.Sicherheit_Ausgangspannung_proDCO_Volt
+    Public Property DCO_pro_Strang_Min_1Phasig As Integer Implements IDCOptimierer.DCO_pro_Strang_Min_1Phasig
+    Public Property DCO_pro_Strang_Max_1Phasig As Integer Implements IDCOptimierer.DCO_pro_Strang_Max_1Phasig
+    Public Property DCO_pro_Strang_Min_3Phasig As Integer Implements IDCOptimierer.DCO_pro_Strang_Min_3Phasig
+    Public Property DCO_pro_Strang_Max_3Phasig As Integer Implements IDCOptimierer.DCO_pro_Strang_Max_3Phasig
+    Public Property Strangleistung_Max_1Phasig As Integer Implements IDCOptimierer.Strangleistung_Max_1Phasig
+    Public Property Strangleistung_Max_3Phasig As Integer Implements IDCOptimierer.Strangleistung_Max_3Phasig
+    Public Property Ausrichtung_Anzahl_Unterschiedlich As Boolean Implements IDCOptimierer.Ausrichtung_Anzahl_Unterschiedlich
+    Public Property Breite_mm As Double Implements IDCOptimierer.Breite_mm
+    Public Property Laenge_mm As Double Implements IDCOptimierer.Laenge_mm
+    Public Property Hoehe_mm As Double Implements IDCOptimierer.Hoehe_mm
+    Public Property Gewicht_g As Double Implements IDCOptimierer.Gewicht_g
+    Public Property DCAnschlusstypen As List(Of Anschluss) Implements IDCOptimierer.DCAnschlusstypen
+    Public Property Schutzklasse As String Implements IDCOptimierer.Schutzklasse
+    Public Property SolarEdgeDCOptimizerTyp As SolarEdgeDCOptimizertyp Implements IDCOptimierer.SolarEdgeDCOptimizerTyp
+    Public Property MaxAnzahlPVModule As Integer Implements IDCOptimierer.MaxAnzahlPVModule
+    Public Property MinPacWechselrichter As Double Implements IDCOptimierer.MinPacWechselrichter
+End Class
+
 Public MustInherit Class TestArtikel
     Implements IArtikel
     Public Property Artikelnummer As String Implements IArtikel.Artikelnummer
