@@ -348,16 +348,6 @@ Namespace [Module]
 
                                 AnzahlStringsStufe2 = Math.Ceiling(AnzahlStrings / (ModulverteilerProMPPT + 1)) ' --> 13 / (0 + 1) = 13     |      13 / (1 + 1) = 7    |   13 / (2+1) = 5
                                 AnzahlModulverteilerStufe1 = Math.Ceiling(AnzahlStringsStufe2 / 2) '--> 13 / 2 = 7    |     7
-                                ' The maxima over all attempts are kept for the final distributor
-                                ' search. The k = 0 attempt always uses the full string count, so
-                                ' they end up as the largest string count of any MPPT in this path
-                                ' and its half rounded up, e.g. 13 and 7.
-                                If AnzahlModulverteiler2stufig < AnzahlStringsStufe2 Then
-                                    AnzahlModulverteiler2stufig = AnzahlStringsStufe2
-                                End If
-                                If AnzahlModulverteiler1Stufig < AnzahlModulverteilerStufe1 Then
-                                    AnzahlModulverteiler1Stufig = AnzahlModulverteilerStufe1
-                                End If
 
 
                                 ' No search once this MPPT's strings are placed. The branch below
@@ -375,6 +365,14 @@ Namespace [Module]
                                 If Not ModulverteilerStufe Is Nothing Then
                                     '(8) --> alte und neue gefundene Anschlussklemme vergleichen + anzahl anpassen + AnzahlMVproStringStufe zusammenzählen
                                     If AnzahlStrings > 0 Then
+                                        ' Only splits with a matching distributor raise the maxima
+                                        ' for the final distributor search.
+                                        If AnzahlModulverteiler2stufig < AnzahlStringsStufe2 Then
+                                            AnzahlModulverteiler2stufig = AnzahlStringsStufe2
+                                        End If
+                                        If AnzahlModulverteiler1Stufig < AnzahlModulverteilerStufe1 Then
+                                            AnzahlModulverteiler1Stufig = AnzahlModulverteilerStufe1
+                                        End If
                                         ' Uses k + 1 inputs. Since (k + 1) · ceil(n / (k + 1)) ≥
                                         ' n, all strings of this MPPT are placed in this pass,
                                         ' e.g. 13 over 3 inputs as 5, 5, 3. Every later k then
