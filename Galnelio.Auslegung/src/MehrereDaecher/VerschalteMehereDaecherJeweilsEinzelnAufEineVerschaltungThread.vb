@@ -173,9 +173,6 @@ Public Class VerschalteMehereDaecherJeweilsEinzelnAufEineVerschaltungThread
                                                        ) As Kombination.DataList
 
 
-        ' id is the module count that one roof must reach exactly.
-        Dim id = p_Modulanzahl
-
         Dim counter As Integer = 0
 
         Dim ergebnisDataList As New Kombination.DataList
@@ -186,7 +183,7 @@ Public Class VerschalteMehereDaecherJeweilsEinzelnAufEineVerschaltungThread
 
             'alle Möglichkeiten bei denen die Anzahl der String */48 ganzzahlig aufgeht 
             liste = (From bal In liste
-                     Where bal.ArrAnschlussklemmen.getAnzahlModule(True) = id).ToList
+                     Where bal.ArrAnschlussklemmen.getAnzahlModule(True) = p_Modulanzahl).ToList
         End If
 
         'Solange p_AnzahlKombinationenProFunktion noch nicht erreicht wurde
@@ -207,11 +204,11 @@ Public Class VerschalteMehereDaecherJeweilsEinzelnAufEineVerschaltungThread
                 '1. aus mehreren Modulen können Strings gebildet werden und jeder Strings wird mit X */48 abgeschlossen
                 '2. aus einem String können mehrere Strings gebildet werden 
                 'hier 1. ...aus mehreren Modulen  einen String gebildet, der mit */48 abgeschlossen ist
-                If verschaltungEintrag.ArrAnschlussklemmen.getAnzahlModule(False) = id Then
+                If verschaltungEintrag.ArrAnschlussklemmen.getAnzahlModule(False) = p_Modulanzahl Then
                     ' One copy of the wiring with count 1 covers all modules of the roof.
                     Dim kd As Kombination.Data = New Kombination.Data
                     kd.addVerschaltung(kopieVerschaltung, 1)
-                    ergebnisDataList.addKombination(kd, id, p_PhasenSchieflastACseitigignorieren, p_MaximaleSchwelleAcSchieflastKVa, False, p_AuslegungCancel)
+                    ergebnisDataList.addKombination(kd, p_Modulanzahl, p_PhasenSchieflastACseitigignorieren, p_MaximaleSchwelleAcSchieflastKVa, False, p_AuslegungCancel)
 
                     counter += 1
                     ' The counter is shared by both passes, so the second pass only fills what the
@@ -232,14 +229,14 @@ Public Class VerschalteMehereDaecherJeweilsEinzelnAufEineVerschaltungThread
 
             If liste IsNot Nothing Then
                 liste = (From bal In p_Verschaltungsliste
-                         Where bal.ArrAnschlussklemmen.getAnzahlModule(False) > 0 AndAlso id Mod bal.ArrAnschlussklemmen.getAnzahlModule(False) = 0).ToList
+                         Where bal.ArrAnschlussklemmen.getAnzahlModule(False) > 0 AndAlso p_Modulanzahl Mod bal.ArrAnschlussklemmen.getAnzahlModule(False) = 0).ToList
             End If
 
             If liste Is Nothing OrElse liste.Count = 0 Then
                 Return ergebnisDataList
             End If
             For Each verschaltungEintrag In liste
-                Dim heinrich As Integer
+                Dim modulanzahlVerschaltung As Integer
                 Dim kopieVerschaltung As Verschaltung = verschaltungEintrag.copy
                 If p_AuslegungCancel.Cancel() Then
                     Return ergebnisDataList
@@ -251,19 +248,19 @@ Public Class VerschalteMehereDaecherJeweilsEinzelnAufEineVerschaltungThread
 
                 '2. ... es kann mehr als ein (1) Modul in einem String verschaltet werden: 
                 'Anzahl Termien(Polpäärche) prüfen ob es ohne Rest ganzzahlig aufgeht möglich ist
-                ' noch nicht der erste if aufruf, da id < pAnzahlModule wäre u.U. interessant 4 in 2 klemmen (beide chanelFrei)? 
-                ' hier ist es eine Kombination (aus einem String) auch für mehr als id Module möglich
-                heinrich = verschaltungEintrag.ArrAnschlussklemmen.getAnzahlModule(False)
+                ' noch nicht der erste if aufruf, da p_Modulanzahl < pAnzahlModule wäre u.U. interessant 4 in 2 klemmen (beide chanelFrei)? 
+                ' hier ist es eine Kombination (aus einem String) auch für mehr als p_Modulanzahl Module möglich
+                modulanzahlVerschaltung = verschaltungEintrag.ArrAnschlussklemmen.getAnzahlModule(False)
 
                 'hier 2. Prüfung auf Kombinationen bei denen mehre Module in einem String verschaltet werden
 
-                If heinrich > 0 AndAlso id Mod heinrich = 0 AndAlso
-                   Not (heinrich = id AndAlso verschaltungEintrag.ArrAnschlussklemmen.getAnzahlModule(True) = id) Then
+                If modulanzahlVerschaltung > 0 AndAlso p_Modulanzahl Mod modulanzahlVerschaltung = 0 AndAlso
+                   Not (modulanzahlVerschaltung = p_Modulanzahl AndAlso verschaltungEintrag.ArrAnschlussklemmen.getAnzahlModule(True) = p_Modulanzahl) Then
                     ' Integer division is exact here because the remainder was checked to be zero.
-                    Dim anzahlStringsProMpp = id \ heinrich
+                    Dim anzahlStringsProMpp = p_Modulanzahl \ modulanzahlVerschaltung
                     Dim kombidata As Kombination.Data = New Kombination.Data
                     kombidata.addVerschaltung(kopieVerschaltung, anzahlStringsProMpp)
-                    ergebnisDataList.addKombination(kombidata, id, p_PhasenSchieflastACseitigignorieren, p_MaximaleSchwelleAcSchieflastKVa, False, p_AuslegungCancel)
+                    ergebnisDataList.addKombination(kombidata, p_Modulanzahl, p_PhasenSchieflastACseitigignorieren, p_MaximaleSchwelleAcSchieflastKVa, False, p_AuslegungCancel)
 
                     counter += 1
                     If counter >= p_AnzahlKombinationenProFunktion Then
