@@ -43,9 +43,7 @@ Public Module ModHochskallieren
                 End If
 
                 'Alle möglichen Verschaltungen holen
-                Dim m_UebergabeParameter_getVerschaltungen As New UebergabeParameter.UebergabeParameter_getVerschaltungen
-                m_UebergabeParameter_getVerschaltungen.m_PVModul = p_UebergabeParameter_getKombinationen.m_PVModul
-                Dim m_Verschaltungsliste As List(Of Verschaltung) = getVerschaltungen(CType(p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen, UebergabeParameter.UebergabeParameter_getVerschaltungen))
+                Dim m_Verschaltungsliste As List(Of Verschaltung) = getVerschaltungen(p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen)
 
                 If .m_AuslegungCancel.Cancel Then Return Nothing 'Auslegung Abbrechen
 
@@ -116,7 +114,7 @@ Public Module ModHochskallieren
                         For Each m_verschaltung As Verschaltung In m_dirWechselrichterHersteller(m_keyVerschaltungen)
                             ' Variants are looked up by inverter article number. Inverters without
                             ' an entry, or with no map at all, use Standard.
-                            Dim m_dirAuslegungVarianteHersteller As Dictionary(Of String, AuslegungsVariante) = CType(p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen, UebergabeParameter.UebergabeParameter_getVerschaltungen).m_AuselgungsVariante
+                            Dim m_dirAuslegungVarianteHersteller As Dictionary(Of String, AuslegungsVariante) = p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen.m_AuselgungsVariante
                             Dim m_AuslegungsVariante As AuslegungsVariante = AuslegungsVariante.Standard
                             If Not m_dirAuslegungVarianteHersteller Is Nothing Then
                                 If m_dirAuslegungVarianteHersteller.ContainsKey(m_verschaltung.Wechselrichter.Artikelnummer) Then
@@ -127,7 +125,7 @@ Public Module ModHochskallieren
                             ' m_MaxAnzahlGleicherModulanzahlenInFlacherTabelle bounds how many
                             ' alternatives are kept per module count, and m_anz marks wirings that
                             ' already cover the whole request.
-                            fillHashtable(p_UebergabeParameter_getKombinationen.m_SymmetrischeEinspeisungErforderlich, 1, .m_MaxAnzahlGleicherModulanzahlenInFlacherTabelle, m_htab, m_verschaltung, CType(p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen, UebergabeParameter.UebergabeParameter_getVerschaltungen).m_VerschiebungsFaktor, m_AuslegungsVariante, p_UebergabeParameter_getKombinationen.m_anz, .m_AuslegungCancel)
+                            fillHashtable(p_UebergabeParameter_getKombinationen.m_SymmetrischeEinspeisungErforderlich, 1, .m_MaxAnzahlGleicherModulanzahlenInFlacherTabelle, m_htab, m_verschaltung, p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen.m_VerschiebungsFaktor, m_AuslegungsVariante, p_UebergabeParameter_getKombinationen.m_anz, .m_AuslegungCancel)
                         Next
 
                         If p_UebergabeParameter_getKombinationen.m_schreibeDebugstringVerschaltungenInFlacherTabelle = True Then
@@ -146,7 +144,7 @@ Public Module ModHochskallieren
                                                                              , p_UebergabeParameter_getKombinationen.m_wieVieleLeistungsverhaeltinsseSchlechter _
                                                                              , p_UebergabeParameter_getKombinationen.m_MaxAnzahlErgebnisse _
                                                                              , p_UebergabeParameter_getKombinationen.m_BeachteMaxAnzahlBeiHochskallieren _
-                                                                             , CType(p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen, UebergabeParameter.UebergabeParameter_getVerschaltungen).m_VerschiebungsFaktor, p_UebergabeParameter_getKombinationen.m_AuslegungCancel) ' Hochskallieren kann bis zu 1 Minute in Anspruch nehmen.
+                                                                             , p_UebergabeParameter_getKombinationen.Uebergabe_getVerschaltungen.m_VerschiebungsFaktor, p_UebergabeParameter_getKombinationen.m_AuslegungCancel) ' Hochskallieren kann bis zu 1 Minute in Anspruch nehmen.
                         'Die letzten Kombinationen von einem Wechselrichterhesteller küren
                         If (Not m_d Is Nothing) AndAlso (Not m_d.getKombinationen Is Nothing) AndAlso (m_d.getKombinationen.Count > 0) AndAlso (Not p_UebergabeParameter_getKombinationen.m_FiltereKombination Is Nothing) Then
                             ' The custom filter only sees non-empty results, and it receives the
