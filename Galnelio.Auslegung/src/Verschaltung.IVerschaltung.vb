@@ -188,12 +188,12 @@ Partial Public Class Verschaltung
                 For j2 = 0 To Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) - 1
                     ' Empty slots in the terminal array are skipped so that they do not break the
                     ' ID comparison.
-                    If CType(Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(j2), Anschlussklemme.Data) Is Nothing Then Continue For
-                    If CType(Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(j2), Anschlussklemme.Data).InterneVerschaltungsIndex = p_DachID Then
+                    If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(j2) Is Nothing Then Continue For
+                    If Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(j2).InterneVerschaltungsIndex = p_DachID Then
                         If temp <> String.Empty Then
                             temp &= ";"
                         End If
-                        temp &= CStr(CType(Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(j2), Anschlussklemme.Data).MPPT)
+                        temp &= CStr(Me.m_arrAnschlussklemmen.ArrAnschlussklemmen(j2).MPPT)
                     End If
                 Next
             Else

@@ -77,9 +77,9 @@ Public Class Item
 
     Public Overridable Sub WriteXml(ByVal writer As System.Xml.XmlWriter) Implements System.Xml.Serialization.IXmlSerializable.WriteXml
         writer.WriteStartElement(Constants.c_Item)
-        writer.WriteElementString("ID", CStr(Xml.XmlConvert.ToString(Me.m_ID)))
-        writer.WriteElementString("KabelLaenge_m", CStr(Xml.XmlConvert.ToString(Me.m_KabelLaenge_m)))
-        writer.WriteElementString("KabelQuerschnitt_qmm", CStr(Xml.XmlConvert.ToString(Me.m_KabelQuerschnitt_qmm)))
+        writer.WriteElementString("ID", Xml.XmlConvert.ToString(Me.m_ID))
+        writer.WriteElementString("KabelLaenge_m", Xml.XmlConvert.ToString(Me.m_KabelLaenge_m))
+        writer.WriteElementString("KabelQuerschnitt_qmm", Xml.XmlConvert.ToString(Me.m_KabelQuerschnitt_qmm))
         ' Material and laying method are written only when set. A missing element on read leaves
         ' the current value, so Nothing does not round-trip on a fresh instance.
         If (Not Me.m_KabelMaterial Is Nothing) Then
@@ -92,7 +92,7 @@ Public Class Item
             Me.m_KabelVerlegeart.WriteXml(writer)
             writer.WriteEndElement()
         End If
-        writer.WriteElementString("Spannungsabfall_prozent", CStr(Xml.XmlConvert.ToString(Me.m_Spannungsabfall_prozent)))
+        writer.WriteElementString("Spannungsabfall_prozent", Xml.XmlConvert.ToString(Me.m_Spannungsabfall_prozent))
         writer.WriteEndElement()
     End Sub
 

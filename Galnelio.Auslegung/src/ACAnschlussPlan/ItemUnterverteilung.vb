@@ -29,8 +29,8 @@ Namespace ACAnschlussPlan
                 ' to the base reader, and any other child element is skipped.
                 While Not (reader.LocalName = localname1 And reader.NodeType = XmlNodeType.EndElement)
                     If reader.NodeType = XmlNodeType.Element Then
-                        Select Case CStr(reader.LocalName)
-                            Case CStr("MyBase")
+                        Select Case reader.LocalName
+                            Case c_Item
                                 MyBase.ReadXml(reader)
                             Case Else
                                 reader.ReadElementString()

@@ -122,7 +122,7 @@ Public Class ItemWechselrichter
 
         ' Inverters are compared by article number, not by instance.
         If ((objA.Wechselrichter Is Nothing) <> (objB.Wechselrichter Is Nothing)) Then Return False
-        If (objA.Wechselrichter IsNot Nothing AndAlso CType(objA.Wechselrichter, IArtikel).Artikelnummer <> CType(objB.Wechselrichter, IArtikel).Artikelnummer) Then Return False
+        If (objA.Wechselrichter IsNot Nothing AndAlso objA.Wechselrichter.Artikelnummer <> objB.Wechselrichter.Artikelnummer) Then Return False
         If (objA.ID <> objB.ID) Then Return False
 
         If (objA.Dachname <> objB.Dachname) Then Return False

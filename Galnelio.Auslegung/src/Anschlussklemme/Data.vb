@@ -106,7 +106,7 @@ Namespace Anschlussklemme
                     Throw New InvalidCastException(actualtype.FullName)
                 End If
                 m_PVModul = DirectCast(actualtype.InvokeMember(Nothing, Reflection.BindingFlags.CreateInstance, Nothing, Nothing, Nothing), IPVModul)
-                DirectCast(Me.m_PVModul, IXmlSerializable).ReadXml(reader)
+                Me.m_PVModul.ReadXml(reader)
             Else
                 reader.Skip()
             End If
@@ -131,7 +131,7 @@ Namespace Anschlussklemme
                 ' Store the assembly-qualified type name so that Type.GetType in XmlReaderSelect
                 ' can resolve and instantiate the same module class.
                 writer.WriteAttributeString(r3a7Jn5eyWbdTV7cy4.EF1Gv3qoSdtl92ZOCB.U8IPZoo1I(1162), m_PVModul.GetType().AssemblyQualifiedName)
-                DirectCast(m_PVModul, IXmlSerializable).WriteXml(writer)
+                m_PVModul.WriteXml(writer)
                 writer.WriteEndElement()
             End If
 
@@ -192,9 +192,8 @@ Namespace Anschlussklemme
             If objData1.PVModul Is Nothing AndAlso objData2.PVModul IsNot Nothing Then Return False
             If objData1.PVModul IsNot Nothing AndAlso objData2.PVModul Is Nothing Then Return False
             If objData1.PVModul IsNot Nothing AndAlso objData2.PVModul IsNot Nothing Then
-                ' Modules are equal when their Artikelnummer matches. Both must implement
-                ' IArtikel, otherwise DirectCast throws.
-                If DirectCast(objData1.PVModul, IArtikel).Artikelnummer <> DirectCast(objData2.PVModul, IArtikel).Artikelnummer Then Return False
+                ' Modules are equal when their Artikelnummer matches.
+                If objData1.PVModul.Artikelnummer <> objData2.PVModul.Artikelnummer Then Return False
             End If
 
             Return True

@@ -229,8 +229,8 @@ Namespace MehrereDaecher
                 ' The one object returned by copy is shared by every combination built for this
                 ' type A.
                 Dim verschaltungTEMPA = verschaltungTest.copy
-                Dim typ_A As String = DirectCast(verschaltungTest.Wechselrichter, IArtikel).Typ
-                Dim hersteller_A As String = DirectCast(verschaltungTest.Wechselrichter, IArtikel).Hersteller
+                Dim typ_A As String = verschaltungTest.Wechselrichter.Typ
+                Dim hersteller_A As String = verschaltungTest.Wechselrichter.Hersteller
 
 #Region "Schleife Anzahl der WRTypen A [Min:Max]"
                 ' Counts run from high to low, so larger shares of type A come first and fill the
@@ -269,7 +269,7 @@ Namespace MehrereDaecher
                                                             bal.ArrAnschlussklemmen.getAnzahlModule(False) <= Modulaenzahl_B AndAlso _
                                                             bal.ArrAnschlussklemmen.getAnzahlModule(False) * b + sumGenutzteModuleA = p_Modulanzahl AndAlso _
                                                             Math.Abs(Leistungsverhaeltnis_prozent_A - bal.getLeistungsverhaeltnis_prozent(True, False, p_VerschiebungsFaktor)) <= p_MaximaleDifferenzZwischenLeistungsverhaeltnissenProzent AndAlso _
-                                                            DirectCast(bal.Wechselrichter, IArtikel).Typ = typ_A _
+                                                            bal.Wechselrichter.Typ = typ_A _
                                                             )).ToList
                                 Case 2
                                     ' gleicher Hersteller
@@ -279,8 +279,8 @@ Namespace MehrereDaecher
                                                             bal.ArrAnschlussklemmen.getAnzahlModule(False) <= Modulaenzahl_B AndAlso _
                                                             bal.ArrAnschlussklemmen.getAnzahlModule(False) * b + sumGenutzteModuleA = p_Modulanzahl AndAlso _
                                                             Math.Abs(Leistungsverhaeltnis_prozent_A - bal.getLeistungsverhaeltnis_prozent(True, False, p_VerschiebungsFaktor)) <= p_MaximaleDifferenzZwischenLeistungsverhaeltnissenProzent AndAlso _
-                                                            DirectCast(bal.Wechselrichter, IArtikel).Hersteller = hersteller_A AndAlso _
-                                                            DirectCast(bal.Wechselrichter, IArtikel).Typ <> typ_A _
+                                                            bal.Wechselrichter.Hersteller = hersteller_A AndAlso _
+                                                            bal.Wechselrichter.Typ <> typ_A _
                                                             )).ToList
                                 Case 3
                                     ' beliebiger WR
@@ -290,7 +290,7 @@ Namespace MehrereDaecher
                                                             bal.ArrAnschlussklemmen.getAnzahlModule(False) <= Modulaenzahl_B AndAlso _
                                                             bal.ArrAnschlussklemmen.getAnzahlModule(False) * b + sumGenutzteModuleA = p_Modulanzahl AndAlso _
                                                             Math.Abs(Leistungsverhaeltnis_prozent_A - bal.getLeistungsverhaeltnis_prozent(True, False, p_VerschiebungsFaktor)) <= p_MaximaleDifferenzZwischenLeistungsverhaeltnissenProzent AndAlso _
-                                                            DirectCast(bal.Wechselrichter, IArtikel).Hersteller <> hersteller_A _
+                                                            bal.Wechselrichter.Hersteller <> hersteller_A _
                                                             )).ToList
                             End Select
 

@@ -86,11 +86,10 @@ Namespace MehrereDaecher
                 ' Ermittelung der Auslegungsvariante anhand der initialisierten Variablen - m_AuselgungsVariante
                 t_AuslegungsVariante = AuslegungsVariante.Standard
                 ' The variant is keyed by the inverter's article number and is Standard when there
-                ' is no dictionary or no entry. The inverter must implement IArtikel or the
-                ' DirectCast throws.
+                ' is no dictionary or no entry.
                 If Me.m_AuselgungsVariante IsNot Nothing Then
-                    If Me.m_AuselgungsVariante.ContainsKey(DirectCast(Me.m_TechnischMoeglicheVerschaltung.Wechselrichter, Galnelio.Interface.Artikel.IArtikel).Artikelnummer) Then
-                        t_AuslegungsVariante = Me.m_AuselgungsVariante.Item(DirectCast(Me.m_TechnischMoeglicheVerschaltung.Wechselrichter, Galnelio.Interface.Artikel.IArtikel).Artikelnummer)
+                    If Me.m_AuselgungsVariante.ContainsKey(Me.m_TechnischMoeglicheVerschaltung.Wechselrichter.Artikelnummer) Then
+                        t_AuslegungsVariante = Me.m_AuselgungsVariante.Item(Me.m_TechnischMoeglicheVerschaltung.Wechselrichter.Artikelnummer)
                     End If
                 End If
 

@@ -126,39 +126,39 @@ Namespace [Module]
             p_Debugstring.Append("  >>  Leverh: " & p_Verschaltung.getLeistungsverhaeltnis_prozent(True, False, p_VerschiebungsFaktor) & " %" & vbNewLine)
             If Not p_Verschaltung.DCFreischalterStufe Is Nothing AndAlso Not p_Verschaltung.DCFreischalterStufe.Freischalter Is Nothing Then
                 ' The part object must implement IArtikel, because DirectCast does not convert.
-                p_Debugstring.Append("  >>" & DirectCast(p_Verschaltung.DCFreischalterStufe.Freischalter, IArtikel).Typ & " x " & p_Verschaltung.DCFreischalterStufe.Anzahl & vbNewLine)
+                p_Debugstring.Append("  >>" & p_Verschaltung.DCFreischalterStufe.Freischalter.Typ & " x " & p_Verschaltung.DCFreischalterStufe.Anzahl & vbNewLine)
             Else
                 p_Debugstring.Append(vbNewLine)
             End If
             If Not p_Verschaltung.ModulverteilerStufe1 Is Nothing AndAlso Not p_Verschaltung.ModulverteilerStufe1.Modulverteiler Is Nothing Then
-                p_Debugstring.Append("  >>" & DirectCast(p_Verschaltung.ModulverteilerStufe1.Modulverteiler, IArtikel).Typ & " x " & p_Verschaltung.ModulverteilerStufe1.Anzahl & vbNewLine)
+                p_Debugstring.Append("  >>" & p_Verschaltung.ModulverteilerStufe1.Modulverteiler.Typ & " x " & p_Verschaltung.ModulverteilerStufe1.Anzahl & vbNewLine)
             Else
                 p_Debugstring.Append(vbNewLine)
             End If
             If Not p_Verschaltung.Strangkoppelleitung Is Nothing AndAlso Not p_Verschaltung.Strangkoppelleitung.StrangkoppelleitungDataList Is Nothing Then
                 ' The type shown is the first entry's. The count is the number of entries in the
                 ' list, not a count stored on the stage.
-                p_Debugstring.Append("  >>" & DirectCast(p_Verschaltung.Strangkoppelleitung.StrangkoppelleitungDataList.StrangkoppelleitungData(0).IStrangkoppelleitung, IArtikel).Typ & " x " & p_Verschaltung.Strangkoppelleitung.StrangkoppelleitungDataList.StrangkoppelleitungData.Count & vbNewLine)
+                p_Debugstring.Append("  >>" & p_Verschaltung.Strangkoppelleitung.StrangkoppelleitungDataList.StrangkoppelleitungData(0).IStrangkoppelleitung.Typ & " x " & p_Verschaltung.Strangkoppelleitung.StrangkoppelleitungDataList.StrangkoppelleitungData.Count & vbNewLine)
             Else
                 p_Debugstring.Append(vbNewLine)
             End If
 
             If Not p_Verschaltung.ModulverteilerStufe2 Is Nothing AndAlso Not p_Verschaltung.ModulverteilerStufe2.Modulverteiler Is Nothing Then
-                p_Debugstring.Append("  >>" & DirectCast(p_Verschaltung.ModulverteilerStufe2.Modulverteiler, IArtikel).Typ & " x " & p_Verschaltung.ModulverteilerStufe2.Anzahl & vbNewLine)
+                p_Debugstring.Append("  >>" & p_Verschaltung.ModulverteilerStufe2.Modulverteiler.Typ & " x " & p_Verschaltung.ModulverteilerStufe2.Anzahl & vbNewLine)
             Else
                 p_Debugstring.Append(vbNewLine)
             End If
             ' A Y-connector stage is only printed when both socket and plug are set. Only the
             ' socket type is shown, together with the stage count.
             If Not p_Verschaltung.StufeYStecker1 Is Nothing AndAlso Not p_Verschaltung.StufeYStecker1.YSteckerBuchse Is Nothing AndAlso Not p_Verschaltung.StufeYStecker1.YSteckerStecker Is Nothing Then
-                p_Debugstring.Append("  >>" & DirectCast(p_Verschaltung.StufeYStecker1.YSteckerBuchse, IArtikel).Typ & " x " & p_Verschaltung.StufeYStecker1.Anzahl & vbNewLine)
+                p_Debugstring.Append("  >>" & p_Verschaltung.StufeYStecker1.YSteckerBuchse.Typ & " x " & p_Verschaltung.StufeYStecker1.Anzahl & vbNewLine)
             Else
                 p_Debugstring.Append(vbNewLine)
             End If
 
 
             If Not p_Verschaltung.StufeYStecker2 Is Nothing AndAlso Not p_Verschaltung.StufeYStecker2.YSteckerBuchse Is Nothing AndAlso Not p_Verschaltung.StufeYStecker2.YSteckerStecker Is Nothing Then
-                p_Debugstring.Append("  >>" & DirectCast(p_Verschaltung.StufeYStecker2.YSteckerBuchse, IArtikel).Typ & " x " & p_Verschaltung.StufeYStecker2.Anzahl & vbNewLine)
+                p_Debugstring.Append("  >>" & p_Verschaltung.StufeYStecker2.YSteckerBuchse.Typ & " x " & p_Verschaltung.StufeYStecker2.Anzahl & vbNewLine)
             Else
                 p_Debugstring.Append(vbNewLine)
             End If
@@ -175,9 +175,9 @@ Namespace [Module]
             If p_pvModul Is Nothing Then Exit Sub
 
             p_Debugstring.Append(vbNewLine)
-            p_Debugstring.Append("Hersteller: " & DirectCast(p_pvModul, IArtikel).Hersteller & vbNewLine)
-            p_Debugstring.Append("Typ: " & DirectCast(p_pvModul, IArtikel).Typ & vbNewLine)
-            p_Debugstring.Append("Artikelnummer: " & DirectCast(p_pvModul, IArtikel).Artikelnummer & vbNewLine)
+            p_Debugstring.Append("Hersteller: " & p_pvModul.Hersteller & vbNewLine)
+            p_Debugstring.Append("Typ: " & p_pvModul.Typ & vbNewLine)
+            p_Debugstring.Append("Artikelnummer: " & p_pvModul.Artikelnummer & vbNewLine)
             p_Debugstring.Append("Zellenmaterial: " & p_pvModul.Zellenmaterial.ToString & vbNewLine)
             p_Debugstring.Append("Technologie: " & p_pvModul.Zelltechnologie.ToString & vbNewLine)
             ' ETA_STC_absolut is a fraction, so it is scaled to percent. For example, 0.185 prints
@@ -270,32 +270,32 @@ Namespace [Module]
             p_Debugstring.Append("  >>  Leverh: " & p_Verschaltung.getLeistungsverhaeltnis_prozent(True, False, p_VerschiebungsFaktor) & " %" & vbNewLine)
             p_Debugstring.Append("  >>  Leverh (alle): " & p_Verschaltung.getLeistungsverhaeltnis_prozent(False, False, p_VerschiebungsFaktor) & " %" & vbNewLine)
             If Not p_Verschaltung.DCFreischalterStufe Is Nothing AndAlso Not p_Verschaltung.DCFreischalterStufe.Freischalter Is Nothing Then
-                p_Debugstring.Append("  >>" & DirectCast(p_Verschaltung.DCFreischalterStufe.Freischalter, IArtikel).Typ & " x " & p_Verschaltung.DCFreischalterStufe.Anzahl & vbNewLine)
+                p_Debugstring.Append("  >>" & p_Verschaltung.DCFreischalterStufe.Freischalter.Typ & " x " & p_Verschaltung.DCFreischalterStufe.Anzahl & vbNewLine)
             Else
                 p_Debugstring.Append(vbNewLine)
             End If
             If Not p_Verschaltung.ModulverteilerStufe1 Is Nothing AndAlso Not p_Verschaltung.ModulverteilerStufe1.Modulverteiler Is Nothing Then
-                p_Debugstring.Append("  >>" & DirectCast(p_Verschaltung.ModulverteilerStufe1.Modulverteiler, IArtikel).Typ & " x " & p_Verschaltung.ModulverteilerStufe1.Anzahl & vbNewLine)
+                p_Debugstring.Append("  >>" & p_Verschaltung.ModulverteilerStufe1.Modulverteiler.Typ & " x " & p_Verschaltung.ModulverteilerStufe1.Anzahl & vbNewLine)
             Else
                 p_Debugstring.Append(vbNewLine)
             End If
             If Not p_Verschaltung.Strangkoppelleitung Is Nothing AndAlso Not p_Verschaltung.Strangkoppelleitung.StrangkoppelleitungDataList Is Nothing Then
-                p_Debugstring.Append("  >>" & DirectCast(p_Verschaltung.Strangkoppelleitung.StrangkoppelleitungDataList.StrangkoppelleitungData(0).IStrangkoppelleitung, IArtikel).Typ & " x " & p_Verschaltung.Strangkoppelleitung.StrangkoppelleitungDataList.StrangkoppelleitungData.Count & vbNewLine)
+                p_Debugstring.Append("  >>" & p_Verschaltung.Strangkoppelleitung.StrangkoppelleitungDataList.StrangkoppelleitungData(0).IStrangkoppelleitung.Typ & " x " & p_Verschaltung.Strangkoppelleitung.StrangkoppelleitungDataList.StrangkoppelleitungData.Count & vbNewLine)
             Else
                 p_Debugstring.Append(vbNewLine)
             End If
             If Not p_Verschaltung.ModulverteilerStufe2 Is Nothing AndAlso Not p_Verschaltung.ModulverteilerStufe2.Modulverteiler Is Nothing Then
-                p_Debugstring.Append("  >>" & DirectCast(p_Verschaltung.ModulverteilerStufe2.Modulverteiler, IArtikel).Typ & " x " & p_Verschaltung.ModulverteilerStufe2.Anzahl & vbNewLine)
+                p_Debugstring.Append("  >>" & p_Verschaltung.ModulverteilerStufe2.Modulverteiler.Typ & " x " & p_Verschaltung.ModulverteilerStufe2.Anzahl & vbNewLine)
             Else
                 p_Debugstring.Append(vbNewLine)
             End If
             If Not p_Verschaltung.StufeYStecker1 Is Nothing AndAlso Not p_Verschaltung.StufeYStecker1.YSteckerBuchse Is Nothing AndAlso Not p_Verschaltung.StufeYStecker1.YSteckerStecker Is Nothing Then
-                p_Debugstring.Append("  >>" & DirectCast(p_Verschaltung.StufeYStecker1.YSteckerBuchse, IArtikel).Typ & " x " & p_Verschaltung.StufeYStecker1.Anzahl & vbNewLine)
+                p_Debugstring.Append("  >>" & p_Verschaltung.StufeYStecker1.YSteckerBuchse.Typ & " x " & p_Verschaltung.StufeYStecker1.Anzahl & vbNewLine)
             Else
                 p_Debugstring.Append(vbNewLine)
             End If
             If Not p_Verschaltung.StufeYStecker2 Is Nothing AndAlso Not p_Verschaltung.StufeYStecker2.YSteckerBuchse Is Nothing AndAlso Not p_Verschaltung.StufeYStecker2.YSteckerStecker Is Nothing Then
-                p_Debugstring.Append("  >>" & DirectCast(p_Verschaltung.StufeYStecker2.YSteckerBuchse, IArtikel).Typ & " x " & p_Verschaltung.StufeYStecker2.Anzahl & vbNewLine)
+                p_Debugstring.Append("  >>" & p_Verschaltung.StufeYStecker2.YSteckerBuchse.Typ & " x " & p_Verschaltung.StufeYStecker2.Anzahl & vbNewLine)
             Else
                 p_Debugstring.Append(vbNewLine)
             End If
@@ -460,25 +460,25 @@ Namespace [Module]
             ' and every element must implement IArtikel.
             If Not objekt.m_ListeVonModulverteilern Is Nothing AndAlso objekt.m_ListeVonModulverteilern.Count > 0 Then
                 For j As Integer = 0 To objekt.m_ListeVonModulverteilern.Count - 1
-                    p_Debugstring.Append((j + 1) & ": Modulverteiler: " & DirectCast(objekt.m_ListeVonModulverteilern(j), IArtikel).Typ & vbNewLine)
+                    p_Debugstring.Append((j + 1) & ": Modulverteiler: " & objekt.m_ListeVonModulverteilern(j).Typ & vbNewLine)
                 Next
             End If
 
             If Not objekt.m_ListeVonVerbindern Is Nothing AndAlso objekt.m_ListeVonVerbindern.Count > 0 Then
                 For j As Integer = 0 To objekt.m_ListeVonVerbindern.Count - 1
-                    p_Debugstring.Append((j + 1) & ": Verbinder: " & DirectCast(objekt.m_ListeVonVerbindern(j), IArtikel).Typ & vbNewLine)
+                    p_Debugstring.Append((j + 1) & ": Verbinder: " & objekt.m_ListeVonVerbindern(j).Typ & vbNewLine)
                 Next
             End If
 
             If Not objekt.m_listeVonFreischaltern Is Nothing AndAlso objekt.m_listeVonFreischaltern.Count > 0 Then
                 For j As Integer = 0 To objekt.m_listeVonFreischaltern.Count - 1
-                    p_Debugstring.Append((j + 1) & ": Freischalter: " & DirectCast(objekt.m_listeVonFreischaltern(j), IArtikel).Typ & vbNewLine)
+                    p_Debugstring.Append((j + 1) & ": Freischalter: " & objekt.m_listeVonFreischaltern(j).Typ & vbNewLine)
                 Next
             End If
 
             If Not objekt.m_listeVonStrangkoppelleitung Is Nothing AndAlso objekt.m_listeVonStrangkoppelleitung.Count > 0 Then
                 For j As Integer = 0 To objekt.m_listeVonStrangkoppelleitung.Count - 1
-                    p_Debugstring.Append((j + 1) & ": Strangkoppelleitung: " & DirectCast(objekt.m_listeVonStrangkoppelleitung(j), IArtikel).Typ & vbNewLine)
+                    p_Debugstring.Append((j + 1) & ": Strangkoppelleitung: " & objekt.m_listeVonStrangkoppelleitung(j).Typ & vbNewLine)
                 Next
             End If
 

@@ -87,10 +87,10 @@ Module ModTechnischMoeglicheVerschaltung
             ' the inverter is treated as Standard.
             Dim li_Auslegungsvariante As AuslegungsVariante = AuslegungsVariante.Standard
             If Not p_AuselgungsVariante Is Nothing Then
-                If Not p_AuselgungsVariante.ContainsKey(CType(we, IArtikel).Artikelnummer) Then
+                If Not p_AuselgungsVariante.ContainsKey(we.Artikelnummer) Then
                     'Dann gibt es keine abweichende Auslegungsvariante....
                 Else
-                    li_Auslegungsvariante = p_AuselgungsVariante.Item(CType(we, IArtikel).Artikelnummer)
+                    li_Auslegungsvariante = p_AuselgungsVariante.Item(we.Artikelnummer)
                 End If
             End If
 
@@ -215,10 +215,10 @@ Module ModTechnischMoeglicheVerschaltung
 
                     li_Auslegungsvariante = AuslegungsVariante.Standard
                     If Not p_AuselgungsVariante Is Nothing Then
-                        If Not p_AuselgungsVariante.ContainsKey(CType(l_WR, IArtikel).Artikelnummer) Then
+                        If Not p_AuselgungsVariante.ContainsKey(l_WR.Artikelnummer) Then
                             'Dann gibt es keine abweichende Auslegungsvariante....
                         Else
-                            li_Auslegungsvariante = p_AuselgungsVariante.Item(CType(l_WR, IArtikel).Artikelnummer)
+                            li_Auslegungsvariante = p_AuselgungsVariante.Item(l_WR.Artikelnummer)
                         End If
                     End If
 
@@ -237,17 +237,17 @@ Module ModTechnischMoeglicheVerschaltung
                                                                      p_VerschiebungsFaktor, _
                                                                      p_minTemperaturFuerLeerlauf_grad, Nothing, Nothing, p_DebugstringTechnischMoeglicheVerschaltungen, p_schreibeDebugstringTechnischMoeglicheVerschaltungen)
 
-                ElseIf CType(l_WR, IArtikel).Artikelnummer <> CType(l_verschaltung.Wechselrichter, IArtikel).Artikelnummer Then
+                ElseIf l_WR.Artikelnummer <> l_verschaltung.Wechselrichter.Artikelnummer Then
                     'Ein weiterer WR in der Liste...
                     Debug.SchreibeWechselrichterInString(l_verschaltung.Wechselrichter, p_DebugstringTechnischMoeglicheVerschaltungen)
                     l_WR = l_verschaltung.Wechselrichter
 
                     li_Auslegungsvariante = AuslegungsVariante.Standard
                     If Not p_AuselgungsVariante Is Nothing Then
-                        If Not p_AuselgungsVariante.ContainsKey(CType(l_WR, IArtikel).Artikelnummer) Then
+                        If Not p_AuselgungsVariante.ContainsKey(l_WR.Artikelnummer) Then
                             'Dann gibt es keine abweichende Auslegungsvariante....
                         Else
-                            li_Auslegungsvariante = p_AuselgungsVariante.Item(CType(l_WR, IArtikel).Artikelnummer)
+                            li_Auslegungsvariante = p_AuselgungsVariante.Item(l_WR.Artikelnummer)
                         End If
                     End If
 
@@ -382,10 +382,10 @@ Module ModTechnischMoeglicheVerschaltung
                         End If
 
                         If li_RestStrings >= li_StringsAmMPPTracker Then
-                            li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, CInt(modulprostring(MppTracker)), li_StringsAmMPPTracker, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                            li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, CInt(modulprostring(MppTracker)), li_StringsAmMPPTracker, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                             li_RestStrings -= li_StringsAmMPPTracker
                         Else
-                            li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, CInt(modulprostring(MppTracker)), li_RestStrings, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                            li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, CInt(modulprostring(MppTracker)), li_RestStrings, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                             li_RestStrings = 0
                         End If
 
@@ -514,16 +514,16 @@ Module ModTechnischMoeglicheVerschaltung
                             ' A tracker with 0 modules per string or no remaining strings still
                             ' gets a 0/0 terminal entry, so every tracker index is set.
                             If CInt(modulprostring(MppTracker)) = 0 OrElse li_RestStrings = 0 Then
-                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, 0, 0, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, 0, 0, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                             Else
-                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, CInt(modulprostring(MppTracker)), li_StringsAmMPPTracker, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, CInt(modulprostring(MppTracker)), li_StringsAmMPPTracker, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                                 li_RestStrings -= li_StringsAmMPPTracker
                             End If
                         Else
                             If CInt(modulprostring(MppTracker)) = 0 OrElse li_RestStrings = 0 Then
-                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, 0, 0, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, 0, 0, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                             Else
-                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, CInt(modulprostring(MppTracker)), li_RestStrings, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, CInt(modulprostring(MppTracker)), li_RestStrings, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                             End If
                             li_RestStrings = 0
                         End If
@@ -642,16 +642,16 @@ Module ModTechnischMoeglicheVerschaltung
 
                         If li_RestStrings >= li_StringsAmMPPTracker Then
                             If CInt(modulprostring(MppTracker)) = 0 OrElse li_RestStrings = 0 Then
-                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, 0, 0, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, 0, 0, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                             Else
-                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, CInt(modulprostring(MppTracker)), li_StringsAmMPPTracker, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, CInt(modulprostring(MppTracker)), li_StringsAmMPPTracker, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                                 li_RestStrings -= li_StringsAmMPPTracker
                             End If
                         Else
                             If CInt(modulprostring(MppTracker)) = 0 OrElse li_RestStrings = 0 Then
-                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, 0, 0, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, 0, 0, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                             Else
-                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, CInt(modulprostring(MppTracker)), li_RestStrings, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, CInt(modulprostring(MppTracker)), li_RestStrings, MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                             End If
                             li_RestStrings = 0
                         End If
@@ -789,10 +789,10 @@ Module ModTechnischMoeglicheVerschaltung
                             End If
 
                             If li_RestStrings < li_AnzahlStrings Then
-                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, CInt(modulprostring(0)), li_RestStrings, MppTracker, MppTracker, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, CInt(modulprostring(0)), li_RestStrings, MppTracker, MppTracker, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                                 li_RestStrings = 0
                             Else
-                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, CInt(modulprostring(0)), li_AnzahlStrings, MppTracker, MppTracker, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                                li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, CInt(modulprostring(0)), li_AnzahlStrings, MppTracker, MppTracker, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                                 li_RestStrings -= li_AnzahlStrings
                             End If
 
@@ -958,15 +958,15 @@ Module ModTechnischMoeglicheVerschaltung
                         End If
 
                         If li_RestStrings >= li_StringsAmMPPTracker Then
-                            li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, CInt(modulprostring(MppTracker)), li_StringsAmMPPTracker, MppTracker, MppTracker, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                            li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, CInt(modulprostring(MppTracker)), li_StringsAmMPPTracker, MppTracker, MppTracker, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                             li_RestStrings -= li_StringsAmMPPTracker
                         ElseIf li_StringsAmMPPTracker > 0 Then
-                            li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, CInt(modulprostring(MppTracker)), li_StringsAmMPPTracker, MppTracker, MppTracker, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                            li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, CInt(modulprostring(MppTracker)), li_StringsAmMPPTracker, MppTracker, MppTracker, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                             li_RestStrings = 0
                         ElseIf li_StringsAmMPPTracker = 0 Then
                             ' A tracker without strings is set to 0 modules so that its terminal
                             ' entry exists.
-                            li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, 0, li_StringsAmMPPTracker, MppTracker, MppTracker, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                            li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, 0, li_StringsAmMPPTracker, MppTracker, MppTracker, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
                             li_RestStrings = 0
                         End If
 
@@ -1109,7 +1109,7 @@ Module ModTechnischMoeglicheVerschaltung
                                 Exit Sub
                             End If
 
-                            li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(CType(li_Grenzen.Wechselrichter, IWechselrichter)), MppTracker, CInt(modulprostring(MppTracker)), li_StringVerteilung(MppTracker), MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
+                            li_AktuelleVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Grenzen.Wechselrichter), MppTracker, CInt(modulprostring(MppTracker)), li_StringVerteilung(MppTracker), MppTracker, 0, p_Neigung, p_Ausrichtung, li_Grenzen.PVModul)
 
                             If li_Cancel.Cancel = True Then
                                 Exit Sub

@@ -50,7 +50,7 @@ Partial Public Class Adapter
                             ' The base class reads its own Anzahl element.
                             MyBase.ReadXml(reader)
                         Case "AdapterStecker"
-                            strTypeAdapterStecker = CStr(reader.GetAttribute("type"))
+                            strTypeAdapterStecker = reader.GetAttribute("type")
                             type_AdapterStecker = Type.GetType(strTypeAdapterStecker)
                             If Not type_AdapterStecker Is Nothing Then
                                 ' Checked before any instance is created, so only concrete
@@ -66,7 +66,7 @@ Partial Public Class Adapter
                                 reader.Skip()
                             End If
                         Case "AdapterBuchse"
-                            strTypeAdapterbuchse = CStr(reader.GetAttribute("type"))
+                            strTypeAdapterbuchse = reader.GetAttribute("type")
                             type_AdapterBuchse = Type.GetType(strTypeAdapterbuchse)
                             If Not type_AdapterBuchse Is Nothing Then
                                 PruefeVerbindungsTyp(type_AdapterBuchse)

@@ -211,7 +211,7 @@ Namespace Verkabelung
                 Return Me.m_Kabel
             End Get
             Set(ByVal value As [Interface].Elektrik.IKabel)
-                Me.m_Kabel = CType(value, [Interface].Elektrik.IKabel)
+                Me.m_Kabel = value
             End Set
         End Property
 
@@ -223,7 +223,7 @@ Namespace Verkabelung
                 Return Me.m_EinfacheLaenge_m
             End Get
             Set(ByVal value As Double)
-                Me.m_EinfacheLaenge_m = CType(value, Double)
+                Me.m_EinfacheLaenge_m = value
             End Set
         End Property
 
@@ -235,7 +235,7 @@ Namespace Verkabelung
                 Return Me.m_Anschluss
             End Get
             Set(ByVal value As Galnelio.Typ.Anschluss)
-                Me.m_Anschluss = CType(value, Galnelio.Typ.Anschluss)
+                Me.m_Anschluss = value
             End Set
         End Property
 
@@ -247,7 +247,7 @@ Namespace Verkabelung
                 Return Me.m_Stecker
             End Get
             Set(ByVal value As Galnelio.Typ.Stecker)
-                Me.m_Stecker = CType(value, Galnelio.Typ.Stecker)
+                Me.m_Stecker = value
             End Set
         End Property
 
@@ -259,7 +259,7 @@ Namespace Verkabelung
                 Return Me.m_StreckenTyp
             End Get
             Set(ByVal value As Galnelio.Typ.Strecke)
-                Me.m_StreckenTyp = CType(value, Galnelio.Typ.Strecke)
+                Me.m_StreckenTyp = value
             End Set
         End Property
 
@@ -268,7 +268,7 @@ Namespace Verkabelung
                 Return Me.m_DachID
             End Get
             Set(ByVal value As Integer)
-                Me.m_DachID = CType(value, Integer)
+                Me.m_DachID = value
             End Set
         End Property
 
@@ -296,7 +296,7 @@ Namespace Verkabelung
 
         Public Overrides Function ToString() As String
             ' Requires Kabel to be set.
-            Return CStr(Me.Kabel.Typ)
+            Return Me.Kabel.Typ
         End Function
 
         Public Function gettyp() As System.Type Implements [Interface].Elektrik.IStrecke.gettyp

@@ -215,7 +215,7 @@ Namespace MehrereDaecher.UebergabeParameter
         End Function
         Public Overrides Function ToString() As String
             ' Returns Nothing when no name was set, as with the parameterless constructor.
-            Return DirectCast(Me, DachInfo).Dachname
+            Return Me.Dachname
         End Function
     End Class
 End Namespace
