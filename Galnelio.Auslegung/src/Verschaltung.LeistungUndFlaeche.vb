@@ -12,11 +12,11 @@ Partial Public Class Verschaltung
 
     ' Missing or empty terminal data gives 0, the same as when no terminal matches.
     If Me.m_arrAnschlussklemmen IsNot Nothing AndAlso Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing AndAlso Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
-      For Each klemmat As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
-        If klemmat IsNot Nothing Then
-          If klemmat.InterneVerschaltungsindex = p_InternerVerschaltungsindex Then
+      For Each klemme As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
+        If klemme IsNot Nothing Then
+          If klemme.InterneVerschaltungsindex = p_InternerVerschaltungsindex Then
             ' Example: 2 × 1.7 × 1.0 × 1000000 = 3400000.
-            ergeb = ergeb + System.Convert.ToDouble(klemmat.getAnzahlModule * klemmat.PVModul.Laenge_mm * klemmat.PVModul.Breite_mm * 1000000)
+            ergeb = ergeb + System.Convert.ToDouble(klemme.getAnzahlModule * klemme.PVModul.Laenge_mm * klemme.PVModul.Breite_mm * 1000000)
           End If
         End If
       Next
@@ -60,10 +60,10 @@ Partial Public Class Verschaltung
     Dim ergeb As Double = 0
 
     If Me.m_arrAnschlussklemmen IsNot Nothing AndAlso Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing AndAlso Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
-      For Each klemmat As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
-        If klemmat IsNot Nothing Then
-          If klemmat.InterneVerschaltungsindex = p_InternerVerschaltungsindex Then
-            ergeb = ergeb + System.Convert.ToDouble(((klemmat.getAnzahlModule * klemmat.PVModul.Pmpp_W) * 1000)) ' In Watt
+      For Each klemme As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
+        If klemme IsNot Nothing Then
+          If klemme.InterneVerschaltungsindex = p_InternerVerschaltungsindex Then
+            ergeb = ergeb + System.Convert.ToDouble(((klemme.getAnzahlModule * klemme.PVModul.Pmpp_W) * 1000)) ' In Watt
           End If
         End If
       Next
@@ -77,10 +77,10 @@ Partial Public Class Verschaltung
     Dim ergeb As Double = 0
 
     If Me.m_arrAnschlussklemmen IsNot Nothing AndAlso Me.m_arrAnschlussklemmen.ArrAnschlussklemmen IsNot Nothing AndAlso Me.m_arrAnschlussklemmen.ArrAnschlussklemmen.GetLength(0) >= 1 Then
-      For Each klemmat As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
-        If klemmat IsNot Nothing Then
-          If klemmat.MPPT = p_MPPT Then
-            ergeb = ergeb + System.Convert.ToDouble(((klemmat.getAnzahlModule * klemmat.PVModul.Pmpp_W) * 1000)) ' In Watt
+      For Each klemme As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
+        If klemme IsNot Nothing Then
+          If klemme.MPPT = p_MPPT Then
+            ergeb = ergeb + System.Convert.ToDouble(((klemme.getAnzahlModule * klemme.PVModul.Pmpp_W) * 1000)) ' In Watt
           End If
         End If
       Next
@@ -91,7 +91,7 @@ Partial Public Class Verschaltung
   End Function
 
   Public Function getLeistungsverhaeltnis(ByVal p_InternerVerschaltungsindex As Integer, ByVal p_AnzahlVonBenutzetenLeistungsteilen As Integer, ByVal p_AnzahlVonLeistungsteilenGesamt As Integer, ByVal p_IstStrangWechsleichterBeachten As Boolean, ByVal p_CosPhi As Double) As Double Implements [Interface].Strangverschaltung.IVerschaltung.getLeistungsverhaeltnis
-    Dim pdecl As Double
+    Dim bezugsleistung As Double
     Dim Leistungsverhaeltnis As Double = 0
 
     ' Without terminal data the ratio is 0, and Netzanschluss is never read.
@@ -99,22 +99,22 @@ Partial Public Class Verschaltung
       Return 0
     End If
 
-    pdecl = System.Convert.ToDouble(Me.Wechselrichter.PacNenn_VA)
+    bezugsleistung = System.Convert.ToDouble(Me.Wechselrichter.PacNenn_VA)
     ' A manual value above 0 always wins. Otherwise PdeclStrang is used only when the flag is
     ' set and the connection is a string inverter. Every other case uses PdeclGesamt.
     If My.Settings.Bezugsleistung_W > 0 Then
-      pdecl = System.Convert.ToDouble(My.Settings.Bezugsleistung_W)
+      bezugsleistung = System.Convert.ToDouble(My.Settings.Bezugsleistung_W)
     ElseIf p_IstStrangWechsleichterBeachten Then
       If Me.Wechselrichter.istStrangWechselrichter Then
-        pdecl = System.Convert.ToDouble(Me.Wechselrichter.PacNenn_VA)
+        bezugsleistung = System.Convert.ToDouble(Me.Wechselrichter.PacNenn_VA)
       Else
-        pdecl = System.Convert.ToDouble(Me.Wechselrichter.PdcNenn_W)
+        bezugsleistung = System.Convert.ToDouble(Me.Wechselrichter.PdcNenn_W)
       End If
     Else
-      pdecl = System.Convert.ToDouble(Me.Wechselrichter.PdcNenn_W)
+      bezugsleistung = System.Convert.ToDouble(Me.Wechselrichter.PdcNenn_W)
     End If
 
-    Leistungsverhaeltnis = getGeneratorLeistungDerInternerVerschaltungen_kW(p_InternerVerschaltungsindex) * 1000 / (pdecl * p_CosPhi / p_AnzahlVonLeistungsteilenGesamt * p_AnzahlVonBenutzetenLeistungsteilen)
+    Leistungsverhaeltnis = getGeneratorLeistungDerInternerVerschaltungen_kW(p_InternerVerschaltungsindex) * 1000 / (bezugsleistung * p_CosPhi / p_AnzahlVonLeistungsteilenGesamt * p_AnzahlVonBenutzetenLeistungsteilen)
 
     Return Leistungsverhaeltnis
 
@@ -134,19 +134,19 @@ Partial Public Class Verschaltung
       Return
     End If
 
-    For Each klemmat As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
-      If klemmat IsNot Nothing Then
-        If klemmat.InterneVerschaltungsindex = p_InternerVerschaltungsindex Then
+    For Each klemme As Anschlussklemme.Data In Me.m_arrAnschlussklemmen.ArrAnschlussklemmen
+      If klemme IsNot Nothing Then
+        If klemme.InterneVerschaltungsindex = p_InternerVerschaltungsindex Then
           ' askIndex is the zero-based position among non-null terminals of this internal
           ' circuit only. Only the first matching entry is changed. An index past the end
           ' changes nothing and reports nothing.
           If askIndex = p_ASKIndex Then
-            klemmat.AnzahlStrings = p_AnzahlStingsProASK
-            klemmat.AnzahlModuleProString = p_AnzahlModuleProStrang
-            klemmat.Neigung = p_neigung
-            klemmat.Ausrichtung = p_ausrichtung
+            klemme.AnzahlStrings = p_AnzahlStingsProASK
+            klemme.AnzahlModuleProString = p_AnzahlModuleProStrang
+            klemme.Neigung = p_neigung
+            klemme.Ausrichtung = p_ausrichtung
             ' The new module also changes the area and power sums for this circuit.
-            klemmat.PVModul = p_PVM
+            klemme.PVModul = p_PVM
             Return
           End If
           askIndex = askIndex + 1

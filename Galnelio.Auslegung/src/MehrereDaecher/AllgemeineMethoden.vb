@@ -17,7 +17,7 @@ Public Class AllgemeineMethoden
         '########Übergabe Hintergrundparameter an Funktion da ein Callback von außen fast unmöglich ist#########'
 
         Dim m_UmgebungsTemperaturen As New List(Of List(Of Double))
-        Dim m_ModuluebergabeparameterModuleUebergabeParameter_Celltechnology As List(Of Double)
+        Dim m_ModuluebergabeparameterModulUebergabeParameter_TK_Pmpp_WProK As List(Of Double)
         Dim m_ModuluebergabeparameterModulUebergabeParameter_ETAabsolut As List(Of Double)
 
         Dim m_Einstrahlungen As New List(Of List(Of Double))
@@ -27,9 +27,7 @@ Public Class AllgemeineMethoden
         Dim m_Moduluebergabeparameterleistung_kW As List(Of Double)
         '########################################'
 
-        Dim demgetLVUebergabeerg As Tuple(Of List(Of List(Of Double)), List(Of List(Of Double)), List(Of Double), List(Of Double), List(Of Double), List(Of GeneratroInstallation), List(Of Double))
-
-        m_ModuluebergabeparameterModuleUebergabeParameter_Celltechnology = New List(Of Double)
+        m_ModuluebergabeparameterModulUebergabeParameter_TK_Pmpp_WProK = New List(Of Double)
         m_ModuluebergabeparameterModulUebergabeParameter_ETAabsolut = New List(Of Double)
         m_ModuluebergabeparameterModulUebergabeParameter_ModulFlaeche_Qm = New List(Of Double)
         m_ModuluebergabeparameterModulUebergabeParameter_GeneratorInstallation = New List(Of GeneratroInstallation)
@@ -60,7 +58,7 @@ Public Class AllgemeineMethoden
                 ' 400 W on 1134 x 1722 mm = 1.9527 m² gives 400 / 1952.7 ≈ 0.205.
                 eta_stc = pvModul.Pmpp_W / (1000 * ((pvModul.Breite_mm * pvModul.Laenge_mm) / 1000000))
             End If
-            m_ModuluebergabeparameterModuleUebergabeParameter_Celltechnology.Add(m_TK_Pmpp_WProK)
+            m_ModuluebergabeparameterModulUebergabeParameter_TK_Pmpp_WProK.Add(m_TK_Pmpp_WProK)
             m_ModuluebergabeparameterModulUebergabeParameter_ETAabsolut.Add(eta_stc)
             ' The value added is module area per kW of rated power, not the area itself: 1.9527 m²
             ' / 0.4 kW ≈ 4.88 m²/kW. A Pmpp_W of zero yields Infinity here, not an exception.
@@ -71,9 +69,7 @@ Public Class AllgemeineMethoden
             m_Moduluebergabeparameterleistung_kW.Add(p_verschaltung.getGeneratorLeistungAnMppt_kW(i))
         Next
 
-        demgetLVUebergabeerg = New Tuple(Of List(Of List(Of Double)), List(Of List(Of Double)), List(Of Double), List(Of Double), List(Of Double), List(Of GeneratroInstallation), List(Of Double))((m_Einstrahlungen), (m_UmgebungsTemperaturen), (m_ModuluebergabeparameterModuleUebergabeParameter_Celltechnology), (m_ModuluebergabeparameterModulUebergabeParameter_ETAabsolut), (m_ModuluebergabeparameterModulUebergabeParameter_ModulFlaeche_Qm), (m_ModuluebergabeparameterModulUebergabeParameter_GeneratorInstallation), (m_Moduluebergabeparameterleistung_kW))
-
-        getLVUebergabe = demgetLVUebergabeerg
+        Return New Tuple(Of List(Of List(Of Double)), List(Of List(Of Double)), List(Of Double), List(Of Double), List(Of Double), List(Of GeneratroInstallation), List(Of Double))((m_Einstrahlungen), (m_UmgebungsTemperaturen), (m_ModuluebergabeparameterModulUebergabeParameter_TK_Pmpp_WProK), (m_ModuluebergabeparameterModulUebergabeParameter_ETAabsolut), (m_ModuluebergabeparameterModulUebergabeParameter_ModulFlaeche_Qm), (m_ModuluebergabeparameterModulUebergabeParameter_GeneratorInstallation), (m_Moduluebergabeparameterleistung_kW))
     End Function
 
 #Region "Neue Funktionen - Findung symetrische Verschaltung für Anzahl Servicetechniker"
