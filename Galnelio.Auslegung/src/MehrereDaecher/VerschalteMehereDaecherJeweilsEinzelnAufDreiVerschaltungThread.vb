@@ -96,33 +96,33 @@ Namespace MehrereDaecher
                 ' current roof, one whose power ratio lies within the allowed percent gap.
                 ' Combinations without a partner are dropped, so the list never grows beyond the
                 ' first roof's count.
-                For Each minData As Kombination.Data In res.getKombinationen
-                    Dim maxData As Kombination.Data = Nothing
+                For Each kombinationBisher As Kombination.Data In res.getKombinationen
+                    Dim partnerKombination As Kombination.Data = Nothing
 
                     For Each kandidat As Kombination.Data In liste_gefunden.getKombinationen
                         ' Gleiche Kombination kann nicht übernommen werden!
-                        If Kombination.Data.Equals(minData, kandidat) Then Continue For
+                        If Kombination.Data.Equals(kombinationBisher, kandidat) Then Continue For
 
                         ' zusammensuchen, wo das Leistungsverhältnis am wenigsten weit weg ist von dem Leistungsverhältnis des Minimums
-                        deltaMin = System.Math.Abs(minData.getLeistungsverhaeltnis_prozent(True, True) - kandidat.getLeistungsverhaeltnis_prozent(True, True))
+                        deltaMin = System.Math.Abs(kombinationBisher.getLeistungsverhaeltnis_prozent(True, True) - kandidat.getLeistungsverhaeltnis_prozent(True, True))
                         If deltaMin <= m_MaximaleDifferenzZwischenLeistungsverhaeltnissenProzent Then
-                            If maxData Is Nothing Then
-                                maxData = kandidat
+                            If partnerKombination Is Nothing Then
+                                partnerKombination = kandidat
                             Else
-                                If deltaMin < System.Math.Abs(minData.getLeistungsverhaeltnis_prozent(True, True) - maxData.getLeistungsverhaeltnis_prozent(True, True)) Then
-                                    deltaMin = System.Math.Abs(minData.getLeistungsverhaeltnis_prozent(True, True) - maxData.getLeistungsverhaeltnis_prozent(True, True))
-                                    maxData = kandidat
+                                If deltaMin < System.Math.Abs(kombinationBisher.getLeistungsverhaeltnis_prozent(True, True) - partnerKombination.getLeistungsverhaeltnis_prozent(True, True)) Then
+                                    deltaMin = System.Math.Abs(kombinationBisher.getLeistungsverhaeltnis_prozent(True, True) - partnerKombination.getLeistungsverhaeltnis_prozent(True, True))
+                                    partnerKombination = kandidat
                                 End If
                             End If
                         End If
                     Next
-                    If Not maxData Is Nothing Then
-                        Dim hd As New Kombination.Data()
+                    If Not partnerKombination Is Nothing Then
+                        Dim vereinigteKombination As New Kombination.Data()
                         ' The merged Data holds the wirings of both sides with their counts. Its
                         ' power ratio is what the next roof is compared against.
-                        hd.addVerschaltungRange(minData.getVerschaltungen, minData.m_listVerschaltungenWieOft)
-                        hd.addVerschaltungRange(maxData.getVerschaltungen, maxData.m_listVerschaltungenWieOft)
-                        neueListe.addKombination(hd)
+                        vereinigteKombination.addVerschaltungRange(kombinationBisher.getVerschaltungen, kombinationBisher.m_listVerschaltungenWieOft)
+                        vereinigteKombination.addVerschaltungRange(partnerKombination.getVerschaltungen, partnerKombination.m_listVerschaltungenWieOft)
+                        neueListe.addKombination(vereinigteKombination)
                     End If
                 Next
 
@@ -262,27 +262,27 @@ Namespace MehrereDaecher
 
             ' The search widens in stages: first wirings with the same inverter type as A, then
             ' the same manufacturer, then any wiring.
-            For test As Integer = 1 To 3 Step 1
-                Dim lis As System.Collections.Generic.List(Of Verschaltung) = Nothing
+            For suchStufe As Integer = 1 To 3 Step 1
+                Dim kandidaten As System.Collections.Generic.List(Of Verschaltung) = Nothing
                 ' Auf Typ filtern!
-                Select Case test
+                Select Case suchStufe
                     Case 1
-                        lis = (From bal In p_Verschaltungsliste Where bal.Wechselrichter.Typ = p_WechselrichterTyp).ToList
+                        kandidaten = (From bal In p_Verschaltungsliste Where bal.Wechselrichter.Typ = p_WechselrichterTyp).ToList
                     Case 2
-                        lis = (From bal In p_Verschaltungsliste Where bal.Wechselrichter.Hersteller = p_WechselrichterHersteller).ToList
+                        kandidaten = (From bal In p_Verschaltungsliste Where bal.Wechselrichter.Hersteller = p_WechselrichterHersteller).ToList
                     Case 3
-                        lis = p_Verschaltungsliste
+                        kandidaten = p_Verschaltungsliste
                 End Select
                 ' Jetzt alle Werte durchlaufen
-                Dim krasseste As Double = Double.MinValue
-                For Each ver_A As Verschaltung In lis
+                Dim hoechstesMischLeistungsverhaeltnis_prozent As Double = Double.MinValue
+                For Each ver_A As Verschaltung In kandidaten
                     Dim _Modulanzahl As Integer = ver_A.ArrAnschlussklemmen.getAnzahlModule
                     Dim _PVLeistungW As Double = ver_A.getGesamtPVLeistung_W
                     Dim _leistungsverhaeltnis_prozent As Double = ver_A.getLeistungsverhaeltnis_prozent(False, False, p_VerschiebungsFaktor)
 
                     If p_AuslegungCancel.Cancel() Then Return False
 
-                    For Each ver_B As Verschaltung In lis
+                    For Each ver_B As Verschaltung In kandidaten
                         If p_AuslegungCancel.Cancel() Then Return False
                         ' j is how often the first wiring is used, from 1 up to
                         ' p_MaxAnzahlWechselrichterDesZweitenTypes.
@@ -296,13 +296,13 @@ Namespace MehrereDaecher
                                 Dim _leistungsverhaeltnis_prozent_einmischung As Double = (j * _leistungsverhaeltnis_prozent * _PVLeistungW + ver_B.getLeistungsverhaeltnis_prozent(False, False, p_VerschiebungsFaktor) * _PVLeistungW_B) / (j * _PVLeistungW + _PVLeistungW_B)
                                 ' Among all fitting pairs, only the one with the highest mixed
                                 ' power ratio is handed back through the ByRef parameters.
-                                If krasseste < _leistungsverhaeltnis_prozent_einmischung Then ' nur diese nehmen, da dort den größten Schritt macht!
+                                If hoechstesMischLeistungsverhaeltnis_prozent < _leistungsverhaeltnis_prozent_einmischung Then ' nur diese nehmen, da dort den größten Schritt macht!
 
                                     'Gefunden, also merken, dann schließlich auswählen, nachdem alle alternativen durchgespielt wurden
                                     p_AnzahlVerschaltungAWennAufNurEinenWRTyp = j
                                     p_VerschaltungA = ver_A.copy
                                     p_VerschaltungB = ver_B.copy
-                                    krasseste = _leistungsverhaeltnis_prozent_einmischung
+                                    hoechstesMischLeistungsverhaeltnis_prozent = _leistungsverhaeltnis_prozent_einmischung
 
                                 End If
 

@@ -93,20 +93,20 @@ Namespace MehrereDaecher
             If m_SkV Is Nothing Then Exit Sub
 
             'Prüfen, ob für jedes Dach eine Verschaltungsliste existiert
-            For Anz_Dach = 0 To m_ListeDachInfo.Count - 1
+            For dachIndex = 0 To m_ListeDachInfo.Count - 1
                 ' One roof without a layout list ends the whole run before any roof is planned.
-                If m_SkV.getVerschaltungsliste(m_ListeDachInfo(Anz_Dach).DachID.ToString) Is Nothing Then Exit Sub
+                If m_SkV.getVerschaltungsliste(m_ListeDachInfo(dachIndex).DachID.ToString) Is Nothing Then Exit Sub
             Next
 
             Ergebnis = Nothing
 
             ' The result is folded roof by roof, so after roof n it holds only combinations that
             ' reach across roofs 0 to n.
-            For Anz_Module_DACH = 0 To m_ListeDachInfo.Count - 1
+            For dachIndex = 0 To m_ListeDachInfo.Count - 1
 
                 Ergebnis_Old = Ergebnis
 
-                Ergebnis = verschalteModulanzahlAufZweiWRTypen(m_ListeDachInfo(Anz_Module_DACH).AnzahlModule, True, m_MaximaleSchwelleAcSchieflast_KVa, m_SkV.getVerschaltungsliste(m_ListeDachInfo(Anz_Module_DACH).DachID.ToString),
+                Ergebnis = verschalteModulanzahlAufZweiWRTypen(m_ListeDachInfo(dachIndex).AnzahlModule, True, m_MaximaleSchwelleAcSchieflast_KVa, m_SkV.getVerschaltungsliste(m_ListeDachInfo(dachIndex).DachID.ToString),
                                                                m_MaxAnzahlWechselrichterDesZweitenTypes, m_VerschiebungsFaktor, m_MaximaleDifferenzZwischenLeistungsverhaeltnissenProzent, m_AnzahlKombinationenProFunktion, m_AuslegungCancel)
 
                 ' A single roof without any combination clears the result for every roof.
@@ -120,39 +120,39 @@ Namespace MehrereDaecher
                     ErgebnisTeilB = New DataList
 
                     ' Each combination gathered so far takes at most one partner from this roof.
-                    For Each kombat In Ergebnis_Old.getKombinationen
+                    For Each kombinationBisher In Ergebnis_Old.getKombinationen
                         Dim DeltaLV As Double
-                        Dim kombatDach As Kombination.Data = Nothing
-                        For Each kombAtTmp In Ergebnis.getKombinationen
+                        Dim partnerKombination As Kombination.Data = Nothing
+                        For Each kandidat In Ergebnis.getKombinationen
                             'Wenn es eine der bereits im Ergebnis enthaltene Kombination dann überspringen
-                            If Kombination.Data.Equals(kombat, kombAtTmp) Then Continue For
+                            If Kombination.Data.Equals(kombinationBisher, kandidat) Then Continue For
 
                             ' The join compares ratios with factor 1, not with the shift factor
                             ' used when planning each roof.
-                            DeltaLV = Math.Abs(kombat.getLeistungsverhaeltnis_prozent(True, True, 1) - kombAtTmp.getLeistungsverhaeltnis_prozent(True, True, 1))
+                            DeltaLV = Math.Abs(kombinationBisher.getLeistungsverhaeltnis_prozent(True, True, 1) - kandidat.getLeistungsverhaeltnis_prozent(True, True, 1))
 
                             ' Only partners within the allowed ratio difference count, and a
                             ' closer one replaces the one held.
                             If DeltaLV <= m_MaximaleDifferenzZwischenLeistungsverhaeltnissenProzent Then
                                 'Suchen einer optimalen Kombination
-                                If kombatDach Is Nothing Then
-                                    kombatDach = kombAtTmp
-                                ElseIf DeltaLV < Math.Abs(kombat.getLeistungsverhaeltnis_prozent(True, True, 1) - kombatDach.getLeistungsverhaeltnis_prozent(True, True, 1)) Then
-                                    DeltaLV = Math.Abs(kombat.getLeistungsverhaeltnis_prozent(True, True, 1) - kombatDach.getLeistungsverhaeltnis_prozent(True, True, 1))
-                                    kombatDach = kombAtTmp
+                                If partnerKombination Is Nothing Then
+                                    partnerKombination = kandidat
+                                ElseIf DeltaLV < Math.Abs(kombinationBisher.getLeistungsverhaeltnis_prozent(True, True, 1) - partnerKombination.getLeistungsverhaeltnis_prozent(True, True, 1)) Then
+                                    DeltaLV = Math.Abs(kombinationBisher.getLeistungsverhaeltnis_prozent(True, True, 1) - partnerKombination.getLeistungsverhaeltnis_prozent(True, True, 1))
+                                    partnerKombination = kandidat
                                 End If
                             End If
                         Next
 
                         ' A gathered combination with no partner in range drops out of the result.
-                        If kombatDach Is Nothing Then Continue For
+                        If partnerKombination Is Nothing Then Continue For
 
                         ' The joined combination holds the layouts of both sides with their
                         ' counts.
-                        Dim kombkombatTmp As New Kombination.Data
-                        kombkombatTmp.addVerschaltungRange(kombat.getVerschaltungen(False), kombat.m_listVerschaltungenWieOft)
-                        kombkombatTmp.addVerschaltungRange(kombatDach.getVerschaltungen(False), kombatDach.m_listVerschaltungenWieOft)
-                        ErgebnisTeilB.addKombination(kombkombatTmp)
+                        Dim vereinigteKombination As New Kombination.Data
+                        vereinigteKombination.addVerschaltungRange(kombinationBisher.getVerschaltungen(False), kombinationBisher.m_listVerschaltungenWieOft)
+                        vereinigteKombination.addVerschaltungRange(partnerKombination.getVerschaltungen(False), partnerKombination.m_listVerschaltungenWieOft)
+                        ErgebnisTeilB.addKombination(vereinigteKombination)
 
                     Next
 
@@ -192,7 +192,7 @@ Namespace MehrereDaecher
 
             ' This counts every candidate handed to addKombination, whether or not it is kept.
             Dim anzahl_modulanzahlKomb As Integer = 0 'Abbrechen, wenn Anzahl überschritten
-            Dim I, maxModuleA, minModuleA, maxModuleB As Integer
+            Dim modulanzahlA, maxAnzahlA, minAnzahlA, modulanzahlB As Integer
             Dim x, xLim As Integer
 
             Dim DataList_Ergebnis As New DataList
@@ -208,20 +208,20 @@ Namespace MehrereDaecher
 
                 If p_AuslegungCancel.Cancel Then Return DataList_Ergebnis
 
-                I = verschaltungTest.ArrAnschlussklemmen.getAnzahlModule(False) 'Anzahl Module / eingang
-                If I = 0 Then Continue For ' Division durch 0 verhindern
+                modulanzahlA = verschaltungTest.ArrAnschlussklemmen.getAnzahlModule(False) 'Anzahl Module / eingang
+                If modulanzahlA = 0 Then Continue For ' Division durch 0 verhindern
 
-                ' maxModuleA: maximale Anzahl der WR-Typ A
-                maxModuleA = CInt(Math.Ceiling((p_Modulanzahl) / I)) ' es MUSS aufgerundet werden, da sonst nicht genug PVM energeugt werden kann.
+                ' maxAnzahlA: maximale Anzahl der WR-Typ A
+                maxAnzahlA = CInt(Math.Ceiling((p_Modulanzahl) / modulanzahlA)) ' es MUSS aufgerundet werden, da sonst nicht genug PVM energeugt werden kann.
 
                 ' Lower bound for the count of type A is about 85 % of the upper one. Example: 100
                 ' modules, 12 per inverter gives max 9 and min CInt(7.65) = 8.
-                minModuleA = CInt(maxModuleA * 0.85)
+                minAnzahlA = CInt(maxAnzahlA * 0.85)
 
                 ' Makes sure at least one count below the maximum is tried. Example: max 2 gives
                 ' CInt(1.7) = 2, so min becomes 1.
-                If maxModuleA > 1 Then minModuleA = Math.Min(minModuleA, maxModuleA - 1)
-                If minModuleA = 0 Then minModuleA = 1
+                If maxAnzahlA > 1 Then minAnzahlA = Math.Min(minAnzahlA, maxAnzahlA - 1)
+                If minAnzahlA = 0 Then minAnzahlA = 1
 
                 ' Every type B must lie within the allowed difference of this ratio.
                 Dim Leistungsverhaeltnis_prozent_A As Double = verschaltungTest.getLeistungsverhaeltnis_prozent(True, False, p_VerschiebungsFaktor)
@@ -235,11 +235,11 @@ Namespace MehrereDaecher
 #Region "Schleife Anzahl der WRTypen A [Min:Max]"
                 ' Counts run from high to low, so larger shares of type A come first and fill the
                 ' limit first.
-                For di = maxModuleA To minModuleA Step -1
+                For anzahlA = maxAnzahlA To minAnzahlA Step -1
                     If p_AuslegungCancel.Cancel Then Return DataList_Ergebnis
 
                     ' Ermittelt die tatsächliche Anzahl Module, welcher von WR-Typ A angeschlossen werden
-                    Dim sumGenutzteModuleA = di * I
+                    Dim sumGenutzteModuleA = anzahlA * modulanzahlA
 
                     ' Because of the rounding up this can be zero or negative, for example 100 - 9
                     ' * 12 = -8; then no type B passes the filter.
@@ -303,26 +303,26 @@ Namespace MehrereDaecher
 
                                 If p_AuslegungCancel.Cancel Then Return DataList_Ergebnis
 
-                                maxModuleB = verschaltungTestB.ArrAnschlussklemmen.getAnzahlModule(False)
-                                If maxModuleB = 0 Then Continue For
+                                modulanzahlB = verschaltungTestB.ArrAnschlussklemmen.getAnzahlModule(False)
+                                If modulanzahlB = 0 Then Continue For
 
                                 ' Only an exact module total goes on; more or fewer modules never
                                 ' lead to a combination.
-                                Dim tempTypAModuleA = di * I + b * maxModuleB
+                                Dim modulanzahlGesamt = anzahlA * modulanzahlA + b * modulanzahlB
 
-                                If tempTypAModuleA < p_Modulanzahl Then Continue For
+                                If modulanzahlGesamt < p_Modulanzahl Then Continue For
 
-                                If tempTypAModuleA > p_Modulanzahl Then
+                                If modulanzahlGesamt > p_Modulanzahl Then
                                     Exit For
                                 End If
 
                                 ' neue Kombination
                                 Dim verschaltungTestBClone = verschaltungTestB.copy
 
-                                ' The combination pairs di inverters of type A with b inverters of
+                                ' The combination pairs anzahlA inverters of type A with b inverters of
                                 ' type B.
                                 Dim kombinationAbis = New Kombination.Data
-                                kombinationAbis.addVerschaltung(verschaltungTEMPA, di)
+                                kombinationAbis.addVerschaltung(verschaltungTEMPA, anzahlA)
                                 kombinationAbis.addVerschaltung(verschaltungTestBClone, b)
 
                                 ' Die Kombination wird zur KombinationsList hinzugefügt, wenn es eine Lösung ist.
@@ -348,7 +348,7 @@ Namespace MehrereDaecher
 
                     Next 'x :filteren vListeB
 
-                Next 'di
+                Next 'anzahlA
 #End Region ' Schleife Anzahl der WRTypen A
 
             Next 'verschaltungstest
