@@ -94,7 +94,7 @@ Namespace MehrereDaecher
                 End If
 
                 ' There is one entry per roof, in the order of p_ListeDachinfo. The same index
-                ' (iDah, Dachnummer) is used on both lists, so they must stay aligned.
+                ' (iDach, Dachnummer) is used on both lists, so they must stay aligned.
                 Dim verschaltungsgrenzen As New List(Of TechnischeGrenzen)
 
                 ' Debuginformation.
@@ -121,16 +121,16 @@ Namespace MehrereDaecher
                 ' Only inverters with exactly one tracker and at least one roof entry use the loop
                 ' below. Every other case goes to VerschalteMultiMPP.
                 If wechselrichter.ListMPPTracker.Count = 1 AndAlso verschaltungsgrenzen IsNot Nothing AndAlso verschaltungsgrenzen.Count > 0 Then
-                    For iDah = 0 To verschaltungsgrenzen.Count - 1
+                    For iDach = 0 To verschaltungsgrenzen.Count - 1
 
                         ' Index 0 is the only tracker. A roof whose minimum modules per string
                         ' exceeds its maximum yields no layouts.
-                        If verschaltungsgrenzen(iDah).minAnzModuleProString(0) <= verschaltungsgrenzen(iDah).maxAnzModuleProString(0) Then
+                        If verschaltungsgrenzen(iDach).minAnzModuleProString(0) <= verschaltungsgrenzen(iDach).maxAnzModuleProString(0) Then
 
                             Dim _VerarbeiteInitialwerte As Boolean
                             ' Time-series mode applies only when all three dictionaries are set.
-                            ' In that mode the module total window at 137 is skipped, and the
-                            ' power check uses the simulated peak at 176–184.
+                            ' In that mode the module total window is skipped, and the
+                            ' power check uses the simulated peak.
                             If p_Einstrahlung_kWhproQm IsNot Nothing AndAlso p_UmgebungsTemperatur_Celsius IsNot Nothing AndAlso p_generatroInstallation IsNot Nothing Then
                                 _VerarbeiteInitialwerte = True
                             Else
@@ -139,13 +139,13 @@ Namespace MehrereDaecher
 
                             ' Counts run from maximum to minimum, so longer strings and more
                             ' strings come first in the result.
-                            For iAnzahlModuleString = verschaltungsgrenzen(iDah).maxAnzModuleProString(0) To verschaltungsgrenzen(iDah).minAnzModuleProString(0) Step -1
+                            For iAnzahlModuleString = verschaltungsgrenzen(iDach).maxAnzModuleProString(0) To verschaltungsgrenzen(iDach).minAnzModuleProString(0) Step -1
 
                                 If CType(p_AuslegungCancel, UebergabeParameter.AuslegungCancel).Cancel = True Then
                                     Return Nothing
                                 End If
 
-                                For iAnzahlString = verschaltungsgrenzen(iDah).maxAnzStrings To verschaltungsgrenzen(iDah).minAnzStrings Step -1
+                                For iAnzahlString = verschaltungsgrenzen(iDach).maxAnzStrings To verschaltungsgrenzen(iDach).minAnzStrings Step -1
 
                                     ' For DiehlAkoR3 only even, non-zero string counts are kept.
                                     ' For example, a range of 5 down to 0 strings leaves 4 and 2.
@@ -161,11 +161,11 @@ Namespace MehrereDaecher
                                     ' Example: 3 strings of 12 modules give 36 modules, which must
                                     ' lie between minAnzModuleAmWechselrichter and
                                     ' maxAnzModuleAmWechselrichter.
-                                    If _VerarbeiteInitialwerte = True OrElse (iAnzahlString * iAnzahlModuleString >= verschaltungsgrenzen(iDah).minAnzModuleAmWechselrichter _
-                                       AndAlso iAnzahlString * iAnzahlModuleString <= verschaltungsgrenzen(iDah).maxAnzModuleAmWechselrichter) Then
+                                    If _VerarbeiteInitialwerte = True OrElse (iAnzahlString * iAnzahlModuleString >= verschaltungsgrenzen(iDach).minAnzModuleAmWechselrichter _
+                                       AndAlso iAnzahlString * iAnzahlModuleString <= verschaltungsgrenzen(iDach).maxAnzModuleAmWechselrichter) Then
 
                                         Dim neueVerschaltung As New Verschaltung
-                                        neueVerschaltung.PVModul = p_ListeDachinfo(iDah).IPVModul
+                                        neueVerschaltung.PVModul = p_ListeDachinfo(iDach).IPVModul
                                         neueVerschaltung.Wechselrichter = wechselrichter
                                         neueVerschaltung.CosPhi_Eingestellt = p_VerschiebungsFaktor
 
@@ -175,8 +175,8 @@ Namespace MehrereDaecher
 
                                         neueVerschaltung.ArrAnschlussklemmen.setAnschlussklemme( _
                                             Controller.WechselrichterController.getAnzahlAnschlussklemmen(wechselrichter), _
-                                            0, iAnzahlModuleString, iAnzahlString, 0, p_ListeDachinfo(iDah).DachID, p_ListeDachinfo(iDah).Neigung, _
-                                            p_ListeDachinfo(iDah).Ausrichtung, p_ListeDachinfo(iDah).IPVModul)
+                                            0, iAnzahlModuleString, iAnzahlString, 0, p_ListeDachinfo(iDach).DachID, p_ListeDachinfo(iDach).Neigung, _
+                                            p_ListeDachinfo(iDach).Ausrichtung, p_ListeDachinfo(iDach).IPVModul)
 
                                         If verschaltungsliste Is Nothing = True Then
                                             verschaltungsliste = New List(Of Verschaltung)
@@ -187,9 +187,9 @@ Namespace MehrereDaecher
                                         ' count must also not exceed AnzahlModule of the roof.
                                         If _VerarbeiteInitialwerte = False Then
                                             ' Wenn das Leistungsverhältnis für die Verschaltung oberhalb der möglichen Grenze liegt wird diese kurz vor knapp außgeschlossen, ohne die Berechnung weiterzuführen .
-                                            If neueVerschaltung.getGesamtPVLeistung_W(True) <= p_maxLeistungsverhaeltnis_prozent / 100 * verschaltungsgrenzen(iDah).bezugsleistung _
-                                                AndAlso neueVerschaltung.getGesamtPVLeistung_W(True) >= p_minLeistungsverhaeltnis_prozent / 100 * verschaltungsgrenzen(iDah).bezugsleistung _
-                                                AndAlso neueVerschaltung.ArrAnschlussklemmen IsNot Nothing AndAlso neueVerschaltung.ArrAnschlussklemmen.getAnzahlModule(False) <= p_ListeDachinfo(iDah).AnzahlModule Then
+                                            If neueVerschaltung.getGesamtPVLeistung_W(True) <= p_maxLeistungsverhaeltnis_prozent / 100 * verschaltungsgrenzen(iDach).bezugsleistung _
+                                                AndAlso neueVerschaltung.getGesamtPVLeistung_W(True) >= p_minLeistungsverhaeltnis_prozent / 100 * verschaltungsgrenzen(iDach).bezugsleistung _
+                                                AndAlso neueVerschaltung.ArrAnschlussklemmen IsNot Nothing AndAlso neueVerschaltung.ArrAnschlussklemmen.getAnzahlModule(False) <= p_ListeDachinfo(iDach).AnzahlModule Then
 
                                                 ' Debuginformation.
                                                 If p_schreibeDebugstringTechnischMoeglicheVerschaltungen = True Then
@@ -214,9 +214,9 @@ Namespace MehrereDaecher
                                             ' percentage window as the nominal power.
                                             neueVerschaltung.LeistungsPeak_WproQm = maxLeistung
 
-                                            If maxLeistung <= p_maxLeistungsverhaeltnis_prozent / 100 * verschaltungsgrenzen(iDah).bezugsleistung _
-                                                AndAlso maxLeistung >= p_minLeistungsverhaeltnis_prozent / 100 * verschaltungsgrenzen(iDah).bezugsleistung _
-                                                AndAlso neueVerschaltung.ArrAnschlussklemmen IsNot Nothing AndAlso neueVerschaltung.ArrAnschlussklemmen.getAnzahlModule(False) <= p_ListeDachinfo(iDah).AnzahlModule Then
+                                            If maxLeistung <= p_maxLeistungsverhaeltnis_prozent / 100 * verschaltungsgrenzen(iDach).bezugsleistung _
+                                                AndAlso maxLeistung >= p_minLeistungsverhaeltnis_prozent / 100 * verschaltungsgrenzen(iDach).bezugsleistung _
+                                                AndAlso neueVerschaltung.ArrAnschlussklemmen IsNot Nothing AndAlso neueVerschaltung.ArrAnschlussklemmen.getAnzahlModule(False) <= p_ListeDachinfo(iDach).AnzahlModule Then
 
                                                 ' Debuginformation.
                                                 If p_schreibeDebugstringTechnischMoeglicheVerschaltungen = True Then
@@ -497,7 +497,7 @@ Namespace MehrereDaecher
                         Next
 
                         ' The list is stored even when it is empty, so the roof is not computed
-                        ' again. The extension at 451 then finds no entries and this distribution
+                        ' again. The extension for the next tracker then finds no entries and this distribution
                         ' yields nothing.
                         dicVerteilung.Add(Dachnummer.ToString, listeVerschaltung)
 
@@ -505,7 +505,7 @@ Namespace MehrereDaecher
 
                         ' This is the prefix up to the previous tracker. For "0;1;0" at tracker 2
                         ' it is "0;1". For tracker 1 it is "0", which matches the roof key written
-                        ' at 423.
+                        ' for the first tracker.
                         Dim RefVerArt As String = String.Empty
 
                         For iSubStringForward = 0 To MPPTracker - 1
@@ -600,7 +600,7 @@ Namespace MehrereDaecher
                                                 ' verschaltung's power for every candidate. The
                                                 ' check below is therefore: total including this
                                                 ' tracker ≤ bezugsLeistung × maximum ratio. The
-                                                ' addition at 507 is overwritten by the next
+                                                ' addition after the check is overwritten by the next
                                                 ' candidate.
                                                 summeAllerLeistungenAufEinemMPPTracker = verschaltungMPPT1.getGesamtPVLeistung_W(False)
                                                 If iAnzahlModuleString * iAnzahlString * PVModulAufEinemMPPTracker.Pmpp_W > Controller.WechselrichterController.getPdcMax_W(MPPTracker, aktuellerWechselrichter) Then
@@ -639,7 +639,7 @@ Namespace MehrereDaecher
 
                                             ' With time series, only the module count is checked
                                             ' here. The power check is left to the simulated peak
-                                            ' at 630–647.
+                                            ' check.
                                             If p_Einstrahlung_kWhproQm Is Nothing OrElse _
                                                 p_UmgebungsTemperatur_Celsius Is Nothing OrElse _
                                                 p_generatroInstallation Is Nothing Then
@@ -769,7 +769,7 @@ Namespace MehrereDaecher
 
                         ' Wenn die Anlage zu klein ist, rechnen wir das System auf die theoretische Mindest-DC-Leistung hoch, damit solch kleine Anlagen nicht immer als techn. nicht möglich angezeigt werden.
                         If eta = 0 Then
-                            ' This keeps the division at 648 away from zero, and the upper limit
+                            ' This keeps the division by eta away from zero, and the upper limit
                             ' then stays unscaled.
                             eta = 1
                         End If
@@ -809,7 +809,7 @@ Namespace MehrereDaecher
             ' This builds strings "a;b;c" of module counts per tracker, from p_MaxAnzahl down to
             ' p_MinAnzahl. Lsg.Contains keeps the first occurrence, so the order of discovery is
             ' the order of the result. p_AnzahlMppT must be at least 1, and above one tracker the
-            ' loop at 848 reads arrMPPT(1). Example with two trackers, maximum 5 and minimum 3:
+            ' loop below reads arrMPPT(1). Example with two trackers, maximum 5 and minimum 3:
             ' the result begins 5;5, 4;4, 3;3, 5;4, 5;3.
             Dim Lsg As New List(Of String)
             Dim arrMPPT(p_AnzahlMppT - 1) As Integer

@@ -75,7 +75,7 @@ Module ModTechnischMoeglicheVerschaltung
 
         ' All inverters append to the same list in inverter order. The multi-tracker subs receive
         ' it ByRef and create it if it is still Nothing.
-        For Each we In p_Wechselrichter
+        For Each li_Wechselrichter In p_Wechselrichter
 
             ' p_AuslegungCancel must be an AuslegungCancel instance. Nothing or another type makes
             ' the cast or the Cancel access throw.
@@ -87,10 +87,10 @@ Module ModTechnischMoeglicheVerschaltung
             ' the inverter is treated as Standard.
             Dim li_Auslegungsvariante As AuslegungsVariante = AuslegungsVariante.Standard
             If Not p_AuselgungsVariante Is Nothing Then
-                If Not p_AuselgungsVariante.ContainsKey(we.Artikelnummer) Then
+                If Not p_AuselgungsVariante.ContainsKey(li_Wechselrichter.Artikelnummer) Then
                     'Dann gibt es keine abweichende Auslegungsvariante....
                 Else
-                    li_Auslegungsvariante = p_AuselgungsVariante.Item(we.Artikelnummer)
+                    li_Auslegungsvariante = p_AuselgungsVariante.Item(li_Wechselrichter.Artikelnummer)
                 End If
             End If
 
@@ -103,7 +103,7 @@ Module ModTechnischMoeglicheVerschaltung
 
             ' No debug builder and False are passed here, so the limits for the main pass write no
             ' debug text.
-            Dim li_Verschaltungsgrenzen As New TechnischeGrenzen(CType(p_PVModul, IPVModul), we, p_Einstrahlung_W_pro_qm, p_minTemperaturFuerMpp_grad, p_maxTemperatur_grad, _
+            Dim li_Verschaltungsgrenzen As New TechnischeGrenzen(CType(p_PVModul, IPVModul), li_Wechselrichter, p_Einstrahlung_W_pro_qm, p_minTemperaturFuerMpp_grad, p_maxTemperatur_grad, _
                                                                        p_minLeistungsverhaeltnis_prozent, p_maxLeistungsverhaeltnis_prozent, _
                                                                  p_InitialwerteVerwenden, p_IstStrangWechsleichterBeachten, li_Auslegungsvariante, _
                                                                  li_MaxAnzahlKnotenpunkteStrangkoppelleitung, _
@@ -113,7 +113,7 @@ Module ModTechnischMoeglicheVerschaltung
             ' Single-tracker inverters are handled inline whatever their variant. Multi-tracker
             ' inverters are dispatched by variant, and a variant with no matching branch adds no
             ' candidate for that inverter.
-            If we.ListMPPTracker.Count = 1 Then
+            If li_Wechselrichter.ListMPPTracker.Count = 1 Then
                 ' The loop variable stringsProMPPTracker runs over maxAnzModuleProString(0) down
                 ' to minAnzModuleProString(0), and it is passed as the modules-per-string argument
                 ' of setAnschlussklemme. Example: limits 14..10 modules and 3..1 strings make 14 x
@@ -137,7 +137,7 @@ Module ModTechnischMoeglicheVerschaltung
                             Dim li_EineMoeglicheVerschaltung As New Verschaltung
                             li_EineMoeglicheVerschaltung.PVModul = CType(p_PVModul, IPVModul)
 
-                            li_EineMoeglicheVerschaltung.Wechselrichter = we
+                            li_EineMoeglicheVerschaltung.Wechselrichter = li_Wechselrichter
                             li_EineMoeglicheVerschaltung.CosPhi_Eingestellt = p_VerschiebungsFaktor
                             ' A fresh Verschaltung may already carry a terminal list. A new one is
                             ' created only if it has none.
@@ -145,7 +145,7 @@ Module ModTechnischMoeglicheVerschaltung
                                 li_EineMoeglicheVerschaltung.ArrAnschlussklemmen = New Anschlussklemme.DataList()
                             End If
 
-                            li_EineMoeglicheVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(we), 0, stringsProMPPTracker, strings, 0, 0, p_Neigung, p_Ausrichtung, CType(p_PVModul, IPVModul))
+                            li_EineMoeglicheVerschaltung.ArrAnschlussklemmen.setAnschlussklemme(WechselrichterController.getAnzahlAnschlussklemmen(li_Wechselrichter), 0, stringsProMPPTracker, strings, 0, 0, p_Neigung, p_Ausrichtung, CType(p_PVModul, IPVModul))
 
                             'Jetzt prüfen ob min- und max-Leistungsverhältnis eingehalten werden
                             If l_listeTechnischMoeglicheVerschaltungen Is Nothing Then

@@ -167,8 +167,8 @@ Public Module VerschaltungMitZubehoer
 
         ' The builder is passed on as given; it is not created here when it is Nothing.
         If p_schreibeDebugstringVerschaltungenMitZubehoer AndAlso Not NeueVerschaltungen Is Nothing Then
-            Dim alterwth As Galnelio.[Interface].Elektrik.IWechselrichter = Nothing
-            For Each nv In NeueVerschaltungen
+            Dim letzterWechselrichter As Galnelio.[Interface].Elektrik.IWechselrichter = Nothing
+            For Each neueVerschaltung In NeueVerschaltungen
 
                 ' A cancellation discards the whole result, including wirings that are already
                 ' complete.
@@ -181,15 +181,15 @@ Public Module VerschaltungMitZubehoer
 
                 ' An inverter header is written only when the article number differs from the
                 ' previous entry. Example: inverters A, A, B, A give headers A, B, A.
-                If alterwth Is Nothing Then
-                    Debug.SchreibeWechselrichterInString(nv.Wechselrichter, p_DebugstringVerschaltungenMitZubehoer)
-                    alterwth = nv.Wechselrichter
-                ElseIf alterwth.Artikelnummer <> nv.Wechselrichter.Artikelnummer Then
-                    Debug.SchreibeWechselrichterInString(nv.Wechselrichter, p_DebugstringVerschaltungenMitZubehoer)
-                    alterwth = nv.Wechselrichter
+                If letzterWechselrichter Is Nothing Then
+                    Debug.SchreibeWechselrichterInString(neueVerschaltung.Wechselrichter, p_DebugstringVerschaltungenMitZubehoer)
+                    letzterWechselrichter = neueVerschaltung.Wechselrichter
+                ElseIf letzterWechselrichter.Artikelnummer <> neueVerschaltung.Wechselrichter.Artikelnummer Then
+                    Debug.SchreibeWechselrichterInString(neueVerschaltung.Wechselrichter, p_DebugstringVerschaltungenMitZubehoer)
+                    letzterWechselrichter = neueVerschaltung.Wechselrichter
                 End If
 
-                Debug.SchreibeVerschaltungInString(nv, p_DebugstringVerschaltungenMitZubehoer, p_UbergabeParameter.m_VerschiebungsFaktor, -1)
+                Debug.SchreibeVerschaltungInString(neueVerschaltung, p_DebugstringVerschaltungenMitZubehoer, p_UbergabeParameter.m_VerschiebungsFaktor, -1)
                 If p_AuslegungCancel.Cancel Then
                     'Verschaltung wurde abgebrochen
                     System.Diagnostics.Debug.WriteLine(DateTime.Now.ToString("HH:mm:ss.fff") & " " & "--> Abgebrochen (Neues Objekt) 4 at NLeitungVerteilung.VerschaltungMitZubehoer")
