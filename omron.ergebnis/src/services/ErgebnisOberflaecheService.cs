@@ -496,31 +496,31 @@ namespace omron.ergebnis.services
                 // terminals, and the worst is taken over all Verschaltungen. For example,
                 // terminals with 10 and 12 modules give 2, terminals with 11 and 11 give 0, so
                 // that combination scores 2. On ties the strict comparison keeps the earlier
-                // combination. A combination without Verschaltungen keeps gr at Int32.MinValue and
+                // combination. A combination without Verschaltungen keeps groessteDifferenz at Int32.MinValue and
                 // so wins over any other.
-                int kleinsterString = Int32.MaxValue;
+                int kleinsteDifferenz = Int32.MaxValue;
                 foreach (Data L_Kombi in m_Ergebnis.getKombinationen())
                 {
-                    int gr = Int32.MinValue;
+                    int groessteDifferenz = Int32.MinValue;
                     foreach (Verschaltung v in L_Kombi.getVerschaltungen(false))
                     {
-                        int kl = Int32.MinValue;
-                        int kl2 = Int32.MaxValue;
+                        int maxModuleProString = Int32.MinValue;
+                        int minModuleProString = Int32.MaxValue;
                         foreach (Galnelio.Auslegung.Anschlussklemme.Data anschlussKlemme in v.ArrAnschlussklemmen.getAnschlussklemmen())
                         {
-                            if (anschlussKlemme != null && anschlussKlemme.AnzahlModuleProString > kl)
-                                kl = anschlussKlemme.AnzahlModuleProString;
-                            if (anschlussKlemme != null && anschlussKlemme.AnzahlModuleProString < kl2)
-                                kl2 = anschlussKlemme.AnzahlModuleProString;
+                            if (anschlussKlemme != null && anschlussKlemme.AnzahlModuleProString > maxModuleProString)
+                                maxModuleProString = anschlussKlemme.AnzahlModuleProString;
+                            if (anschlussKlemme != null && anschlussKlemme.AnzahlModuleProString < minModuleProString)
+                                minModuleProString = anschlussKlemme.AnzahlModuleProString;
                         }
 
-                        if (gr < (kl - kl2))
-                            gr = (kl - kl2);
+                        if (groessteDifferenz < (maxModuleProString - minModuleProString))
+                            groessteDifferenz = (maxModuleProString - minModuleProString);
                     }
 
-                    if (kleinsterString > gr)
+                    if (kleinsteDifferenz > groessteDifferenz)
                     {
-                        kleinsterString = gr;
+                        kleinsteDifferenz = groessteDifferenz;
                         tempReturn = L_Kombi;
                     }
                 }
