@@ -102,7 +102,7 @@ Partial Public Class Verschaltung
 #End Region
 
 
-#Region "Read-/WriteXML"
+#Region "ReadXml/WriteXml"
     Function GetSchema() As XmlSchema Implements IXmlSerializable.GetSchema
 
         ' IXmlSerializable expects Nothing here, and no schema is provided.

@@ -139,7 +139,7 @@ Public Class PrintEngine
             oPrintDocument.DefaultPageSettings.Margins.Right = oPrintDialog.PrinterSettings.DefaultPageSettings.Margins.Right
             oPrintDocument.DefaultPageSettings.Margins.Bottom = oPrintDialog.PrinterSettings.DefaultPageSettings.Margins.Bottom
 
-            ' Definiere neuen Printviewdialog, spezieller Icon, Produktname
+            ' Definiere neuen PrintPreviewDialog, spezieller Icon, Produktname
             dlgPrintPreviewPDF = New Galnelio.Printing.PrintPreviewDialog(p_icon, m_ProduktName, oPrintDocument)
             ' The dialog is kept in a field so exitPrintPrevDlg can close it once the last page
             ' has been produced.
@@ -212,9 +212,9 @@ Public Class PrintEngine
             oPrintDocument.DefaultPageSettings.Margins.Right = oPrintDialog.PrinterSettings.DefaultPageSettings.Margins.Right
             oPrintDocument.DefaultPageSettings.Margins.Bottom = oPrintDialog.PrinterSettings.DefaultPageSettings.Margins.Bottom
 
-            ' Wird eine Printviewdialog benötigt
+            ' Wird eine PrintPreviewDialog benötigt
             If p_Preview Then
-                ' Ja, Definiere neuen Printviewdialog , Startmaximiert, spezieller Icon, Produktname
+                ' Ja, Definiere neuen PrintPreviewDialog , Startmaximiert, spezieller Icon, Produktname
                 oPrintPreviewDialog = New Galnelio.Printing.PrintPreviewDialog(p_icon, m_ProduktName, oPrintDocument)
                 oPrintPreviewDialog.ScrollrichtungInvertieren = p_ScrollrichtungInvertieren
                 oPrintPreviewDialog.ShowCloseButtonOnToolStrip = p_ShowCloseButtonOnToolStrip

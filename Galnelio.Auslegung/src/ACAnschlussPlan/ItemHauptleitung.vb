@@ -78,7 +78,7 @@ Namespace ACAnschlussPlan
             Catch ex As Exception
                 ' Any exception is written to the console and then passed on, so the caller
                 ' learns that the object was not read completely.
-                Console.WriteLine(XElementNaNxException + ": " + ex.Message + "|" + ex.StackTrace)
+                Console.WriteLine(XmlLesefehler + ": " + ex.Message + "|" + ex.StackTrace)
                 Throw
             End Try
         End Sub

@@ -18,7 +18,7 @@ Namespace Global.Galnelio.Helper
         ''' <summary>
         ''' Text vor der Meldung, wenn das Lesen eines Elements fehlschlägt.
         ''' </summary>
-        Public Const XElementNaNxException As String = "XmlReadException"
+        Public Const XmlLesefehler As String = "XmlReadException"
 
         ''' <summary>
         ''' Name der einzelnen Einträge eines Integer-Arrays.

@@ -24,7 +24,7 @@ Public Class DataList
 #End Region
 
 
-#Region "IXMlSerializable"
+#Region "IXmlSerializable"
 
     Public Function GetSchema() As System.Xml.Schema.XmlSchema Implements System.Xml.Serialization.IXmlSerializable.GetSchema
         Return Nothing
