@@ -207,8 +207,8 @@ Partial Public Class Zubehoer
                 ' Both start at Integer.MinValue so the first value replaces them. They end as the
                 ' largest counts tried over all MPPTs and size the one distributor search after
                 ' the loop.
-                Dim lMaxPow As Integer = Integer.MinValue
-                Dim lMaxPovAuf2 As Integer = Integer.MinValue
+                Dim lMaxAnzahlReihe As Integer = Integer.MinValue
+                Dim lMaxAnzahlParallel As Integer = Integer.MinValue
 
                 For iMPPT = 0 To lArrWRAnschlussklemmenProMPPT.GetLength(0) - 1
                     If p_AuslegungCancel.Cancel Then Exit Sub
@@ -233,7 +233,7 @@ Partial Public Class Zubehoer
                     ' terminal and no distributor. Example: 2 strings on 3 terminals give 1, 1, 0.
                     If lAnzahlStraengeProAnschlussklemme <= lArrWRAnschlussklemmenProMPPT(iMPPT) AndAlso lAnzahlStraengeProAnschlussklemme > 0 AndAlso p_AuslegungsVariante = AuslegungsVariante.Tripower Then
 
-                        For iPhase = 0 To lArrWRAnschlussklemmenProMPPT(iMPPT) - 1
+                        For iEingang = 0 To lArrWRAnschlussklemmenProMPPT(iMPPT) - 1
                             If lAnzahlStraengeProAnschlussklemme > 0 Then
                                 lNewVerschaltungMitZweistufigenModulverteiler.ArrAnschlussklemmen.setAnschlussklemme(Controller.WechselrichterController.getAnzahlAnschlussklemmen(p_TechnischMoeglicheVerschaltung.Wechselrichter), lanzahlAnschlussklemmen, p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getAnschlussklemme(iMPPT).AnzahlModuleProString, 1, iMPPT, lVerschaltungsIndex, lNeigungsIndex, lAusrichtungsIndex, lpvModul)
                                 lAnzahlStraengeProAnschlussklemme -= 1
@@ -249,12 +249,12 @@ Partial Public Class Zubehoer
                         Next
 
                     Else
-                        For iPhase = 0 To lArrWRAnschlussklemmenProMPPT(iMPPT) - 1
+                        For iEingang = 0 To lArrWRAnschlussklemmenProMPPT(iMPPT) - 1
                             If p_AuslegungCancel.Cancel Then Exit Sub
 
-                            ' iPhase + 1 terminals are tried. Example: 5 strings at iPhase = 1
+                            ' iEingang + 1 terminals are tried. Example: 5 strings at iEingang = 1
                             ' give lAnzahlReihe 3 and lAnzahlParallel 2.
-                            Dim lAnzahlReihe As Integer = CInt(Math.Ceiling(lAnzahlStraengeProAnschlussklemme / (iPhase + 1)))
+                            Dim lAnzahlReihe As Integer = CInt(Math.Ceiling(lAnzahlStraengeProAnschlussklemme / (iEingang + 1)))
                             Dim lAnzahlParallel As Integer = CInt(Math.Ceiling(lAnzahlReihe / 2))
 
                             If lAnzahlStraengeProAnschlussklemme > 0 Then
@@ -272,12 +272,12 @@ Partial Public Class Zubehoer
                                 If lAnzahlStraengeProAnschlussklemme > 0 Then
 
                                     ' Only splits with a matching distributor raise the maxima.
-                                    If lMaxPow < lAnzahlReihe Then lMaxPow = lAnzahlReihe
-                                    If lMaxPovAuf2 < lAnzahlParallel Then lMaxPovAuf2 = lAnzahlParallel
+                                    If lMaxAnzahlReihe < lAnzahlReihe Then lMaxAnzahlReihe = lAnzahlReihe
+                                    If lMaxAnzahlParallel < lAnzahlParallel Then lMaxAnzahlParallel = lAnzahlParallel
 
-                                    ' Writes iPhase + 1 terminals. The rounding up in lAnzahlReihe
+                                    ' Writes iEingang + 1 terminals. The rounding up in lAnzahlReihe
                                     ' ensures they take all remaining strings.
-                                    For i = 0 To iPhase
+                                    For i = 0 To iEingang
                                         If p_AuslegungCancel.Cancel Then Exit Sub
 
                                         If lAnzahlStraengeProAnschlussklemme >= lAnzahlReihe Then
@@ -338,7 +338,7 @@ Partial Public Class Zubehoer
 
                 ' One distributor is searched for the largest split of all MPPTs. This one, not
                 ' the per-tracker match, is stored as ModulverteilerStufe1.
-                Dim lModulverteilerStufe2 As [Interface].Elektrik.IModulverteiler = Suche.getModulverteiler(lMaxPovAuf2, p_ListeVonModulverteilern, lNewVerschaltungMitZweistufigenModulverteiler.Wechselrichter, lNewVerschaltungMitZweistufigenModulverteiler.PVModul, lMaxPow, p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getMaxAnzahlModuleProString, 1, False, p_Chance, p_getModulverteiler)
+                Dim lModulverteilerStufe2 As [Interface].Elektrik.IModulverteiler = Suche.getModulverteiler(lMaxAnzahlParallel, p_ListeVonModulverteilern, lNewVerschaltungMitZweistufigenModulverteiler.Wechselrichter, lNewVerschaltungMitZweistufigenModulverteiler.PVModul, lMaxAnzahlReihe, p_TechnischMoeglicheVerschaltung.ArrAnschlussklemmen.getMaxAnzahlModuleProString, 1, False, p_Chance, p_getModulverteiler)
 
                 ' If every tracker took the one-string-per-terminal path, no Y connectors are
                 ' counted and no wiring is added.
