@@ -530,9 +530,9 @@ Public Module ModHochskallieren
             ) As Integer
 
 
-        Dim y, z As Integer
+        Dim anzahlGefunden, modulanzahlVerschaltung As Integer
 
-        y = 0
+        anzahlGefunden = 0
 
         'Verschaltung mit einem Anzahl an Modulen ergänzen
         For Each m_verschaltung As Verschaltung In p_Verschaltungsliste
@@ -541,14 +541,14 @@ Public Module ModHochskallieren
 
             Dim m_neueVerschaltung As Verschaltung = m_verschaltung.copy
 
-            z = m_verschaltung.ArrAnschlussklemmen.getAnzahlModule(False)
+            modulanzahlVerschaltung = m_verschaltung.ArrAnschlussklemmen.getAnzahlModule(False)
             ' A wiring that already holds the whole module count becomes a combination with count
             ' 1.
-            If z = p_Modulanzahl Then
+            If modulanzahlVerschaltung = p_Modulanzahl Then
                 Dim d2 As New Kombination.Data
                 d2.addVerschaltung(m_neueVerschaltung, 1)
                 r_KombiList.addKombination(d2, p_Modulanzahl, p_PhasenSchieflastACseitigignorieren, p_MaximaleSchwelleACSchieflast_kVA, False, p_AuslegungCancel)
-                y += 1
+                anzahlGefunden += 1
             End If
 
         Next
@@ -556,7 +556,7 @@ Public Module ModHochskallieren
 
         ' The multiples pass runs only with five or fewer exact matches, or whenever the cap is
         ' not honoured.
-        If y <= 5 OrElse p_BeachteMaxAnzahlBeiHochskallieren = False Then
+        If anzahlGefunden <= 5 OrElse p_BeachteMaxAnzahlBeiHochskallieren = False Then
 
             For Each m_verschaltung As Verschaltung In p_Verschaltungsliste
                 Dim m_Modulanzahl As Integer
@@ -570,22 +570,22 @@ Public Module ModHochskallieren
                 ' Wirings with zero modules are skipped, since Mod by zero would throw.
                 If m_Modulanzahl > 0 Then
                     If (p_Modulanzahl Mod m_Modulanzahl = 0) AndAlso m_Modulanzahl <> p_Modulanzahl Then
-                        Dim x As Integer
+                        Dim anzahlKopien As Integer
                         ' Example: 36 modules and a 12-module wiring give three copies of it.
                         ' Exact matches were already offered above and are skipped here.
-                        x = p_Modulanzahl \ m_Modulanzahl
+                        anzahlKopien = p_Modulanzahl \ m_Modulanzahl
 
                         Dim d2 As New Kombination.Data
-                        d2.addVerschaltung(m_neueVerschaltung, x)
+                        d2.addVerschaltung(m_neueVerschaltung, anzahlKopien)
                         r_KombiList.addKombination(d2, p_Modulanzahl, p_PhasenSchieflastACseitigignorieren, p_MaximaleSchwelleACSchieflast_kVA, False, p_AuslegungCancel)
-                        y += 1
+                        anzahlGefunden += 1
                     End If
                 End If
 
             Next
 
         End If
-        Return y
+        Return anzahlGefunden
     End Function
 
     ''' <summary>
