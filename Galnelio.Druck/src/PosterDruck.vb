@@ -125,7 +125,7 @@ Partial Public Class PosterDruck
 
     Public Function DoPrintSeitenPositionImPosterNumerisch(p_SeiteAktuell As Integer) As Bitmap
         Dim grafik As Graphics
-        Dim q As Integer
+        Dim seite As Integer
 
         KnickPositionsGrafik = New Bitmap(120, 50)
         grafik = Graphics.FromImage(KnickPositionsGrafik)
@@ -133,14 +133,14 @@ Partial Public Class PosterDruck
 
         ' Only the page equal to p_SeiteAktuell draws anything. A number outside 1 to X*Y returns
         ' an empty bitmap.
-        For q = 1 To Me.SeitenAnzahlX * Me.SeitenAnzahlY
-            If q = p_SeiteAktuell Then
-                Call setSpalteUndZeile(q, Spalte, Zeile)
+        For seite = 1 To Me.SeitenAnzahlX * Me.SeitenAnzahlY
+            If seite = p_SeiteAktuell Then
+                Call setSpalteUndZeile(seite, Spalte, Zeile)
 
                 If Zeile <> Me.SeitenAnzahlY + 1 Then
                     ' Any page beyond the first row has a sheet above it, so the top edge and an
                     ' upward arrow are drawn.
-                    If q > Me.SeitenAnzahlX Then
+                    If seite > Me.SeitenAnzahlX Then
                         Call grafik.DrawLine(Pens.Black, 5, 5, 100, 5)
                         Call grafik.DrawLine(Pens.Black, 32, 15, 35, 12)
                         Call grafik.DrawLine(Pens.Black, 35, 12, 35, 25)
@@ -163,13 +163,13 @@ Partial Public Class PosterDruck
 
                 ' The last sheet of the first row gets a blank picture with only its numbers. The
                 ' fill wipes every line drawn above, so it has to stay after those blocks.
-                If q = Me.SeitenAnzahlX Then
+                If seite = Me.SeitenAnzahlX Then
                     Call grafik.FillRectangle(Brushes.White, 0, 0, KnickPositionsGrafik.Size.Width, KnickPositionsGrafik.Size.Height)
                     Call grafik.DrawString("" & CStr(Zeile), schrift, Brushes.Black, 40, 10)
                     Call grafik.DrawString("" & CStr(Spalte), schrift, Brushes.Black, 65, 25)
                 End If
             End If
-        Next q
+        Next seite
 
         schrift.Dispose()
         grafik.Dispose()
@@ -178,7 +178,7 @@ Partial Public Class PosterDruck
 
     Public Function DoPrintSeitenPositionImPosterGraphisch(p_SeiteAktuell As Integer) As Bitmap
         Dim grafik As Graphics
-        Dim i, q, j As Integer
+        Dim i, seite, j As Integer
         Dim radius As Integer
         Dim mittePositionX As Integer
         Dim mittePositionY As Integer
@@ -196,15 +196,15 @@ Partial Public Class PosterDruck
 
         radius = Me.getRadius(SeitenLaengeGrafik, SeitenHoeheGrafik)
 
-        For q = 1 To Me.SeitenAnzahlX * Me.SeitenAnzahlY
+        For seite = 1 To Me.SeitenAnzahlX * Me.SeitenAnzahlY
             mittePositionX = CDbl(i + SeitenLaengeGrafik / 2)
             mittePositionY = CDbl(j + SeitenHoeheGrafik / 2)
 
-            Call setSpalteUndZeile(q, Spalte, Zeile)
+            Call setSpalteUndZeile(seite, Spalte, Zeile)
 
             Call grafik.DrawRectangle(Pens.Black, New Rectangle(i, j - 1, SeitenLaengeGrafik, SeitenHoeheGrafik))
 
-            If q = p_SeiteAktuell Then
+            If seite = p_SeiteAktuell Then
                 'markiere das feld
                 Using markierung As New SolidBrush(Color.FromArgb(125, 255, 255, 255))
                     Call grafik.FillRectangle(markierung, New Rectangle(i, j, SeitenLaengeGrafik, SeitenHoeheGrafik))
@@ -214,13 +214,13 @@ Partial Public Class PosterDruck
                     Call grafik.DrawLine(Pens.Black, i + SeitenLaengeGrafik - 3, mittePositionY - 3, i + SeitenLaengeGrafik + 3, mittePositionY + 3)
                 End If
 
-                If q > Me.SeitenAnzahlX Then
+                If seite > Me.SeitenAnzahlX Then
                     Call grafik.DrawLine(Pens.Black, mittePositionX - 3, j - 3, mittePositionX + 3, j + 3)
                 End If
             End If
 
             Using schrift As New Font("Arial", 8)
-                Call grafik.DrawString(CStr(q), schrift, Brushes.Black, mittePositionX - radius, mittePositionY - radius + 10 - 15)
+                Call grafik.DrawString(CStr(seite), schrift, Brushes.Black, mittePositionX - radius, mittePositionY - radius + 10 - 15)
             End Using
 
             ' After the last column, drawing moves one cell height down and back to the left
