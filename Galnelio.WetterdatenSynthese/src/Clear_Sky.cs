@@ -49,7 +49,7 @@ namespace Galnelio.WetterdatenSynthese
 			double direktNormal = 0.0;
 			double diffus = 0.0;
 			double global = 0.0;
-			double sonnenHoeheRad = p_SonnenHoehe * 0.017453292522222223;
+			double sonnenHoeheRad = p_SonnenHoehe * Konstanten.PI_Durch_180;
 			Clear_Sky_Stuendlich_Data result = new Clear_Sky_Stuendlich_Data();
 
 			// At a solar elevation of 0.5° or less the hour counts as night: kh is 0 and
@@ -72,13 +72,13 @@ namespace Galnelio.WetterdatenSynthese
 				}
 				// Direct normal irradiance from the solar constant 1367 W/m² with a ±3.3 %
 				// correction for Earth-Sun distance.
-				direktNormal = 1367.0 * (1.0 + 0.033 * Math.Cos(0.01721420632328767 * p_Tag)) * Math.Exp(-0.8662 * linkeTruebung * rayleighDicke * luftmasse);
-				diffus = 1367.0 * (1.0 + 0.033 * Math.Cos(0.01721420632328767 * p_Tag))
+				direktNormal = Konstanten.Solarkonstante * (1.0 + 0.033 * Math.Cos((2 * Konstanten.PI / Konstanten.AnzahlTageImJahr) * p_Tag)) * Math.Exp(-0.8662 * linkeTruebung * rayleighDicke * luftmasse);
+				diffus = Konstanten.Solarkonstante * (1.0 + 0.033 * Math.Cos((2 * Konstanten.PI / Konstanten.AnzahlTageImJahr) * p_Tag))
 					* (0.0065 + (-0.045 + 0.0646 * linkeTruebung) * Math.Sin(sonnenHoeheRad) + (0.014 - 0.0327 * linkeTruebung) * Math.Pow(Math.Sin(sonnenHoeheRad), 2.0));
 				global = direktNormal * Math.Sin(sonnenHoeheRad) + diffus;
 				// The divisor is the extraterrestrial horizontal value, so it must be non-zero
 				// whenever the elevation exceeds 0.5°.
-				kh = 1.1999 * global / Extraterrestrische_Stuendliche_Horizontale_globalstrahlung;
+				kh = Konstanten.MaximalerStuendlicherClearSkyIndex * global / Extraterrestrische_Stuendliche_Horizontale_globalstrahlung;
 				result.E_G_clear_hor = global;
 				// The cap of 0.9 applies only between 0.5° and 1°, where the ratio of two small
 				// values becomes unstable.
@@ -112,7 +112,7 @@ namespace Galnelio.WetterdatenSynthese
 			Clear_Sky_Taeglich_Data result = new Clear_Sky_Taeglich_Data();
 
 			// Hours 1 to 23 only; hour 0 is not included in the sum.
-			for (int stunde = 1; stunde < 24; stunde++)
+			for (int stunde = 1; stunde < Konstanten.AnzahlStundenAmTag; stunde++)
 			{
 				double sonnenHoehe = SonnenStand.Berechnung(p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, p_Tag, stunde).Sonnenhoeh;
 				// The hourly extraterrestrial value is multiplied by 1000 because the clear-sky
@@ -123,7 +123,7 @@ namespace Galnelio.WetterdatenSynthese
 
 			// The factor 1.05 raises the daily maximum clearness index. Both sum and daily value
 			// are brought to the same unit by the 1000.
-			result.kd_max_global = 1.05 * summe / (1000.0 * tagesWert);
+			result.kd_max_global = Konstanten.MaximalerTaeglicherClearSkyIndex * summe / (1000.0 * tagesWert);
 			result.E_G_clear_hor_day_global = summe / 1000.0;
 			return result;
 		}

@@ -29,10 +29,10 @@ namespace Galnelio.WetterdatenSynthese
             {
                 // Both branches return a value in [0, 1]: 0.5 at zero, rising toward 1 for large
                 // positive values and falling toward 0 for large negative ones.
-                num = 0.5 * (1.0 + Math.Sqrt(1.0 - Math.Exp((-2.0 * Math.Pow(p_WertDerTagesZeitReihe, 2.0)) / 3.141592654)));
+                num = 0.5 * (1.0 + Math.Sqrt(1.0 - Math.Exp((-2.0 * Math.Pow(p_WertDerTagesZeitReihe, 2.0)) / Konstanten.PI)));
                 return num;
             }
-            num = 0.5 * (1.0 - Math.Sqrt(1.0 - Math.Exp((-2.0 * Math.Pow(p_WertDerTagesZeitReihe, 2.0)) / 3.141592654)));
+            num = 0.5 * (1.0 - Math.Sqrt(1.0 - Math.Exp((-2.0 * Math.Pow(p_WertDerTagesZeitReihe, 2.0)) / Konstanten.PI)));
             return num;
         }
 

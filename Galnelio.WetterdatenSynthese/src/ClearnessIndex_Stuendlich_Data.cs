@@ -22,13 +22,13 @@ namespace Galnelio.WetterdatenSynthese
 		{
 			// Every array holds 24 entries, indexed by hour. Callers must keep this length when
 			// they replace an array through its setter.
-			this.kh_global = new double[24];
-			this.G_G_hor_global = new double[24];
-			this.k_clear_sky_global = new double[24];
-			this.G_G_clear_hor_global = new double[24];
-			this.ExtraTerrestrischeHorizontalStahlung = new double[24];
+			this.kh_global = new double[Konstanten.AnzahlStundenAmTag];
+			this.G_G_hor_global = new double[Konstanten.AnzahlStundenAmTag];
+			this.k_clear_sky_global = new double[Konstanten.AnzahlStundenAmTag];
+			this.G_G_clear_hor_global = new double[Konstanten.AnzahlStundenAmTag];
+			this.ExtraTerrestrischeHorizontalStahlung = new double[Konstanten.AnzahlStundenAmTag];
 			// The entries start as null references and must be filled before they are read.
-			this.SonnenStand = new SonnenStandData[24];
+			this.SonnenStand = new SonnenStandData[Konstanten.AnzahlStundenAmTag];
 		}
 
 		public double[] kh_global

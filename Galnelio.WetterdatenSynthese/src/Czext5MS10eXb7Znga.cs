@@ -21,7 +21,7 @@ namespace Galnelio.WetterdatenSynthese
 
                 Double J_ = GetJulianischenTag(p_Tag);
                 Double delta = GetDelta(J_);
-                Double pi = 3.141592654;
+                Double pi = Konstanten.PI;
                 Double WOZ = GetWoz(J_, p_StundeAmTag, p_Zeitzone, p_GeoLaenge_grad);
 
                 // The hour angle is 15° per hour from true noon, so it is positive before noon and
@@ -76,7 +76,7 @@ namespace Galnelio.WetterdatenSynthese
         private static double GetDelta(Double J_)
         {
             // The result is in degrees and stays within about ±23.4°, negative in winter.
-            return 0.3948 - 23.2559 * Math.Cos((J_ + 9.1) * 2 * 3.141592654 / 360) - 0.3915 * Math.Cos((2 * J_ + 5.4)   * 2 * 3.141592654 / 360) - 0.1764 * Math.Cos((3 * J_ + 105.2) * 2 * 3.141592654 / 360);
+            return 0.3948 - 23.2559 * Math.Cos((J_ + 9.1) * 2 * Konstanten.PI / 360) - 0.3915 * Math.Cos((2 * J_ + 5.4)   * 2 * Konstanten.PI / 360) - 0.1764 * Math.Cos((3 * J_ + 105.2) * 2 * Konstanten.PI / 360);
         }
 
         /// <summary>
@@ -91,11 +91,11 @@ namespace Galnelio.WetterdatenSynthese
             double t = p_StundeAmTag - 0.5;
             // Equation of time, the summed cosine terms are in minutes and dividing by 60 turns
             // them into hours.
-            double a = (0.0066 + 7.3525 * Math.Cos((J_ + 85.9) * 2 * 3.141592654 / 360) + 9.9359 * Math.Cos((2 * J_ + 108.9) * 2 * 3.141592654 / 360) + 0.3387 * Math.Cos((3 * J_ + 105.2) * 2 * 3.141592654 / 360)) / 60;
+            double a = (0.0066 + 7.3525 * Math.Cos((J_ + 85.9) * 2 * Konstanten.PI / 360) + 9.9359 * Math.Cos((2 * J_ + 108.9) * 2 * Konstanten.PI / 360) + 0.3387 * Math.Cos((3 * J_ + 105.2) * 2 * Konstanten.PI / 360)) / Konstanten.MinutenProStunde;
             // Shifts the clock time to local mean time. The +1 and the 15° reference meridian
             // together amount to (p_Zeitzone - 1) hours of offset; at longitude 10° with zone 1, b
             // = t - 0.333.
-            double b = t - p_Zeitzone + 1 - 4 * (15 - p_GeoLaenge_grad) / 60;
+            double b = t - p_Zeitzone + 1 - 4 * (15 - p_GeoLaenge_grad) / Konstanten.MinutenProStunde;
             result = b + a;
             return result;
         }

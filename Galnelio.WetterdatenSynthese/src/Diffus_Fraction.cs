@@ -146,16 +146,16 @@ namespace Galnelio.WetterdatenSynthese
             }
 
             // At or below 0.2 all radiation counts as diffuse.
-            if (p_StuendlichenClearnesIndex <= 0.2)
+            if (p_StuendlichenClearnesIndex <= Konstanten.k0)
             {
                 _DiffusAnteil = 1;
             }
-            else if (p_StuendlichenClearnesIndex <= 1.09 * kt_ktc_raw_limit)
+            else if (p_StuendlichenClearnesIndex <= Konstanten.a1 * kt_ktc_raw_limit)
             {
                 // Kn rises from 0 at index 0.2 through a half sine wave and reaches 1 at the raw
                 // limit.
-                _Kn = 0.5 * (1 + Math.Sin(3.141592654 * ((p_StuendlichenClearnesIndex - 0.2) / (kt_ktc_raw_limit - 0.2) - 0.5)));
-                _DF = 1 - (1 - _Sonnenhoeheposition) * (0.27 * Math.Sqrt(_Kn) + 0.73 * Math.Pow(_Kn, 2));
+                _Kn = 0.5 * (1 + Math.Sin(Konstanten.PI * ((p_StuendlichenClearnesIndex - Konstanten.k0) / (kt_ktc_raw_limit - Konstanten.k0) - 0.5)));
+                _DF = 1 - (1 - _Sonnenhoeheposition) * (Konstanten.a2 * Math.Sqrt(_Kn) + 0.73 * Math.Pow(_Kn, 2));
                 _DiffusAnteil = _DF;
             }
             else
@@ -163,9 +163,9 @@ namespace Galnelio.WetterdatenSynthese
                 // Above 1.09 times the limit, Kn and DF are frozen at that bound and the diffuse
                 // fraction is rescaled so that direct horizontal irradiance stays constant as the
                 // index grows.
-                _Kn = 0.5 * (1 + Math.Sin(3.141592654 * ((1.09 * kt_ktc_raw_limit - 0.2) / (kt_ktc_raw_limit - 0.2) - 0.5)));
-                _DF = 1 - (1 - _Sonnenhoeheposition) * (0.27 * Math.Sqrt(_Kn) + 0.73 * Math.Pow(_Kn, 2));
-                _DiffusAnteil = 1 - 1.09 * kt_ktc_raw_limit * (1 - _DF) / p_StuendlichenClearnesIndex;
+                _Kn = 0.5 * (1 + Math.Sin(Konstanten.PI * ((Konstanten.a1 * kt_ktc_raw_limit - Konstanten.k0) / (kt_ktc_raw_limit - Konstanten.k0) - 0.5)));
+                _DF = 1 - (1 - _Sonnenhoeheposition) * (Konstanten.a2 * Math.Sqrt(_Kn) + 0.73 * Math.Pow(_Kn, 2));
+                _DiffusAnteil = 1 - Konstanten.a1 * kt_ktc_raw_limit * (1 - _DF) / p_StuendlichenClearnesIndex;
             }
 
             data.G_G_hor_global = G_G_hor_global;
@@ -173,7 +173,7 @@ namespace Galnelio.WetterdatenSynthese
             data.G_dir_hor_global = (1 - _DiffusAnteil) * G_G_hor_global;
             // Degrees to radians; at very low elevation the sine nears zero, so the direct normal
             // value can grow very large.
-            data.G_dir_nor_global = data.G_dir_hor_global / Math.Sin(p_SonnenStand.Sonnenhoeh * 0.017453292522222223);
+            data.G_dir_nor_global = data.G_dir_hor_global / Math.Sin(p_SonnenStand.Sonnenhoeh * Konstanten.PI_Durch_180);
 
             return data;
         }

@@ -13,8 +13,8 @@ namespace Galnelio.WetterdatenSynthese
         {                            
             StundenWerte = new System.Collections.Generic.List<Diffus_Fraction_Data>();
             // Fixed at 365 days, so the index runs from 0 to 364 and a leap day has no slot.
-            E_G_hor_day_global = new double[365];
-            E_G_clear_hor_day_global = new double[365];
+            E_G_hor_day_global = new double[Konstanten.AnzahlTageImJahr];
+            E_G_clear_hor_day_global = new double[Konstanten.AnzahlTageImJahr];
         }
 
         public System.Collections.Generic.List<Diffus_Fraction_Data> StundenWerte

@@ -53,7 +53,7 @@ namespace Galnelio.WetterdatenSynthese
 			// Month 0 passes and yields start and end both 0. Months 1 to 12 give a 1-based start
 			// and an end that is exclusive as a 0-based index. Month 1 gives 0 and 744; month 2
 			// gives 745 and 1416.
-			if (p_MonatsNr < 0 || p_MonatsNr > 12)
+			if (p_MonatsNr < 0 || p_MonatsNr > Konstanten.AnzahlMonateImJahr)
 			{
 				throw new ArgumentOutOfRangeException("p_monatsNr", "p_MonatsNr < 0 OR p_MonatsNr > 12");
 			}
@@ -77,7 +77,7 @@ namespace Galnelio.WetterdatenSynthese
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		internal static int GetStundenImMonat(int p_MonatsIndex_StartbeiEins)
 		{
-			return TageImMonat(p_MonatsIndex_StartbeiEins) * 24;
+			return TageImMonat(p_MonatsIndex_StartbeiEins) * Konstanten.AnzahlStundenAmTag;
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]
@@ -87,14 +87,14 @@ namespace Galnelio.WetterdatenSynthese
 			{
 				throw new ArgumentNullException("p_JahresStundenZeitschritte");
 			}
-			if (p_JahresStundenZeitschritte.Length != 8760)
+			if (p_JahresStundenZeitschritte.Length != Konstanten.AnzahlStundenImJahr)
 			{
 				throw new ArgumentOutOfRangeException("p_JahresStundenZeitschritte", "p_JahresStundenZeitschritte.Length != 8760");
 			}
-			double[] array = new double[12];
+			double[] array = new double[Konstanten.AnzahlMonateImJahr];
 			int startStunde = 0;
 			int endeStunde = 0;
-			for (int monat = 1; monat <= 12; monat++)
+			for (int monat = 1; monat <= Konstanten.AnzahlMonateImJahr; monat++)
 			{
 				GetStundenBereichEinesMonats(monat, ref startStunde, ref endeStunde);
 				// Turns the 1-based start into a 0-based index. Month 2 sums indices 744 to 1415.

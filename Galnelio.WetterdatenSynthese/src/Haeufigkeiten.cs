@@ -30,8 +30,8 @@ namespace Galnelio.WetterdatenSynthese
             HaeufigkeitenRueckgabe = new HaeufigkeitenRueckgabe();
             // These 8760-element arrays are replaced inside GetHaeufigkeitenStundenWerte with
             // arrays sized by MaximaleEinstrahlung.
-            HaeufigkeitenRueckgabe.Einstrahlungshaeufigkeit = new int[8760];
-            HaeufigkeitenRueckgabe.Temperatur = new double[8760];
+            HaeufigkeitenRueckgabe.Einstrahlungshaeufigkeit = new int[Konstanten.AnzahlStundenImJahr];
+            HaeufigkeitenRueckgabe.Temperatur = new double[Konstanten.AnzahlStundenImJahr];
             GetHaeufigkeitenStundenWerte(HaeufigkeitenRueckgabe, p_HaeufigkeitenUebergabe);
             return HaeufigkeitenRueckgabe;
         }
@@ -52,7 +52,7 @@ namespace Galnelio.WetterdatenSynthese
                 // A non-positive maximum is replaced by 1230, and the value is written back into
                 // the caller's parameter object, so the caller sees it after the call. The result
                 // arrays then have 1230 bins.
-                p_HaeufigkeitenUebergabe.HaeufigkeitenParameter.MaximaleEinstrahlung = 1230;
+                p_HaeufigkeitenUebergabe.HaeufigkeitenParameter.MaximaleEinstrahlung = Konstanten.AnzahlEinstrahlungsklassen;
             }
             // There is one bin per level, from 0 to MaximaleEinstrahlung - 1. The last bin also
             // collects every value above the maximum.
@@ -73,7 +73,7 @@ namespace Galnelio.WetterdatenSynthese
 
             // The loop always runs over exactly 8760 hours, so u and Perez must each hold at least
             // 8760 entries, whatever Anzahl is.
-            for (var iAuswertung = 0; iAuswertung < 8760; iAuswertung += 1)
+            for (var iAuswertung = 0; iAuswertung < Konstanten.AnzahlStundenImJahr; iAuswertung += 1)
             {
                 if (maxTemperatur < u[iAuswertung])
                 {
@@ -134,7 +134,7 @@ namespace Galnelio.WetterdatenSynthese
 
             if (p_HaeufigkeitenUebergabe.HaeufigkeitenParameter.MaximaleEinstrahlung <= 0)
             {
-                p_HaeufigkeitenUebergabe.HaeufigkeitenParameter.MaximaleEinstrahlung = 1230;
+                p_HaeufigkeitenUebergabe.HaeufigkeitenParameter.MaximaleEinstrahlung = Konstanten.AnzahlEinstrahlungsklassen;
             }
 
             var Anzahl = diffus_fraction_data_list.StundenWerte.Count;
@@ -152,13 +152,13 @@ namespace Galnelio.WetterdatenSynthese
 
             int minute = 0;
             // 60 * 24 * 365 = 525600 minutes, which is a year without a leap day.
-            int len = 60 * 24 * 365;
+            int len = Konstanten.MinutenProStunde * Konstanten.AnzahlStundenAmTag * Konstanten.AnzahlTageImJahr;
             double[] temperaturMinuten = new double[len];
             // Each hourly temperature is repeated for its 60 minutes, so minute 61 uses the
             // temperature of hour 1.
-            for (int stunde = 0; stunde < 8760; stunde++)
+            for (int stunde = 0; stunde < Konstanten.AnzahlStundenImJahr; stunde++)
             {
-                for (var j = 0; j < 60; j++)
+                for (var j = 0; j < Konstanten.MinutenProStunde; j++)
                 {
                     temperaturMinuten[minute] = u[stunde];
                     minute++;

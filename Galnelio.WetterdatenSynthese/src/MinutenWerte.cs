@@ -305,9 +305,9 @@ namespace Galnelio.WetterdatenSynthese {
 
             double b = 0;
             int[] indexarr;
-            double[] ligoharr = new double[60];
-            double[] t_ligoh = new double[60];
-            double[] sortiert = new double[60];
+            double[] ligoharr = new double[Konstanten.MinutenProStunde];
+            double[] t_ligoh = new double[Konstanten.MinutenProStunde];
+            double[] sortiert = new double[Konstanten.MinutenProStunde];
             double[] key;
             double[] aundb;
 
@@ -330,7 +330,7 @@ namespace Galnelio.WetterdatenSynthese {
             aundb = (double[])holeAundB(b, a, p_k_glob, p_sigma_glob);
             ligoharr = (double[])holeStArr(aundb);
 
-            for (int i = 0; i < 60; i++) {
+            for (int i = 0; i < Konstanten.MinutenProStunde; i++) {
 
                 // Each random value from holeStArr lies in [0, 1] and is mapped linearly onto [b,
                 // a]. It is then capped at 0.99.
@@ -344,7 +344,7 @@ namespace Galnelio.WetterdatenSynthese {
             // The index search is seeded with the last minute value of the previous hour.
             indexarr = (int[])holeIndexArr(t_ligoh, p_previous_ligoh);
 
-            for (int i = 0; i < 60; i++) {
+            for (int i = 0; i < Konstanten.MinutenProStunde; i++) {
                 sortiert[i] = t_ligoh[indexarr[i]];
             }
 
@@ -584,8 +584,8 @@ namespace Galnelio.WetterdatenSynthese {
         private static int[] getIndexARR(Object p_k_glob_intterm, double p_previous_ligoh) {
             int[] key;
             double[] intterm = (double[])p_k_glob_intterm;
-            double[] cg1 = new double[60];
-            double[] cg2 = new double[60];
+            double[] cg1 = new double[Konstanten.MinutenProStunde];
+            double[] cg2 = new double[Konstanten.MinutenProStunde];
             int gefunden = 0;
             int position = 1;
             int wechsel = 1;
@@ -629,7 +629,7 @@ namespace Galnelio.WetterdatenSynthese {
             }
             cg1[0] = p;
 
-            for (int s = 0; s < 60; s++) {
+            for (int s = 0; s < Konstanten.MinutenProStunde; s++) {
                 rdn = r * gasdev();
 
                 if (s != 0) {
@@ -721,7 +721,7 @@ namespace Galnelio.WetterdatenSynthese {
 
             // This is inverse-transform sampling. Each uniform draw is located in the tabulated
             // CDF and linearly interpolated back to a value in [0, 1], giving 60 minute values.
-            for (int j = 1; j <= 60; j++) {
+            for (int j = 1; j <= Konstanten.MinutenProStunde; j++) {
                 kz = naechsteZufallszahl(Functions.Rnd);
 
                 for (int zg = 1; zg <= 40; zg++) {

@@ -99,7 +99,7 @@ namespace Galnelio.WetterdatenSynthese
 
             // Months are processed in calendar order. Both counters and the order of StundenWerte
             // depend on this, so the hourly list ends up in chronological order.
-            for (int monat = 0; monat < 12; monat++)
+            for (int monat = 0; monat < Konstanten.AnzahlMonateImJahr; monat++)
             {
                 wertExtraterrestrisch = extraterrestrischen_Horizontalstrahlung.BerechneMonatswert(
                     p_Breitengrad,
@@ -118,8 +118,8 @@ namespace Galnelio.WetterdatenSynthese
                 clearnessIndex_Taeglich_Data = ClearnessIndexTaeglich.BerechneMonatweise_ClearnessIndex_Taeglich(
                     monat + 1,
                     monatlicherClearnessIndex,
-                    0.2653,
-                    0.0041,
+                    Konstanten.Regressionskoeffizient_Europa_1_Ordung,
+                    Konstanten.Regressionskoeffizient_Europa_2_Ordnung,
                     (Truebungszone)p_Truebungszone,
                     (FourierKoeffizienten)p_TruebungFourier,
                     p_HoeheUeberNormalNull,
@@ -154,7 +154,7 @@ namespace Galnelio.WetterdatenSynthese
                     // month boundaries.
                     tagImJahr++;
 
-                    for (int stunde = 0; stunde < 24; stunde++)
+                    for (int stunde = 0; stunde < Konstanten.AnzahlStundenAmTag; stunde++)
                     {
                         // Splits each hour's radiation into direct and diffuse parts, using that
                         // hour's clearness index, global irradiance and sun position.

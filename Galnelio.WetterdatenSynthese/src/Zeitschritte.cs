@@ -18,7 +18,7 @@ namespace Galnelio.WetterdatenSynthese
             ZeitschritteRueckgabe rueckgabe = new ZeitschritteRueckgabe();
             // This array is replaced inside the internal overload, which sizes Temperatur to the
             // Perez result.
-            rueckgabe.Temperatur = new double[8760];
+            rueckgabe.Temperatur = new double[Konstanten.AnzahlStundenImJahr];
 
             GetZeitschritteStunden(rueckgabe, p_ZeitschrittenUebergabe);
 
@@ -80,11 +80,11 @@ namespace Galnelio.WetterdatenSynthese
             int j = 0;
             // 525600 = 8760 hours * 60. Each hourly temperature is repeated unchanged for all 60
             // minutes of its hour, so x must hold at least 8760 values.
-            double[] TemperaturMinuten = new double[525600];
+            double[] TemperaturMinuten = new double[Konstanten.AnzahlMinutenImJahr];
 
-            for (int h = 0; h < 8760; h++)
+            for (int h = 0; h < Konstanten.AnzahlStundenImJahr; h++)
             {
-                for (int i = 0; i < 60; i++)
+                for (int i = 0; i < Konstanten.MinutenProStunde; i++)
                 {
                     TemperaturMinuten[j] = x[h];
                     j++;

@@ -17,7 +17,7 @@ namespace Galnelio.WetterdatenSynthese
             // 1367 W/m² times (1 + 0.033·cos(2π·day/365)) scales the solar constant for Earth–Sun
             // distance; sin of the altitude in radians projects it onto a horizontal surface;
             // /1000 gives kW/m². Example: day 0, altitude 30° gives 1367·1.033·0.5/1000 ≈ 0.706.
-            return 1367d * (1d + 0.033 * Math.Cos(0.01721420632328767 * p_TagImJahr)) * Math.Sin(p_Sonnenhoehe * 0.017453292522222223) / 1000d;
+            return Konstanten.Solarkonstante * (1d + 0.033 * Math.Cos((2 * Konstanten.PI / Konstanten.AnzahlTageImJahr) * p_TagImJahr)) * Math.Sin(p_Sonnenhoehe * Konstanten.PI_Durch_180) / 1000d;
         }
 
         [MethodImpl(MethodImplOptions.NoInlining)]
@@ -26,7 +26,7 @@ namespace Galnelio.WetterdatenSynthese
             double Ergebnis = 0d;
 
             // Sums 24 hourly samples, one per hour 1..24, so the result is an hourly sum.
-            for (int StundeAmTag = 1; StundeAmTag <= 24; StundeAmTag++)
+            for (int StundeAmTag = 1; StundeAmTag <= Konstanten.AnzahlStundenAmTag; StundeAmTag++)
             {
                 // ermitteln der ws-Energie zum errechneten Zeitpunkt
                 SonnenStandData Sonnenstand = SonnenStand.Berechnung(p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, p_Tag, StundeAmTag);

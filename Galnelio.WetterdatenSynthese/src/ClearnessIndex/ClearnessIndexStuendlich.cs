@@ -20,7 +20,7 @@ namespace Galnelio.WetterdatenSynthese.ClearnessIndex
                                                                                                 double p_TaeglichenClearnesIndex)
         {
             // Replaced on every pass of the loop below; this first array is never read.
-            double[] KorrektorFactors = new double[24];
+            double[] KorrektorFactors = new double[Konstanten.AnzahlStundenAmTag];
             double Summe_FaktorZeitderExtraterrestrischenStrahlung = 0;
             double Clearnesindex_Tag_neu = 0;
             double Abweichung;
@@ -28,7 +28,7 @@ namespace Galnelio.WetterdatenSynthese.ClearnessIndex
             ClearnessIndex_Stuendlich_Data Clearnessindex_Stuendlich = new ClearnessIndex_Stuendlich_Data();
             double ExtraterrestrischeStrahlung_Tag = extraterrestrischen_Horizontalstrahlung.BerechneTagesWert(p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, p_Tag);
 
-            for (int i = 0; i < 24; i++)
+            for (int i = 0; i < Konstanten.AnzahlStundenAmTag; i++)
             {
                 // Hour index i is passed as i + 1, so slot 0 holds hour 1 and slot 23 hour 24.
                 Clearnessindex_Stuendlich.SonnenStand[i] = SonnenStand.Berechnung(p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, p_Tag, i + 1);
@@ -43,7 +43,7 @@ namespace Galnelio.WetterdatenSynthese.ClearnessIndex
                 KorrektorFactors = berechneTemporaereStuendlicheClearnessindex(p_TaeglichenClearnesIndex, p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, p_Tag, p_HoeheNN,
                                                                                p_Truebungszone, p_TruebungFourier);
 
-                for (int i = 0; i < 24; i++)
+                for (int i = 0; i < Konstanten.AnzahlStundenAmTag; i++)
                 {
                     Summe_FaktorZeitderExtraterrestrischenStrahlung = Summe_FaktorZeitderExtraterrestrischenStrahlung + KorrektorFactors[i] * Clearnessindex_Stuendlich.ExtraTerrestrischeHorizontalStahlung[i];
                 }
@@ -59,7 +59,7 @@ namespace Galnelio.WetterdatenSynthese.ClearnessIndex
                 {
                     double Differenz = Clearnesindex_Tag_neu - p_TaeglichenClearnesIndex;
 
-                    for (int i = 0; i < 24; i++)
+                    for (int i = 0; i < Konstanten.AnzahlStundenAmTag; i++)
                     {
                         // Hours with a zero factor (no clear-sky limit) stay zero so the shift
                         // never adds light at night.
@@ -73,7 +73,7 @@ namespace Galnelio.WetterdatenSynthese.ClearnessIndex
 
                     Summe_FaktorZeitderExtraterrestrischenStrahlung = 0;
 
-                    for (int i = 0; i < 24; i++)
+                    for (int i = 0; i < Konstanten.AnzahlStundenAmTag; i++)
                     {
                         Summe_FaktorZeitderExtraterrestrischenStrahlung = Summe_FaktorZeitderExtraterrestrischenStrahlung + KorrektorFactors[i] * Clearnessindex_Stuendlich.ExtraTerrestrischeHorizontalStahlung[i];
                     }
@@ -84,7 +84,7 @@ namespace Galnelio.WetterdatenSynthese.ClearnessIndex
             }
             while (Math.Sqrt(Abweichung * Abweichung) > 0.03);
 
-            for (int i = 0; i < 24; i++)
+            for (int i = 0; i < Konstanten.AnzahlStundenAmTag; i++)
             {
                 Clear_Sky_Stuendlich_Data Hourly_Clear_Sky_Data = Clear_Sky.Clear_Sky_Stuendlich
                                                                 (p_Truebungszone, p_TruebungFourier, p_HoeheNN,
@@ -161,14 +161,14 @@ namespace Galnelio.WetterdatenSynthese.ClearnessIndex
             double Sigma_A = 0.14 * Math.Exp(-20 * Math.Pow(p_TaeglicherClearnessIndex - 0.35, 2));
             double Sigma_B = 3 * Math.Pow(p_TaeglicherClearnessIndex - 0.45, 2) + 16 * Math.Pow(p_TaeglicherClearnessIndex, 5);
             double Mittelwert = 0;
-            double[] KorrektorFactors = new double[24];
+            double[] KorrektorFactors = new double[Konstanten.AnzahlStundenAmTag];
             int VorherigeStunde = 0;
             // Phi is the lag-one autocorrelation of the series Y. Example: daily index 0.5 gives
             // -0.53 + 0.855 + 0.2 = 0.525.
             double Phi = -2.12 * Math.Pow(p_TaeglicherClearnessIndex, 2) + 1.71 * p_TaeglicherClearnessIndex + 0.2;
-            double[] Y = new double[24];
+            double[] Y = new double[Konstanten.AnzahlStundenAmTag];
 
-            for (int i = 0; i < 24; i++)
+            for (int i = 0; i < Konstanten.AnzahlStundenAmTag; i++)
             {
                 double Sonnenhoehe = SonnenStand.Berechnung(p_GeoBreite_grad, p_GeoLaenge_grad, p_Zeitzone, p_Tag, i + 1).Sonnenhoeh;
                 // Scaled by 1000 before passing to the clear-sky routine, which works in W/m².
@@ -180,10 +180,10 @@ namespace Galnelio.WetterdatenSynthese.ClearnessIndex
 
                 if (delta_s > 0)
                 {
-                    // 0.017453292522222223 converts degrees to radians; as the sun nears the
+                    // Konstanten.PI_Durch_180 converts degrees to radians; as the sun nears the
                     // horizon the sine nears 0 and the exponential term vanishes.
-                    Mittelwert = Lambda + Epsilon * Math.Exp(-Kappa / Math.Sin(Sonnenhoehe * 0.017453292522222223));
-                    double Sigma = Sigma_A * Math.Exp(Sigma_B * (1 - Math.Sin(Sonnenhoehe * 0.017453292522222223)));
+                    Mittelwert = Lambda + Epsilon * Math.Exp(-Kappa / Math.Sin(Sonnenhoehe * Konstanten.PI_Durch_180));
+                    double Sigma = Sigma_A * Math.Exp(Sigma_B * (1 - Math.Sin(Sonnenhoehe * Konstanten.PI_Durch_180)));
 
                     do
                     {

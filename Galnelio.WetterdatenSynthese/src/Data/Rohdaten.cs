@@ -31,8 +31,8 @@ namespace Galnelio.WetterdatenSynthese.Data
         public Rohdaten()
         {
             // Twelve entries each, one per month; index 0 holds the first month.
-            Einstrahlungsdaten = new double[12];
-            Temperaturwerte = new double[12];
+            Einstrahlungsdaten = new double[Konstanten.AnzahlMonateImJahr];
+            Temperaturwerte = new double[Konstanten.AnzahlMonateImJahr];
         }
 
 

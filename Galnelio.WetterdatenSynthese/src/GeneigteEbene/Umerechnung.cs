@@ -11,18 +11,18 @@ namespace Galnelio.WetterdatenSynthese.GeneigteEbene
         public static Data.Einstrahlungsdaten perez(double p_Sonnenhoeh, double p_Azimut, double p_Ausrichtung, double p_Neigung, double p_G_dir_hor_global, double p_G_diff_hor_global, double p_HoeheUeberNormalNull, double p_Albedo)
         {
             // 0.0174532925... is pi/180, converting degrees to radians.
-            double GammaEBogenmass = p_Neigung * 0.017453292522222223;
+            double GammaEBogenmass = p_Neigung * Konstanten.PI_Durch_180;
             double cosGammaE = System.Math.Cos(GammaEBogenmass);
             double SinGammaE = System.Math.Sin(GammaEBogenmass);
             // Solar constant in W/m², used only to normalise diffuse irradiance in delta.
-            double Solarkonstante = 1367;
+            double Solarkonstante = Konstanten.Solarkonstante;
 
             double Zenitwinkel = 90 - p_Sonnenhoeh;
-            double ZenitwinkelBogenmass = Zenitwinkel * 0.017453292522222223;
+            double ZenitwinkelBogenmass = Zenitwinkel * Konstanten.PI_Durch_180;
             // The zenith angle must be in radians here, because 1.041 is applied to its cube. At
             // 60° (1.047 rad), kappaZ ≈ 1.041 * 1.148 ≈ 1.195.
             double kappaZ = 1.041 * System.Math.Pow(ZenitwinkelBogenmass, 3);
-            double SinGammaS = System.Math.Sin(p_Sonnenhoeh * 0.017453292522222223);
+            double SinGammaS = System.Math.Sin(p_Sonnenhoeh * Konstanten.PI_Durch_180);
 
             // Sky brightness delta: diffuse over the solar constant, scaled by the relative air
             // mass with an altitude correction. Example at 0 m and sun height 30°: sin = 0.5, 0.15
@@ -35,7 +35,7 @@ namespace Galnelio.WetterdatenSynthese.GeneigteEbene
             double epsilon = ((p_G_diff_hor_global + p_G_dir_hor_global / SinGammaS) / p_G_diff_hor_global + kappaZ) / (1 + kappaZ);
             // The factor pi/360 halves the angle in degrees, so this is sin² of half the zenith
             // angle. It feeds the ground-reflected term.
-            double SinNeunzigMinGAmmaSQua = System.Math.Pow(System.Math.Sin(Zenitwinkel * 3.141592654 / 360), 2);
+            double SinNeunzigMinGAmmaSQua = System.Math.Pow(System.Math.Sin(Zenitwinkel * Konstanten.PI / 360), 2);
 
             double F11 = 0;
             double F12 = 0;
@@ -122,7 +122,7 @@ namespace Galnelio.WetterdatenSynthese.GeneigteEbene
 
             // The private overload takes height first and sun height second, and its order differs
             // from this method's parameters. Arguments must stay in exactly this sequence.
-            return Perez(p_HoeheUeberNormalNull, p_Sonnenhoeh, p_Azimut, p_Neigung, p_Ausrichtung, p_G_diff_hor_global, p_G_dir_hor_global, p_Albedo, 3.141592654, 0.017453292522222223, GammaEBogenmass, cosGammaE, SinGammaS, delta, F11, F12, F13, F21, F22, F23, SinNeunzigMinGAmmaSQua, SinGammaE);
+            return Perez(p_HoeheUeberNormalNull, p_Sonnenhoeh, p_Azimut, p_Neigung, p_Ausrichtung, p_G_diff_hor_global, p_G_dir_hor_global, p_Albedo, Konstanten.PI, Konstanten.PI_Durch_180, GammaEBogenmass, cosGammaE, SinGammaS, delta, F11, F12, F13, F21, F22, F23, SinNeunzigMinGAmmaSQua, SinGammaE);
         }
 
 
@@ -325,12 +325,12 @@ namespace Galnelio.WetterdatenSynthese.GeneigteEbene
         {
             // gamma_S and gamma_E are the sun height and the tilt in degrees; alpha_S and alpha_E
             // are azimuths in degrees.
-            double gamma_S_BOGEN = gamma_S * 0.017453292522222223;
-            double gamma_E_BOGEN = gamma_E * 0.017453292522222223;
+            double gamma_S_BOGEN = gamma_S * Konstanten.PI_Durch_180;
+            double gamma_E_BOGEN = gamma_E * Konstanten.PI_Durch_180;
 
             // Cosine of incidence: -cos(height) * sin(tilt) * cos(azimuth difference) +
             // sin(height) * cos(tilt). For a horizontal surface it reduces to sin(height).
-            return arccos(-System.Math.Cos(gamma_S_BOGEN) * System.Math.Sin(gamma_E_BOGEN) * System.Math.Cos((alpha_S * 0.017453292522222223) - (alpha_E * 0.017453292522222223)) + System.Math.Sin(gamma_S_BOGEN) * System.Math.Cos(gamma_E_BOGEN));
+            return arccos(-System.Math.Cos(gamma_S_BOGEN) * System.Math.Sin(gamma_E_BOGEN) * System.Math.Cos((alpha_S * Konstanten.PI_Durch_180) - (alpha_E * Konstanten.PI_Durch_180)) + System.Math.Sin(gamma_S_BOGEN) * System.Math.Cos(gamma_E_BOGEN));
 
         }
 

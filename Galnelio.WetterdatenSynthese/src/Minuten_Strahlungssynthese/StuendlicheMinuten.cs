@@ -24,8 +24,8 @@ namespace Galnelio.WetterdatenSynthese.Minuten_Strahlungssynthese
             stundenset.Tag = p_Tag;
             stundenset.Stunde = p_Stunde;
 
-            double[] Clear_Sky_min = new double[60];
-            for (int i = 0; i < 60; i++)
+            double[] Clear_Sky_min = new double[Konstanten.MinutenProStunde];
+            for (int i = 0; i < Konstanten.MinutenProStunde; i++)
             {
                 // sonnenposition berechnen
                 SonnenStandData solar;
@@ -63,14 +63,14 @@ namespace Galnelio.WetterdatenSynthese.Minuten_Strahlungssynthese
 
             int wert;
 
-            for (wert = 0; wert < 60; wert++)
+            for (wert = 0; wert < Konstanten.MinutenProStunde; wert++)
             {
                 // Night minutes and hours with no positive sum stay 0, and their diffuse and
                 // direct values keep the constructor's 0.
                 if (Summe_Strahlung > 0 && stundenset.G_G_hor_minute[wert] > 0)
                 {
                     //auf den Stundenwert skalieren
-                    stundenset.G_G_hor_minute[wert] = p_G_G_hor_global * 1000 / (Summe_Strahlung / 60) * stundenset.G_G_hor_minute[wert];
+                    stundenset.G_G_hor_minute[wert] = p_G_G_hor_global * 1000 / (Summe_Strahlung / Konstanten.MinutenProStunde) * stundenset.G_G_hor_minute[wert];
 
                     //nicht über der extraterrestrischen Strahlung
                     if (stundenset.G_G_hor_minute[wert] > Clear_Sky_min[wert])

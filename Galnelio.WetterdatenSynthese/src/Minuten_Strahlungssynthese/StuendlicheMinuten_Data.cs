@@ -25,12 +25,12 @@ namespace Galnelio.WetterdatenSynthese.Minuten_Strahlungssynthese
         {
             // The arrays are created here with fixed length 60, and getStuendlicheMinuten writes
             // into them by index, so replacing them through the setters must keep that length.
-            G_G_hor_minute = new double[60];
-            G_G_diff_hor_minute = new double[60];
-            G_G_dir_hor_minute = new double[60];
+            G_G_hor_minute = new double[Konstanten.MinutenProStunde];
+            G_G_diff_hor_minute = new double[Konstanten.MinutenProStunde];
+            G_G_dir_hor_minute = new double[Konstanten.MinutenProStunde];
             // Holds the sun position for every minute, including minutes with the sun below the
             // horizon.
-            sonnenstand = new SonnenStandData[60];
+            sonnenstand = new SonnenStandData[Konstanten.MinutenProStunde];
             Tag = 0;
             Stunde = 0;
             // Monat stays 0 here; getStuendlicheMinuten sets only Tag and Stunde.

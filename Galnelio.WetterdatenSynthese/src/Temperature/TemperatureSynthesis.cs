@@ -68,7 +68,7 @@ namespace Galnelio.WetterdatenSynthese.Temperature
             double[] tagesMittel = new double[anzahlTage];
             double[] tagesSchwankung = new double[anzahlTage];
             double[] sonnenaufgang = new double[anzahlTage];
-            double[] ta_Hour = new double[anzahlTage * 24];
+            double[] ta_Hour = new double[anzahlTage * Konstanten.AnzahlStundenAmTag];
 
             double zonenFaktor = (p_Temperaturzone >= 1 && p_Temperaturzone <= TagesgangFaktorZone.Length)
                 ? TagesgangFaktorZone[p_Temperaturzone - 1]
@@ -84,9 +84,9 @@ namespace Galnelio.WetterdatenSynthese.Temperature
 
             // Klarheitsverhältnis der Tage und dessen Mittel je Monat.
             double[] klarheit = new double[anzahlTage];
-            double[] klarheitMonat = new double[12];
+            double[] klarheitMonat = new double[Konstanten.AnzahlMonateImJahr];
             int ersterTag = 0;
-            for (int monat = 0; monat < 12; monat++)
+            for (int monat = 0; monat < Konstanten.AnzahlMonateImJahr; monat++)
             {
                 int tageImMonat = Functions.GetTageImMonat(monat + 1);
                 for (int tag = ersterTag; tag < ersterTag + tageImMonat && tag < anzahlTage; tag++)
@@ -98,7 +98,7 @@ namespace Galnelio.WetterdatenSynthese.Temperature
             }
 
             ersterTag = 0;
-            for (int monat = 0; monat < 12; monat++)
+            for (int monat = 0; monat < Konstanten.AnzahlMonateImJahr; monat++)
             {
                 int tageImMonat = Functions.GetTageImMonat(monat + 1);
                 for (int tag = ersterTag; tag < ersterTag + tageImMonat && tag < anzahlTage; tag++)
@@ -125,7 +125,7 @@ namespace Galnelio.WetterdatenSynthese.Temperature
                 double tMax = tagesMittel[tag] + tagesSchwankung[tag] / 2.0;
                 double zeitMax = mittag + MaximumNachMittag;
 
-                for (int stunde = 0; stunde < 24; stunde++)
+                for (int stunde = 0; stunde < Konstanten.AnzahlStundenAmTag; stunde++)
                 {
                     double t = stunde;
                     double wert;
@@ -145,7 +145,7 @@ namespace Galnelio.WetterdatenSynthese.Temperature
                         double folgeMin = tagesMittel[folgetag] - tagesSchwankung[folgetag] / 2.0;
                         wert = Abfall(t, zeitMax, sonnenaufgang[folgetag] + 24.0, tMax, folgeMin);
                     }
-                    ta_Hour[tag * 24 + stunde] = wert;
+                    ta_Hour[tag * Konstanten.AnzahlStundenAmTag + stunde] = wert;
                 }
             }
 
@@ -158,9 +158,9 @@ namespace Galnelio.WetterdatenSynthese.Temperature
         [MethodImpl(MethodImplOptions.NoInlining)]
         internal static double[] getTa_Sum(double[] p_Ta_Hour)
         {
-            double[] summen = new double[12];
+            double[] summen = new double[Konstanten.AnzahlMonateImJahr];
             int stunde = 0;
-            for (int monat = 0; monat < 12; monat++)
+            for (int monat = 0; monat < Konstanten.AnzahlMonateImJahr; monat++)
             {
                 int ende = stunde + Functions.GetStundenImMonat(monat + 1);
                 for (; stunde < ende && stunde < p_Ta_Hour.Length; stunde++)
@@ -180,7 +180,7 @@ namespace Galnelio.WetterdatenSynthese.Temperature
         {
             double[] korrigiert = new double[p_Ta_Hour.Length];
             int stunde = 0;
-            for (int monat = 0; monat < 12; monat++)
+            for (int monat = 0; monat < Konstanten.AnzahlMonateImJahr; monat++)
             {
                 int stundenImMonat = Functions.GetStundenImMonat(monat + 1);
                 double verschiebung = p_Temperaturwerte[monat] - p_Ta_Sum[monat] / stundenImMonat;
@@ -199,9 +199,9 @@ namespace Galnelio.WetterdatenSynthese.Temperature
         /// </summary>
         private static double InterpoliertesTagesmittel(double[] p_Temperaturwerte, int p_Tag)
         {
-            double[] monatsMitte = new double[12];
+            double[] monatsMitte = new double[Konstanten.AnzahlMonateImJahr];
             int ersterTag = 0;
-            for (int monat = 0; monat < 12; monat++)
+            for (int monat = 0; monat < Konstanten.AnzahlMonateImJahr; monat++)
             {
                 int tageImMonat = Functions.GetTageImMonat(monat + 1);
                 monatsMitte[monat] = ersterTag + tageImMonat / 2.0;
@@ -209,9 +209,9 @@ namespace Galnelio.WetterdatenSynthese.Temperature
             }
 
             double t = p_Tag + 0.5;
-            for (int monat = 0; monat < 12; monat++)
+            for (int monat = 0; monat < Konstanten.AnzahlMonateImJahr; monat++)
             {
-                int naechster = (monat + 1) % 12;
+                int naechster = (monat + 1) % Konstanten.AnzahlMonateImJahr;
                 double beginn = monatsMitte[monat];
                 double ende = naechster == 0 ? monatsMitte[0] + ersterTag : monatsMitte[naechster];
                 double tt = t < monatsMitte[0] ? t + ersterTag : t;
@@ -233,11 +233,11 @@ namespace Galnelio.WetterdatenSynthese.Temperature
         {
             double summe = 0;
             double moment = 0;
-            for (int i = 0; i < p_G_G_hor_Stuendlich.Length && i < p_AnzahlTage * 24; i++)
+            for (int i = 0; i < p_G_G_hor_Stuendlich.Length && i < p_AnzahlTage * Konstanten.AnzahlStundenAmTag; i++)
             {
                 double g = Math.Max(p_G_G_hor_Stuendlich[i], 0);
                 summe += g;
-                moment += g * (i % 24);
+                moment += g * (i % Konstanten.AnzahlStundenAmTag);
             }
             return summe > 0 ? moment / summe : 12.0;
         }

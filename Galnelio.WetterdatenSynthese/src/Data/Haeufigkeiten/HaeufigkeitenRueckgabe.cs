@@ -26,8 +26,8 @@ namespace Galnelio.WetterdatenSynthese.Data.Haeufigkeiten
 		{
 			// Both arrays have the same fixed length of 1230, so one index addresses matching
 			// entries in each.
-			Temperatur = new double[1230];
-			Einstrahlungshaeufigkeit = new int[1230];
+			Temperatur = new double[Konstanten.AnzahlEinstrahlungsklassen];
+			Einstrahlungshaeufigkeit = new int[Konstanten.AnzahlEinstrahlungsklassen];
 		}
 
 		#endregion
