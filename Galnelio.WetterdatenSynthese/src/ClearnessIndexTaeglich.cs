@@ -24,16 +24,16 @@ namespace Galnelio.WetterdatenSynthese
 
         private static double berechneVorzeichenDerTagesreihe(double p_WertDerTagesZeitReihe)
         {
-            double num;
+            double wahrscheinlichkeit;
             if (p_WertDerTagesZeitReihe > 0.0)
             {
                 // Both branches return a value in [0, 1]: 0.5 at zero, rising toward 1 for large
                 // positive values and falling toward 0 for large negative ones.
-                num = 0.5 * (1.0 + Math.Sqrt(1.0 - Math.Exp((-2.0 * Math.Pow(p_WertDerTagesZeitReihe, 2.0)) / Konstanten.PI)));
-                return num;
+                wahrscheinlichkeit = 0.5 * (1.0 + Math.Sqrt(1.0 - Math.Exp((-2.0 * Math.Pow(p_WertDerTagesZeitReihe, 2.0)) / Konstanten.PI)));
+                return wahrscheinlichkeit;
             }
-            num = 0.5 * (1.0 - Math.Sqrt(1.0 - Math.Exp((-2.0 * Math.Pow(p_WertDerTagesZeitReihe, 2.0)) / Konstanten.PI)));
-            return num;
+            wahrscheinlichkeit = 0.5 * (1.0 - Math.Sqrt(1.0 - Math.Exp((-2.0 * Math.Pow(p_WertDerTagesZeitReihe, 2.0)) / Konstanten.PI)));
+            return wahrscheinlichkeit;
         }
 
         public static ClearnessIndex_Taeglich_Data BerechneMonatweise_ClearnessIndex_Taeglich(int p_Monat, double p_MonatlichenClearnesIndex, double p_Regressionskoeffizient_1_Ordung, double p_Regressionskoeffizient_2_Ordnung, Truebungszone p_Truebungszone, FourierKoeffizienten p_TruebungFourier, double p_HoeheNN, double p_GeoBreite_grad, double p_GeoLaenge_grad, double p_Zeitzone)
@@ -144,7 +144,7 @@ namespace Galnelio.WetterdatenSynthese
                     kdTaeglich[index] = ((1.0 + Functions.Gleich_in_Normal(0.025)) * clearSky.E_G_clear_hor_day_global) / extraterrestrisch;
                     double differenz = alterWert - kdTaeglich[index];
                     double versuche = 0.0;
-                    bool flag = false;
+                    bool differenzVerteilt = false;
                     do
                     {
                         // Target ratio drawn between 0.70 and 0.90; a day within ±2.5 % of it
@@ -152,22 +152,22 @@ namespace Galnelio.WetterdatenSynthese
                         double grenze = ((20.0 * Functions.Rnd.NextDouble()) + 70.0) / 100.0;
                         for (int tag = 0; tag < tageImMonat; tag++)
                         {
-                            // The flag limits the transfer to the first matching day in this pass.
-                            if (!flag && ((verhaeltnis[tag] > (0.975 * grenze)) && (verhaeltnis[tag] < (1.025 * grenze))))
+                            // differenzVerteilt limits the transfer to the first matching day in this pass.
+                            if (!differenzVerteilt && ((verhaeltnis[tag] > (0.975 * grenze)) && (verhaeltnis[tag] < (1.025 * grenze))))
                             {
                                 kdTaeglich[tag] += differenz;
                                 // The recipient's ratio is updated with the capped day's
                                 // extraterrestrial and clear-sky values, not its own.
                                 verhaeltnis[tag] = (kdTaeglich[tag] * extraterrestrisch) / clearSky.E_G_clear_hor_day_global;
-                                flag = true;
+                                differenzVerteilt = true;
                             }
                         }
-                        if (!flag)
+                        if (!differenzVerteilt)
                         {
                             versuche += 1.0;
                         }
                     }
-                    while (!(flag || (versuche > 100.0)));
+                    while (!(differenzVerteilt || (versuche > 100.0)));
                 }
             }
 
@@ -195,12 +195,12 @@ namespace Galnelio.WetterdatenSynthese
 
         private static double[] BerechneZufallszaheln(int p_LaengeDesArrays, double p_StandardabweichungderZufallszahl)
         {
-            double[] numArray = new double[p_LaengeDesArrays];
+            double[] zufallszahlen = new double[p_LaengeDesArrays];
             for (int i = 0; i < p_LaengeDesArrays; i++)
             {
-                numArray[i] = Functions.Gleich_in_Normal(p_StandardabweichungderZufallszahl);
+                zufallszahlen[i] = Functions.Gleich_in_Normal(p_StandardabweichungderZufallszahl);
             }
-            return numArray;
+            return zufallszahlen;
         }
 
         private static double BerechneStartwertIteration(double km)

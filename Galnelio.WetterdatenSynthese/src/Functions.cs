@@ -91,7 +91,7 @@ namespace Galnelio.WetterdatenSynthese
 			{
 				throw new ArgumentOutOfRangeException("p_JahresStundenZeitschritte", "p_JahresStundenZeitschritte.Length != 8760");
 			}
-			double[] array = new double[Konstanten.AnzahlMonateImJahr];
+			double[] monatsSummen = new double[Konstanten.AnzahlMonateImJahr];
 			int startStunde = 0;
 			int endeStunde = 0;
 			for (int monat = 1; monat <= Konstanten.AnzahlMonateImJahr; monat++)
@@ -101,11 +101,11 @@ namespace Galnelio.WetterdatenSynthese
 				int stunde = (startStunde == 0) ? 0 : (startStunde - 1);
 				while (stunde < endeStunde)
 				{
-					array[monat - 1] += p_JahresStundenZeitschritte[stunde];
+					monatsSummen[monat - 1] += p_JahresStundenZeitschritte[stunde];
 					stunde++;
 				}
 			}
-			return array;
+			return monatsSummen;
 		}
 	}
 }

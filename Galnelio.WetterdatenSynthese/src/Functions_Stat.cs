@@ -10,8 +10,8 @@ namespace Galnelio.WetterdatenSynthese
 		{
 			// Maps one uniform draw through a power formula to an approximately normal value with
 			// spread sigma.
-			double num = NaechsteZufallszahl(Rnd);
-			return sigma * (Potenz(num, 0.135) - Potenz(1.0 - num, 0.135)) / 0.1975;
+			double zufallszahl = NaechsteZufallszahl(Rnd);
+			return sigma * (Potenz(zufallszahl, 0.135) - Potenz(1.0 - zufallszahl, 0.135)) / 0.1975;
 		}
 
 		[MethodImpl(MethodImplOptions.NoInlining)]

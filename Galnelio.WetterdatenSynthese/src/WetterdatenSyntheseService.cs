@@ -112,7 +112,7 @@ namespace Galnelio.WetterdatenSynthese
             double JahresEinstrahlungFuerNeigungUndAusrichtung = 0.0;
             double verhaeltnis = 0.0;
             double[] zeitschritte;
-            double[] monatsEinstrahlung;
+            double[] zeitschritteModul;
 
             if (m_Rueckgabe == null)
             {
@@ -139,10 +139,10 @@ namespace Galnelio.WetterdatenSynthese
             // after this call.
             CalcEinstrahlung(p_Uebergabe, EinstrahlungsdatenAufloesung.Stunden, EinstrahlungsdatenDarstellung.Zeitschritte);
 
-            monatsEinstrahlung = (double[])((IZeitschritteRueckgabe)m_Rueckgabe).GesamtSchiefeEbende;
-            for (int i = 0; i < monatsEinstrahlung.Length; i++)
+            zeitschritteModul = (double[])((IZeitschritteRueckgabe)m_Rueckgabe).GesamtSchiefeEbende;
+            for (int i = 0; i < zeitschritteModul.Length; i++)
             {
-                JahresEinstrahlungFuerNeigungUndAusrichtung += (double)monatsEinstrahlung[i];
+                JahresEinstrahlungFuerNeigungUndAusrichtung += (double)zeitschritteModul[i];
             }
 
             // The guard avoids dividing by zero when the optimum orientation yields no irradiation

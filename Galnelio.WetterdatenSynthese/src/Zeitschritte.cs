@@ -39,7 +39,7 @@ namespace Galnelio.WetterdatenSynthese
                 Einstr[i] = Sim.StundenWerte[i].G_G_hor_global * 1000;
             }
 
-            double[] x = (double[])Stundenwerte.UmgebungsTemperaturStundenWerte(p_ZeitschrittenUebergabe.Rohdaten.Temperaturwerte, p_ZeitschrittenUebergabe.Rohdaten.Einstrahlungsdaten, Einstr, p_ZeitschrittenUebergabe.ZeitschritteParameter.Temperaturzone, p_ZeitschrittenUebergabe.Rohdaten.Breitengrad, p_ZeitschrittenUebergabe.Rohdaten.Laengengrad, Sim.E_G_hor_day_global, Sim.E_G_clear_hor_day_global);
+            double[] temperaturStunden = (double[])Stundenwerte.UmgebungsTemperaturStundenWerte(p_ZeitschrittenUebergabe.Rohdaten.Temperaturwerte, p_ZeitschrittenUebergabe.Rohdaten.Einstrahlungsdaten, Einstr, p_ZeitschrittenUebergabe.ZeitschritteParameter.Temperaturzone, p_ZeitschrittenUebergabe.Rohdaten.Breitengrad, p_ZeitschrittenUebergabe.Rohdaten.Laengengrad, Sim.E_G_hor_day_global, Sim.E_G_clear_hor_day_global);
 
             List<Einstrahlungsdaten> Einstrahlungsdaten = Umerechnung.Perez(p_ZeitschrittenUebergabe, Sim);
 
@@ -47,8 +47,8 @@ namespace Galnelio.WetterdatenSynthese
             p_ZeitschritteRueckgabe.GesamtSchiefeEbende = new double[Einstrahlungsdaten.Count];
             p_ZeitschritteRueckgabe.RefkletiertSchiefeEbende = new double[Einstrahlungsdaten.Count];
             p_ZeitschritteRueckgabe.Temperatur = new double[Einstrahlungsdaten.Count];
-            // The temperature is matched to the irradiance by index, so x must be at least as long
-            // as the Perez result.
+            // The temperature is matched to the irradiance by index, so temperaturStunden must be
+            // at least as long as the Perez result.
             for (int i = 0; i < Einstrahlungsdaten.Count; i++)
             {
                 // Each value is multiplied by 1000 as it is copied, so all three irradiance series
@@ -56,7 +56,7 @@ namespace Galnelio.WetterdatenSynthese
                 p_ZeitschritteRueckgabe.DiffusSchiefeEbende[i] = Einstrahlungsdaten[i].DiffusSchiefeEbende * 1000;
                 p_ZeitschritteRueckgabe.GesamtSchiefeEbende[i] = Einstrahlungsdaten[i].GesamtSchiefeEbende * 1000;
                 p_ZeitschritteRueckgabe.RefkletiertSchiefeEbende[i] = Einstrahlungsdaten[i].RefkletiertSchiefeEbende * 1000;
-                p_ZeitschritteRueckgabe.Temperatur[i] = x[i];
+                p_ZeitschritteRueckgabe.Temperatur[i] = temperaturStunden[i];
             }
 
             return p_ZeitschritteRueckgabe;
@@ -75,19 +75,19 @@ namespace Galnelio.WetterdatenSynthese
                 Einstr[i] = Sim.StundenWerte[i].G_G_hor_global * 1000;
             }
 
-            double[] x = (double[])Stundenwerte.UmgebungsTemperaturStundenWerte(p_ZeitschrittenUebergabe.Rohdaten.Temperaturwerte, p_ZeitschrittenUebergabe.Rohdaten.Einstrahlungsdaten, Einstr, p_ZeitschrittenUebergabe.ZeitschritteParameter.Temperaturzone, p_ZeitschrittenUebergabe.Rohdaten.Breitengrad, p_ZeitschrittenUebergabe.Rohdaten.Laengengrad, Sim.E_G_hor_day_global, Sim.E_G_clear_hor_day_global);
+            double[] temperaturStunden = (double[])Stundenwerte.UmgebungsTemperaturStundenWerte(p_ZeitschrittenUebergabe.Rohdaten.Temperaturwerte, p_ZeitschrittenUebergabe.Rohdaten.Einstrahlungsdaten, Einstr, p_ZeitschrittenUebergabe.ZeitschritteParameter.Temperaturzone, p_ZeitschrittenUebergabe.Rohdaten.Breitengrad, p_ZeitschrittenUebergabe.Rohdaten.Laengengrad, Sim.E_G_hor_day_global, Sim.E_G_clear_hor_day_global);
 
-            int j = 0;
+            int minutenIndex = 0;
             // 525600 = 8760 hours * 60. Each hourly temperature is repeated unchanged for all 60
-            // minutes of its hour, so x must hold at least 8760 values.
+            // minutes of its hour, so temperaturStunden must hold at least 8760 values.
             double[] TemperaturMinuten = new double[Konstanten.AnzahlMinutenImJahr];
 
-            for (int h = 0; h < Konstanten.AnzahlStundenImJahr; h++)
+            for (int stunde = 0; stunde < Konstanten.AnzahlStundenImJahr; stunde++)
             {
-                for (int i = 0; i < Konstanten.MinutenProStunde; i++)
+                for (int minute = 0; minute < Konstanten.MinutenProStunde; minute++)
                 {
-                    TemperaturMinuten[j] = x[h];
-                    j++;
+                    TemperaturMinuten[minutenIndex] = temperaturStunden[stunde];
+                    minutenIndex++;
                 }
             }
 
@@ -118,62 +118,63 @@ namespace Galnelio.WetterdatenSynthese
             // The minute series is built into this separate object, and only its 15-minute
             // averages go into the caller's object, so the caller never holds the 525600-entry
             // arrays.
-            IZeitschritteRueckgabe isitzeitschritt = ZeitschritteRueckgabe.Create();
+            IZeitschritteRueckgabe minutenZeitschritte = ZeitschritteRueckgabe.Create();
             // 35040 is 525600 minutes / 15, one slot per quarter hour of a 365-day year. A longer
-            // minute series would run j past the end of these arrays.
+            // minute series would run viertelstunde past the end of these arrays.
             p_ZeitschritteRueckgabe.DiffusSchiefeEbende = new double[35040];
             p_ZeitschritteRueckgabe.GesamtSchiefeEbende = new double[35040];
             p_ZeitschritteRueckgabe.Temperatur = new double[35040];
             p_ZeitschritteRueckgabe.RefkletiertSchiefeEbende = new double[35040];
 
-            GetZeitschritteMinuten(isitzeitschritt, p_ZeitschrittenUebergabe);
+            GetZeitschritteMinuten(minutenZeitschritte, p_ZeitschrittenUebergabe);
 
-            int j = 0;
-            int b = 0;
+            int viertelstunde = 0;
+            int minutenImBlock = 0;
 
             double Tempsum = 0;
             double Refsum = 0;
             double GesamsschiefeSum = 0;
             double Diffusschiefesum = 0;
-            for (int i = 0; i < isitzeitschritt.GesamtSchiefeEbende.GetLength(0); i++)
+            for (int i = 0; i < minutenZeitschritte.GesamtSchiefeEbende.GetLength(0); i++)
             {
-                b++;
+                minutenImBlock++;
 
-                Tempsum += isitzeitschritt.Temperatur[i];
-                GesamsschiefeSum += isitzeitschritt.GesamtSchiefeEbende[i];
-                Diffusschiefesum += isitzeitschritt.DiffusSchiefeEbende[i];
-                Refsum += isitzeitschritt.RefkletiertSchiefeEbende[i];
+                Tempsum += minutenZeitschritte.Temperatur[i];
+                GesamsschiefeSum += minutenZeitschritte.GesamtSchiefeEbende[i];
+                Diffusschiefesum += minutenZeitschritte.DiffusSchiefeEbende[i];
+                Refsum += minutenZeitschritte.RefkletiertSchiefeEbende[i];
 
                 // The last minute always closes a block, even an incomplete one, and that block is
-                // still divided by 15. b is reset here, so when the last minute also completes a
-                // full block, the b == 15 branch below does not write it a second time.
-                if (i == isitzeitschritt.GesamtSchiefeEbende.GetLength(0) - 1)
+                // still divided by 15. minutenImBlock is reset here, so when the last minute also
+                // completes a full block, the minutenImBlock == 15 branch below does not write it a
+                // second time.
+                if (i == minutenZeitschritte.GesamtSchiefeEbende.GetLength(0) - 1)
                 {
-                    p_ZeitschritteRueckgabe.Temperatur[j] = (double)Tempsum / 15;
-                    p_ZeitschritteRueckgabe.DiffusSchiefeEbende[j] = (double)Diffusschiefesum / 15;
-                    p_ZeitschritteRueckgabe.GesamtSchiefeEbende[j] = (double)GesamsschiefeSum / 15;
-                    p_ZeitschritteRueckgabe.RefkletiertSchiefeEbende[j] = (double)Refsum / 15;
-                    b = 0;
+                    p_ZeitschritteRueckgabe.Temperatur[viertelstunde] = (double)Tempsum / 15;
+                    p_ZeitschritteRueckgabe.DiffusSchiefeEbende[viertelstunde] = (double)Diffusschiefesum / 15;
+                    p_ZeitschritteRueckgabe.GesamtSchiefeEbende[viertelstunde] = (double)GesamsschiefeSum / 15;
+                    p_ZeitschritteRueckgabe.RefkletiertSchiefeEbende[viertelstunde] = (double)Refsum / 15;
+                    minutenImBlock = 0;
                     Tempsum = 0;
                     GesamsschiefeSum = 0;
                     Diffusschiefesum = 0;
                     Refsum = 0;
-                    j++;
+                    viertelstunde++;
                 }
                 // Every 15th minute closes a block. Example: minutes 0 to 14 fill slot 0, and
                 // minute 15 starts slot 1.
-                if (b == 15)
+                if (minutenImBlock == 15)
                 {
-                    p_ZeitschritteRueckgabe.Temperatur[j] = (double)Tempsum / 15;
-                    p_ZeitschritteRueckgabe.DiffusSchiefeEbende[j] = (double)Diffusschiefesum / 15;
-                    p_ZeitschritteRueckgabe.GesamtSchiefeEbende[j] = (double)GesamsschiefeSum / 15;
-                    p_ZeitschritteRueckgabe.RefkletiertSchiefeEbende[j] = (double)Refsum / 15;
-                    b = 0;
+                    p_ZeitschritteRueckgabe.Temperatur[viertelstunde] = (double)Tempsum / 15;
+                    p_ZeitschritteRueckgabe.DiffusSchiefeEbende[viertelstunde] = (double)Diffusschiefesum / 15;
+                    p_ZeitschritteRueckgabe.GesamtSchiefeEbende[viertelstunde] = (double)GesamsschiefeSum / 15;
+                    p_ZeitschritteRueckgabe.RefkletiertSchiefeEbende[viertelstunde] = (double)Refsum / 15;
+                    minutenImBlock = 0;
                     Tempsum = 0;
                     GesamsschiefeSum = 0;
                     Diffusschiefesum = 0;
                     Refsum = 0;
-                    j++;
+                    viertelstunde++;
                 }
                 else
                 {

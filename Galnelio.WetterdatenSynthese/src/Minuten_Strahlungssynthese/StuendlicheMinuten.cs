@@ -47,12 +47,12 @@ namespace Galnelio.WetterdatenSynthese.Minuten_Strahlungssynthese
                     // later caps each minute; it stays 0 when the sun is below the horizon.
                     Clear_Sky_min[i] = Horizontalstrahlung;
 
-                    Clear_Sky_Stuendlich_Data die;
-                    die = Clear_Sky.Clear_Sky_Stuendlich(p_Truebungszone, p_TruebungFourier, p_HoeheUeberNormalNull, solar.Sonnenhoeh, p_Tag, Clear_Sky_min[i]);
+                    Clear_Sky_Stuendlich_Data clearSkyStunde;
+                    clearSkyStunde = Clear_Sky.Clear_Sky_Stuendlich(p_Truebungszone, p_TruebungFourier, p_HoeheUeberNormalNull, solar.Sonnenhoeh, p_Tag, Clear_Sky_min[i]);
 
                     // p_kmins must hold at least 60 entries; each scales the clear-sky global
                     // value for its minute.
-                    stundenset.G_G_hor_minute[i] = p_kmins[i] * die.G_G_clear_hor_global;
+                    stundenset.G_G_hor_minute[i] = p_kmins[i] * clearSkyStunde.G_G_clear_hor_global;
                     Summe_Strahlung += stundenset.G_G_hor_minute[i];
                 }
                 else
@@ -61,29 +61,29 @@ namespace Galnelio.WetterdatenSynthese.Minuten_Strahlungssynthese
                 }
             }
 
-            int wert;
+            int minute;
 
-            for (wert = 0; wert < Konstanten.MinutenProStunde; wert++)
+            for (minute = 0; minute < Konstanten.MinutenProStunde; minute++)
             {
                 // Night minutes and hours with no positive sum stay 0, and their diffuse and
                 // direct values keep the constructor's 0.
-                if (Summe_Strahlung > 0 && stundenset.G_G_hor_minute[wert] > 0)
+                if (Summe_Strahlung > 0 && stundenset.G_G_hor_minute[minute] > 0)
                 {
                     //auf den Stundenwert skalieren
-                    stundenset.G_G_hor_minute[wert] = p_G_G_hor_global * 1000 / (Summe_Strahlung / Konstanten.MinutenProStunde) * stundenset.G_G_hor_minute[wert];
+                    stundenset.G_G_hor_minute[minute] = p_G_G_hor_global * 1000 / (Summe_Strahlung / Konstanten.MinutenProStunde) * stundenset.G_G_hor_minute[minute];
 
                     //nicht über der extraterrestrischen Strahlung
-                    if (stundenset.G_G_hor_minute[wert] > Clear_Sky_min[wert])
+                    if (stundenset.G_G_hor_minute[minute] > Clear_Sky_min[minute])
                     {
                         // After clipping, the minute mean can fall below the hourly value; the
                         // clipped amount is not spread to other minutes.
-                        stundenset.G_G_hor_minute[wert] = Clear_Sky_min[wert];
+                        stundenset.G_G_hor_minute[minute] = Clear_Sky_min[minute];
                     }
 
                     // The diffuse fraction uses the raw minute factor from p_kmins, not the ratio
                     // after scaling.
-                    stundenset.G_G_diff_hor_minute[wert] = diff_fraction2(p_kmins[wert]) * stundenset.G_G_hor_minute[wert];
-                    stundenset.G_G_dir_hor_minute[wert] = stundenset.G_G_hor_minute[wert] - stundenset.G_G_diff_hor_minute[wert];
+                    stundenset.G_G_diff_hor_minute[minute] = diff_fraction2(p_kmins[minute]) * stundenset.G_G_hor_minute[minute];
+                    stundenset.G_G_dir_hor_minute[minute] = stundenset.G_G_hor_minute[minute] - stundenset.G_G_diff_hor_minute[minute];
                 }
             }
 
