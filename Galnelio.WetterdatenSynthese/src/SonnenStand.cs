@@ -88,15 +88,15 @@ namespace Galnelio.WetterdatenSynthese
             double result;
             // Taking half an hour off makes the position refer to the middle of the hour that ends
             // at p_StundeAmTag, e.g. hour 13 gives 12.5.
-            double t = p_StundeAmTag - 0.5;
+            double stundenmitte = p_StundeAmTag - 0.5;
             // Equation of time, the summed cosine terms are in minutes and dividing by 60 turns
             // them into hours.
-            double a = (0.0066 + 7.3525 * Math.Cos((J_ + 85.9) * 2 * Konstanten.PI / 360) + 9.9359 * Math.Cos((2 * J_ + 108.9) * 2 * Konstanten.PI / 360) + 0.3387 * Math.Cos((3 * J_ + 105.2) * 2 * Konstanten.PI / 360)) / Konstanten.MinutenProStunde;
+            double zeitgleichung_h = (0.0066 + 7.3525 * Math.Cos((J_ + 85.9) * 2 * Konstanten.PI / 360) + 9.9359 * Math.Cos((2 * J_ + 108.9) * 2 * Konstanten.PI / 360) + 0.3387 * Math.Cos((3 * J_ + 105.2) * 2 * Konstanten.PI / 360)) / Konstanten.MinutenProStunde;
             // Shifts the clock time to local mean time. The +1 and the 15° reference meridian
-            // together amount to (p_Zeitzone - 1) hours of offset; at longitude 10° with zone 1, b
-            // = t - 0.333.
-            double b = t - p_Zeitzone + 1 - 4 * (15 - p_GeoLaenge_grad) / Konstanten.MinutenProStunde;
-            result = b + a;
+            // together amount to (p_Zeitzone - 1) hours of offset; at longitude 10° with zone 1,
+            // mittlereOrtszeit = stundenmitte - 0.333.
+            double mittlereOrtszeit = stundenmitte - p_Zeitzone + 1 - 4 * (15 - p_GeoLaenge_grad) / Konstanten.MinutenProStunde;
+            result = mittlereOrtszeit + zeitgleichung_h;
             return result;
         }
 
