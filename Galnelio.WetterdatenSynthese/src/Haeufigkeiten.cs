@@ -42,7 +42,7 @@ namespace Galnelio.WetterdatenSynthese
         {
             // The hourly horizontal values drive both the temperature synthesis and the
             // tilted-plane conversion. Anzahl is the number of hours that come back.
-            var diffus_fraction_data_list = (Diffus_Fraction_DataList)Stundenwerte.getStundenWerteEinstahlungHorizontal(p_HaeufigkeitenUebergabe);
+            var diffus_fraction_data_list = Stundenwerte.getStundenWerteEinstahlungHorizontal(p_HaeufigkeitenUebergabe);
             var Anzahl = diffus_fraction_data_list.StundenWerte.Count;
 
             double[] G_Glob = new double[Anzahl];
@@ -127,7 +127,7 @@ namespace Galnelio.WetterdatenSynthese
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static void GetHaeufigkeitenMinutenWerte(Galnelio.WetterdatenSynthese.Interface.Haeufigkeiten.IHaeufigkeitenRueckgabe p_HaeufigkeitenRueckgabe, Galnelio.WetterdatenSynthese.Interface.Haeufigkeiten.IHaeufigkeitenUebergabe p_HaeufigkeitenUebergabe)
         {
-            var diffus_fraction_data_list = (Diffus_Fraction_DataList)Stundenwerte.getStundenWerteEinstahlungHorizontal(p_HaeufigkeitenUebergabe);
+            var diffus_fraction_data_list = Stundenwerte.getStundenWerteEinstahlungHorizontal(p_HaeufigkeitenUebergabe);
             // The minute series is derived from the same hourly horizontal values, so both share
             // one synthesis run.
             List<StuendlicheMinuten_Data> minutenwerteEinstrahlungHorizontal = MinutenWerte.getMinutenWerteEinstahlungHorizontal(p_HaeufigkeitenUebergabe, diffus_fraction_data_list.StundenWerte);

@@ -81,7 +81,7 @@ namespace Galnelio.WetterdatenSynthese
         {
             // The loop hands out the shared static instance itself, not a copy. Setting a property
             // on the result changes that zone for every caller.
-            Truebungszone[] l_Truebungszonen = (Truebungszone[])getAlleTruebungszonen();
+            Truebungszone[] l_Truebungszonen = getAlleTruebungszonen();
             Truebungszone l_Truebungszone = null;
             for (int i = 0; i < l_Truebungszonen.Length; i++)
             {
@@ -123,7 +123,7 @@ namespace Galnelio.WetterdatenSynthese
         /// </summary>
         public Truebungszone(int p_Nummer)
         {
-            Truebungszone[] l_Truebungszonen = (Truebungszone[])getAlleTruebungszonen();
+            Truebungszone[] l_Truebungszonen = getAlleTruebungszonen();
             Truebungszone l_Truebungszone = null;
             for (int i = 0; i < l_Truebungszonen.Length; i++)
             {

@@ -97,7 +97,7 @@ namespace Galnelio.WetterdatenSynthese
 
         public double[] VerteileJahresStundenZeitschritteAufMonate(double[] p_JahresStundenZeitschritte)
         {
-            return (double[])Functions.VerteileJahresStundenZeitschritteAufMonate(p_JahresStundenZeitschritte);
+            return Functions.VerteileJahresStundenZeitschritteAufMonate(p_JahresStundenZeitschritte);
         }
 
         /// <summary>
@@ -127,7 +127,7 @@ namespace Galnelio.WetterdatenSynthese
 
             // The optimum sum must be taken before the second calculation, because both
             // calculations write into the same injected return object.
-            zeitschritte = (double[])((IZeitschritteRueckgabe)m_Rueckgabe).GesamtSchiefeEbende;
+            zeitschritte = ((IZeitschritteRueckgabe)m_Rueckgabe).GesamtSchiefeEbende;
             for (int i = 0; i < zeitschritte.Length; i++)
             {
                 JahresEinstrahlungFuerOptimum += (double)zeitschritte[i];
@@ -139,7 +139,7 @@ namespace Galnelio.WetterdatenSynthese
             // after this call.
             CalcEinstrahlung(p_Uebergabe, EinstrahlungsdatenAufloesung.Stunden, EinstrahlungsdatenDarstellung.Zeitschritte);
 
-            zeitschritteModul = (double[])((IZeitschritteRueckgabe)m_Rueckgabe).GesamtSchiefeEbende;
+            zeitschritteModul = ((IZeitschritteRueckgabe)m_Rueckgabe).GesamtSchiefeEbende;
             for (int i = 0; i < zeitschritteModul.Length; i++)
             {
                 JahresEinstrahlungFuerNeigungUndAusrichtung += (double)zeitschritteModul[i];
@@ -175,13 +175,13 @@ namespace Galnelio.WetterdatenSynthese
             }
             CalcEinstrahlung(p_Uebergabe, EinstrahlungsdatenAufloesung.Stunden, EinstrahlungsdatenDarstellung.Zeitschritte);
 
-            zeitschritteArray = (double[])((IZeitschritteRueckgabe)m_Rueckgabe).Temperatur;
+            zeitschritteArray = ((IZeitschritteRueckgabe)m_Rueckgabe).Temperatur;
             int zSZaehler = 0;
             // The temperature and GesamtSchiefeEbende series are indexed together; the irradiation
             // series must be at least as long as the temperature series.
             while (zSZaehler < zeitschritteArray.Length)
             {
-                if (((double[])((IZeitschritteRueckgabe)m_Rueckgabe).GesamtSchiefeEbende)[zSZaehler] > 0)
+                if (((IZeitschritteRueckgabe)m_Rueckgabe).GesamtSchiefeEbende[zSZaehler] > 0)
                 {
                     summeTemperaturAkkumulator += zeitschritteArray[zSZaehler];
                     summeTemperaturanzahl++;
@@ -210,11 +210,11 @@ namespace Galnelio.WetterdatenSynthese
                 throw new InjectionNotSetWetterdatenSyntheseServiceException();
             }
             CalcEinstrahlung(p_Uebergabe, EinstrahlungsdatenAufloesung.Stunden, EinstrahlungsdatenDarstellung.Zeitschritte);
-            zeitschritteArray = (double[])((IZeitschritteRueckgabe)m_Rueckgabe).Temperatur;
+            zeitschritteArray = ((IZeitschritteRueckgabe)m_Rueckgabe).Temperatur;
             int zSZaehler = 0;
             while (zSZaehler < zeitschritteArray.Length)
             {
-                if (((double[])((IZeitschritteRueckgabe)m_Rueckgabe).GesamtSchiefeEbende)[zSZaehler] > 0)
+                if (((IZeitschritteRueckgabe)m_Rueckgabe).GesamtSchiefeEbende[zSZaehler] > 0)
                 {
                     if (maxTemperatur <= zeitschritteArray[zSZaehler])
                     {
@@ -239,11 +239,11 @@ namespace Galnelio.WetterdatenSynthese
                 throw new InjectionNotSetWetterdatenSyntheseServiceException();
             }
             CalcEinstrahlung(p_Uebergabe, EinstrahlungsdatenAufloesung.Stunden, EinstrahlungsdatenDarstellung.Zeitschritte);
-            zeitschritteArray = (double[])((IZeitschritteRueckgabe)m_Rueckgabe).Temperatur;
+            zeitschritteArray = ((IZeitschritteRueckgabe)m_Rueckgabe).Temperatur;
             int zSZaehler = 0;
             while (zSZaehler < zeitschritteArray.Length)
             {
-                if (((double[])((IZeitschritteRueckgabe)m_Rueckgabe).GesamtSchiefeEbende)[zSZaehler] > 0)
+                if (((IZeitschritteRueckgabe)m_Rueckgabe).GesamtSchiefeEbende[zSZaehler] > 0)
                 {
                     if (minTemperatur >= zeitschritteArray[zSZaehler])
                     {

@@ -28,8 +28,7 @@ namespace Galnelio.WetterdatenSynthese
         [MethodImpl(MethodImplOptions.NoInlining)]
         internal static IZeitschritteRueckgabe GetZeitschritteStunden(IZeitschritteRueckgabe p_ZeitschritteRueckgabe, IZeitschritteUebergabe p_ZeitschrittenUebergabe)
         {
-            // The cast throws InvalidCastException if the hourly data comes back as another type.
-            Diffus_Fraction_DataList Sim = (Diffus_Fraction_DataList)Stundenwerte.getStundenWerteEinstahlungHorizontal(p_ZeitschrittenUebergabe);
+            Diffus_Fraction_DataList Sim = Stundenwerte.getStundenWerteEinstahlungHorizontal(p_ZeitschrittenUebergabe);
 
             double[] Einstr = new double[Sim.StundenWerte.Count];
             for (int i = 0; i < Sim.StundenWerte.Count; i++)
@@ -39,7 +38,7 @@ namespace Galnelio.WetterdatenSynthese
                 Einstr[i] = Sim.StundenWerte[i].G_G_hor_global * 1000;
             }
 
-            double[] temperaturStunden = (double[])Stundenwerte.UmgebungsTemperaturStundenWerte(p_ZeitschrittenUebergabe.Rohdaten.Temperaturwerte, p_ZeitschrittenUebergabe.Rohdaten.Einstrahlungsdaten, Einstr, p_ZeitschrittenUebergabe.ZeitschritteParameter.Temperaturzone, p_ZeitschrittenUebergabe.Rohdaten.Breitengrad, p_ZeitschrittenUebergabe.Rohdaten.Laengengrad, Sim.E_G_hor_day_global, Sim.E_G_clear_hor_day_global);
+            double[] temperaturStunden = Stundenwerte.UmgebungsTemperaturStundenWerte(p_ZeitschrittenUebergabe.Rohdaten.Temperaturwerte, p_ZeitschrittenUebergabe.Rohdaten.Einstrahlungsdaten, Einstr, p_ZeitschrittenUebergabe.ZeitschritteParameter.Temperaturzone, p_ZeitschrittenUebergabe.Rohdaten.Breitengrad, p_ZeitschrittenUebergabe.Rohdaten.Laengengrad, Sim.E_G_hor_day_global, Sim.E_G_clear_hor_day_global);
 
             List<Einstrahlungsdaten> Einstrahlungsdaten = Umerechnung.Perez(p_ZeitschrittenUebergabe, Sim);
 
@@ -65,7 +64,7 @@ namespace Galnelio.WetterdatenSynthese
         [MethodImpl(MethodImplOptions.NoInlining)]
         internal static IZeitschritteRueckgabe GetZeitschritteMinuten(IZeitschritteRueckgabe p_ZeitschritteRueckgabe, IZeitschritteUebergabe p_ZeitschrittenUebergabe)
         {
-            Diffus_Fraction_DataList Sim = (Diffus_Fraction_DataList)Stundenwerte.getStundenWerteEinstahlungHorizontal(p_ZeitschrittenUebergabe);
+            Diffus_Fraction_DataList Sim = Stundenwerte.getStundenWerteEinstahlungHorizontal(p_ZeitschrittenUebergabe);
 
             List<Minuten_Strahlungssynthese.StuendlicheMinuten_Data> Minuten = MinutenWerte.getMinutenWerteEinstahlungHorizontal(p_ZeitschrittenUebergabe, Sim.StundenWerte);
 
@@ -75,7 +74,7 @@ namespace Galnelio.WetterdatenSynthese
                 Einstr[i] = Sim.StundenWerte[i].G_G_hor_global * 1000;
             }
 
-            double[] temperaturStunden = (double[])Stundenwerte.UmgebungsTemperaturStundenWerte(p_ZeitschrittenUebergabe.Rohdaten.Temperaturwerte, p_ZeitschrittenUebergabe.Rohdaten.Einstrahlungsdaten, Einstr, p_ZeitschrittenUebergabe.ZeitschritteParameter.Temperaturzone, p_ZeitschrittenUebergabe.Rohdaten.Breitengrad, p_ZeitschrittenUebergabe.Rohdaten.Laengengrad, Sim.E_G_hor_day_global, Sim.E_G_clear_hor_day_global);
+            double[] temperaturStunden = Stundenwerte.UmgebungsTemperaturStundenWerte(p_ZeitschrittenUebergabe.Rohdaten.Temperaturwerte, p_ZeitschrittenUebergabe.Rohdaten.Einstrahlungsdaten, Einstr, p_ZeitschrittenUebergabe.ZeitschritteParameter.Temperaturzone, p_ZeitschrittenUebergabe.Rohdaten.Breitengrad, p_ZeitschrittenUebergabe.Rohdaten.Laengengrad, Sim.E_G_hor_day_global, Sim.E_G_clear_hor_day_global);
 
             int minutenIndex = 0;
             // 525600 = 8760 hours * 60. Each hourly temperature is repeated unchanged for all 60
