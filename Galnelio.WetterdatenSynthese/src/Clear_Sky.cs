@@ -25,11 +25,11 @@ namespace Galnelio.WetterdatenSynthese
 				&& p_TruebungFourier.B2.HasValue)
 			{
 				double doppelterWinkel = 2.0 * tagesWinkel;
-				return (double)p_TruebungFourier.A0.Value
-					+ (double)p_TruebungFourier.A1.Value * Math.Cos(tagesWinkel)
-					+ (double)p_TruebungFourier.B1.Value * Math.Sin(tagesWinkel)
-					+ (double)p_TruebungFourier.A2.Value * Math.Cos(doppelterWinkel)
-					+ (double)p_TruebungFourier.B2.Value * Math.Sin(doppelterWinkel);
+				return p_TruebungFourier.A0.Value
+					+ p_TruebungFourier.A1.Value * Math.Cos(tagesWinkel)
+					+ p_TruebungFourier.B1.Value * Math.Sin(tagesWinkel)
+					+ p_TruebungFourier.A2.Value * Math.Cos(doppelterWinkel)
+					+ p_TruebungFourier.B2.Value * Math.Sin(doppelterWinkel);
 			}
 			// The zone formula lowers turbidity by 0.65 per 1000 m of height above sea level, e.g.
 			// 1500 m gives -0.975.

@@ -130,7 +130,7 @@ namespace Galnelio.WetterdatenSynthese
             zeitschritte = ((IZeitschritteRueckgabe)m_Rueckgabe).GesamtSchiefeEbende;
             for (int i = 0; i < zeitschritte.Length; i++)
             {
-                JahresEinstrahlungFuerOptimum += (double)zeitschritte[i];
+                JahresEinstrahlungFuerOptimum += zeitschritte[i];
             }
 
             p_Uebergabe.ZeitschritteParameter.Ausrichtung = p_Ausrichtung;
@@ -142,7 +142,7 @@ namespace Galnelio.WetterdatenSynthese
             zeitschritteModul = ((IZeitschritteRueckgabe)m_Rueckgabe).GesamtSchiefeEbende;
             for (int i = 0; i < zeitschritteModul.Length; i++)
             {
-                JahresEinstrahlungFuerNeigungUndAusrichtung += (double)zeitschritteModul[i];
+                JahresEinstrahlungFuerNeigungUndAusrichtung += zeitschritteModul[i];
             }
 
             // The guard avoids dividing by zero when the optimum orientation yields no irradiation

@@ -194,7 +194,7 @@ namespace Galnelio.WetterdatenSynthese
                 double[] werte = p_ZeitschritteRueckgabe.GesamtSchiefeEbende;
                 for (int i = 0; i < werte.Length; i++)
                 {
-                    double kwhfloat = (double)werte[i];
+                    double kwhfloat = werte[i];
                     summgesamt = summgesamt + kwhfloat;
                 }
                 // The division by 1000 is the only step applied to the sum, so its unit is the
