@@ -114,7 +114,7 @@ Partial Public Class DCOptimierer
             Return False
         End If
         If (objA.Optimierer Is Nothing And objB.Optimierer Is Nothing) Then
-            Return True
+            Return objA.Anzahl = objB.Anzahl
         End If
         If Not objA.Optimierer.Equals(objB.Optimierer) Then
             Return False

@@ -136,7 +136,7 @@ Partial Public Class Freischalter
         ' Check each of the member variables for equality, returning 
         '  False if one of the comparisons is not equal. 
         '
-        If objA.Freischalter Is Nothing And objB.Freischalter Is Nothing Then Return True
+        If objA.Freischalter Is Nothing And objB.Freischalter Is Nothing Then Return objA.Anzahl = objB.Anzahl
         If objA.Freischalter Is Nothing Then Return False
         If objB.Freischalter Is Nothing Then Return False
         If Not objA.Freischalter.Equals(objB.Freischalter) Then Return False

@@ -106,7 +106,7 @@ Namespace Stufe
                 Return False
             End If
             If objA.Modulverteiler Is Nothing And objB.Modulverteiler Is Nothing Then
-                Return True
+                Return objA.Anzahl = objB.Anzahl
             End If
             If Not objA.Modulverteiler.Equals(objB.Modulverteiler) Then
                 Return False
