@@ -25,6 +25,11 @@ Friend Class AufzeichnendeEngine
     End Sub
 
     Public Function Drucke() As List(Of Image)
+        ' Monos Druckdienst merkt sich jeden Druckkontext unter seiner Speicheradresse und findet
+        ' dort gelegentlich noch den Eintrag eines früheren Auftrags ("Item has already been added").
+        ' Die Aufträge laufen nacheinander, daher wird die Liste vor jedem Auftrag geleert.
+        Dim l_Kontexte = GetType(PrinterSettings).Assembly.GetType("System.Drawing.Printing.PrintingServicesUnix")?.GetField("doc_info", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        TryCast(l_Kontexte?.GetValue(Nothing), Hashtable)?.Clear()
         startPrinting(Nothing, "Test", False, False, New PrinterSettings().PrinterName)
         Return PrintToImage.BilderListe
     End Function
