@@ -388,8 +388,6 @@ Namespace MehrereDaecher
                             Continue For
                         End If
 
-                        summeAllerLeistungenAufEinemMPPTracker = 0
-
                         For iAnzahlModuleString = maxAnzModuleProString To minAnzModuleProString Step -1
 
                             For iAnzahlString = maxAnzahlStringsProMPPTracker To minAnzahlStringsProMPPTracker Step -1
@@ -429,16 +427,14 @@ Namespace MehrereDaecher
                                 End If
 
                                 If p_Verschaltungsgrenzen(Dachnummer).AuslegungsVariante = Auslegung.Enum.AuslegungsVariante.SputnikMTSerie Then
-                                    summeAllerLeistungenAufEinemMPPTracker = 0
                                     ' The limit is the DC maximum that getPdcMax_W returns for
                                     ' this tracker index.
                                     If iAnzahlModuleString * iAnzahlString * PVModulAufEinemMPPTracker.Pmpp_W > Controller.WechselrichterController.getPdcMax_W(MPPTracker, aktuellerWechselrichter) Then
                                         Continue For
                                     End If
-                                    If summeAllerLeistungenAufEinemMPPTracker + iAnzahlModuleString * iAnzahlString * PVModulAufEinemMPPTracker.Pmpp_W > bezugsLeistung * leistungsVerhaeltnisMaximal Then
+                                    If iAnzahlModuleString * iAnzahlString * PVModulAufEinemMPPTracker.Pmpp_W > bezugsLeistung * leistungsVerhaeltnisMaximal Then
                                         Continue For
                                     End If
-                                    summeAllerLeistungenAufEinemMPPTracker += iAnzahlModuleString * iAnzahlString * PVModulAufEinemMPPTracker.Pmpp_W
                                 End If
 
                                 If p_Verschaltungsgrenzen(Dachnummer).AuslegungsVariante = Auslegung.Enum.AuslegungsVariante.DiehlAkoStandard OrElse _

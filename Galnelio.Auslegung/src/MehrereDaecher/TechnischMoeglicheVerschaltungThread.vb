@@ -314,7 +314,6 @@ Public Class TechnischMoeglicheVerschaltungThread
                     If c_VerschaltungsDictionary.ContainsKey(c_DachIndex.ToString()) Then
                         Continue For
                     End If
-                    c_MaxStrang = 0
                     For c_modulImString = c_maxAnzModulImString To c_minAnzModulImString Step -1
                         For c_stringNr = c_maxAnzStringproMpp To c_minAnzStringproMpp Step -1
                             ' For DiehlAkoR3_M2DXB, only even, non-zero string counts are built.
@@ -336,14 +335,12 @@ Public Class TechnischMoeglicheVerschaltungThread
                                     End If
                                 End If
                                 If m_Verschaltungsgrenzen(c_DachIndex).AuslegungsVariante = AuslegungsVariante.SputnikMTSerie Then
-                                    c_MaxStrang = 0
                                     If CDbl(c_modulImString * c_stringNr * c_PVModul.Pmpp_W) > WechselrichterController.getPdcMax_W(i, m_Wechselrichter) Then
                                         Continue For
                                     End If
-                                    If c_MaxStrang + CDbl(c_modulImString * c_stringNr * c_PVModul.Pmpp_W) > c_Bezugsleistung * LeistungsverhaeltnisMax Then
+                                    If CDbl(c_modulImString * c_stringNr * c_PVModul.Pmpp_W) > c_Bezugsleistung * LeistungsverhaeltnisMax Then
                                         Continue For
                                     End If
-                                    c_MaxStrang += CDbl(c_modulImString * c_stringNr * c_PVModul.Pmpp_W)
                                 End If
                                 ' For these variants each tracker must lie between the total
                                 ' minimum and maximum divided by the tracker count. Example: 8000
