@@ -675,13 +675,12 @@ Public Class PrintRangeAnmeldungBundesnetzagentur2011
             'Fax-Formatierung
             currentHeight_mm = currentHeight_mm + textSize.Height * 1.5
             RectDims.Y = currentHeight_mm
-            RectDims.Height = .PrintEngine.MeasureString(String.Format("{0} {1}", .m_Fax, PrintRangeAnmeldungBundesnetzagentur2011.KONTAKT_FAX), .m_fontArial11Fett, RectDims.Width).Height
+            textSize = .PrintEngine.MeasureString(String.Format("{0} {1}", .m_Fax, PrintRangeAnmeldungBundesnetzagentur2011.KONTAKT_FAX), .m_fontArial11Fett, RectDims.Width)
+            RectDims.Height = textSize.Height
 
             .PrintEngine.doPrintText(String.Format("{0} {1}", .m_Fax, PrintRangeAnmeldungBundesnetzagentur2011.KONTAKT_FAX), .m_fontArial11Fett, _
                                      RectDims, _
                                      PrintEngine.Alignment.LeftTop)
-
-            textSize = .PrintEngine.MeasureString(String.Format("{0} {1}", .m_Fax, PrintRangeAnmeldungBundesnetzagentur2011.KONTAKT_FAX), .m_fontArial11Fett, RectDims.Width)
 
             'Fax-Kosten
             currentHeight_mm += textSize.Height
