@@ -246,10 +246,8 @@ Public Module Ertrag_Obsolete
 
                         'Berechnung Obersetzung in Leistung
                         If p_GesamtStrahlung_WproQm(j)(_inst)(i) = 0 Then
-                            _Ergebnis.MppTErgebnis(j).Umpp_V(i) = 0
-                            _Ergebnis.MppTErgebnis(j).Impp_A(i) = 0
-                            _Ergebnis.MppTErgebnis(j).Impp_A(i) = 0
-                            _Ergebnis.MppTErgebnis(j).Pmpp_W(i) = 0
+                            ' Without irradiance this installation adds nothing, and what the
+                            ' other installations of this input summed for the step stays.
 
                         Else
                             'zum angleichen, bei nicht erreichter Mindeststartspannung und '0' Leistung kommt die Spannung in die nächste Rechnung...

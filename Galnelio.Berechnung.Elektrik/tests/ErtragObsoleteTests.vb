@@ -20,4 +20,26 @@ Public Class ErtragObsoleteTests
         Assert.True(r.MppTErgebnis(0).Pmpp_W(12) > 2500)
     End Sub
 
+    Private Shared Function Je(Of T)(ParamArray p_Werte() As T) As List(Of Dictionary(Of Integer, T))
+        Return New List(Of Dictionary(Of Integer, T)) From {Enumerable.Range(0, p_Werte.Length).ToDictionary(Function(k) k, Function(k) p_Werte(k))}
+    End Function
+
+    Private Shared Function JeInstallation(p_Strahlung0 As Double, p_Strahlung1 As Double) As Ertragsberechnung.Interface.Zeitschritte.IErtragRueckgabe
+        Return Ertrag_Obsolete.getErtragZeitschritteMD(Nothing, Je(New List(Of Double) From {p_Strahlung0}, New List(Of Double) From {p_Strahlung1}), Nothing, Nothing,
+                                                       Je(generatroInstallation.Installation1, generatroInstallation.Installation1), Je("1;14", "1;14"),
+                                                       4800, 6000, 4600, New List(Of String), 97.5, 96.5, New List(Of Double) From {150}, New List(Of Double) From {600},
+                                                       New List(Of Double) From {18}, 0, Je(31.0, 31.0), Je(38.0, 38.0), Je(8.4, 8.4), Je(8.9, 8.9), Je(-0.14, -0.14),
+                                                       Je(-0.12, -0.12), Je(0.004, 0.004), Je(0.005, 0.005), Je(Celltechnology.mono, Celltechnology.mono),
+                                                       0.02, 0.02, 0.02, 0.15, 60, 5000, 1.0, Nothing, False, Nothing, Nothing)
+    End Function
+
+    <Fact>
+    Public Sub ObsoleterErtrag_InstallationOhneEinstrahlungLoeschtDieAnderenNicht()
+        ' Zwei Installationen an einem Eingang, eine im Schatten: ihre Reihenfolge ändert das Ergebnis nicht.
+        Dim dunkelZuletzt = JeInstallation(800, 0), dunkelZuerst = JeInstallation(0, 800)
+        Assert.True(dunkelZuletzt.MppTErgebnis(0).Pmpp_W(0) > 0)
+        Assert.Equal(dunkelZuerst.MppTErgebnis(0).Pmpp_W(0), dunkelZuletzt.MppTErgebnis(0).Pmpp_W(0))
+        Assert.Equal(dunkelZuerst.Ertrag_kWh, dunkelZuletzt.Ertrag_kWh)
+    End Sub
+
 End Class
