@@ -208,6 +208,18 @@ Public Class AuslegungTests
     End Sub
 
     <Fact>
+    Public Sub VerschaltungEinerGruppeIstDieMitModulenAufDieserInternenVerschaltung()
+        ' Roof 0 and roof 1 each have their own wiring; group 1 is the second one.
+        Dim l_WR As TestWechselrichter = Wechselrichter("WR-X", 1, 5000D)
+        Dim l_Dach0 As Verschaltung = EinTracker(l_WR, 9, 2), l_Dach1 As Verschaltung = EinTracker(l_WR, 9, 2)
+        l_Dach1.ArrAnschlussklemmen.setAnschlussklemme(1, 0, -1, -1, -1, 1)
+        Dim l_Kombination As New Kombination.Data
+        l_Kombination.addVerschaltung(l_Dach0, 1)
+        l_Kombination.addVerschaltung(l_Dach1, 1)
+        Assert.Same(l_Dach1, l_Kombination.getErsteVerschaltungVonDerGruppe(1))
+    End Sub
+
+    <Fact>
     Public Sub KlemmenOhneZubehoerBelegenJeStrangEineKlemmeDesTrackers()
         Dim l_WR As TestWechselrichter = Wechselrichter("WR-8000-2", 2, 8000D)
         Dim l_Moeglich As New Verschaltung With {.Wechselrichter = l_WR, .PVModul = Modul(), .ArrAnschlussklemmen = New Anschlussklemme.DataList}

@@ -168,7 +168,7 @@ Namespace Kombination
         Public Function getErsteVerschaltungVonDerGruppe(ByVal p_GruppenID As Integer) As Verschaltung
             If Not m_listVerschaltungen Is Nothing Then
                 For i As Integer = 0 To m_listVerschaltungen.Count - 1
-                    Return m_listVerschaltungen.Item(i)
+                    If m_listVerschaltungen.Item(i).getAnzahlModuleAufInternerVerschaltungen(p_GruppenID) > 0 Then Return m_listVerschaltungen.Item(i)
                 Next
             End If
             Return Nothing
