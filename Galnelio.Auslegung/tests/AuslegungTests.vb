@@ -217,6 +217,10 @@ Public Class AuslegungTests
         l_Kombination.addVerschaltung(l_Dach0, 1)
         l_Kombination.addVerschaltung(l_Dach1, 1)
         Assert.Same(l_Dach1, l_Kombination.getErsteVerschaltungVonDerGruppe(1))
+        ' Setting group 0's wiring leaves roof 1's wiring in place.
+        Dim l_Neu As Verschaltung = EinTracker(l_WR, 8, 2)
+        l_Kombination.setVerschaltungDerSelbenGruppe(0, l_Neu)
+        Assert.Equal({l_Neu, l_Dach1}, l_Kombination.getVerschaltungen())
     End Sub
 
     <Fact>

@@ -284,7 +284,7 @@ Namespace Kombination
                 Exit Sub
             End If
             For i = 0 To m_listVerschaltungen.Count - 1
-                m_listVerschaltungen(i) = p_Verschaltung
+                If m_listVerschaltungen(i).getAnzahlModuleAufInternerVerschaltungen(p_GruppenID) > 0 Then m_listVerschaltungen(i) = p_Verschaltung
             Next
         End Sub
 
