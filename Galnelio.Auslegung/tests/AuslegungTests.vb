@@ -240,4 +240,20 @@ Public Class AuslegungTests
         Assert.Equal(10, l_Liste(0).getAnzahlModuleAnMPPT(1))
     End Sub
 
+    Private Class Abgebrochen
+        Inherits AuslegungCancel
+        Public Overrides Function Cancel() As Boolean
+            Return True
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub AbbruchVorDenGrenzenEndetMehrTrackerSucheOhneFehler()
+        ' Cancelled before the limits are built: the search on a two-tracker inverter ends with no wirings.
+        Dim l_Thread As New TechnischMoeglicheVerschaltungThread(New List(Of DachInfo) From {Dach(0, 16, 30, 0)}, Wechselrichter("WR-8000-2", 2, 8000D),
+            1000, -10, 70, 80, 120, True, New Abgebrochen, False, Nothing, Nothing, -1, 1, -10, Nothing, Nothing, Nothing, Nothing, Nothing)
+        l_Thread.Berechne()
+        Assert.Empty(l_Thread.Ergebnis)
+    End Sub
+
 End Class

@@ -256,7 +256,7 @@ Public Class TechnischMoeglicheVerschaltungThread
 
         ' Each entry lists one roof index per tracker, separated by ";". Element i is the roof
         ' connected to tracker i.
-        c_DachMpptVerteilung = DachMpptVerteilung.getDachMPPTVerteilung(m_Verschaltungsgrenzen(0).Wechselrichter.ListMPPTracker.Count, m_ListeDachinfo.Count)
+        c_DachMpptVerteilung = DachMpptVerteilung.getDachMPPTVerteilung(m_Wechselrichter.ListMPPTracker.Count, m_ListeDachinfo.Count)
         If m_AuslegungCancel.Cancel() Then
             Exit Sub
         End If
