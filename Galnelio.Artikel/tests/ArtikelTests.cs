@@ -54,7 +54,7 @@ namespace Galnelio.Artikel.Tests
             return null;
         }
 
-        // Copies used by omron.verwaltung/omron.wechselrichter: equal to the original, with base data, own frame, and unequal when a compared part differs.
+        // Copies used by omron.verwaltung/omron.wechselrichter: equal to the original, with base data, own frame and limits, and unequal when a compared part differs.
         [Fact]
         public void Kopie_VonModulUndWechselrichter_GleichVollstaendigUndUnabhaengig()
         {
@@ -73,6 +73,8 @@ namespace Galnelio.Artikel.Tests
             modulKopie = modul.Copy();
             modulKopie.Abmessung.Breite.Wert = 1.0;
             Assert.NotEqual(modul, modulKopie);
+            modulKopie.ElektrischeBelastbarkeit.MaxSystemspannung.Wert = 1.0;
+            Assert.Equal(1000, modul.ElektrischeBelastbarkeit.MaxSystemspannung.Wert);
         }
     }
 }

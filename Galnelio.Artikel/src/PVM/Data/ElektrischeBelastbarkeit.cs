@@ -29,10 +29,12 @@ namespace Galnelio.Artikel.PVM.Data
         /// <param name="pElektrischeBelastbarkeit">Elektrische Belastbarkeit</param>
         public ElektrischeBelastbarkeit(ElektrischeBelastbarkeit pElektrischeBelastbarkeit)
         {
-            // The copy takes over the same WertMitEinheit instances as the source, so changing a
-            // limit in place affects both objects. A null argument throws here.
-            MaxSystemspannung = pElektrischeBelastbarkeit.MaxSystemspannung;
-            MaxRueckstrom = pElektrischeBelastbarkeit.MaxRueckstrom;
+            // Each limit is copied, so the copy shares no WertMitEinheit instance with the source;
+            // a null limit stays null. A null argument throws here.
+            if (pElektrischeBelastbarkeit.MaxSystemspannung != null)
+                MaxSystemspannung = pElektrischeBelastbarkeit.MaxSystemspannung.Copy();
+            if (pElektrischeBelastbarkeit.MaxRueckstrom != null)
+                MaxRueckstrom = pElektrischeBelastbarkeit.MaxRueckstrom.Copy();
         }
 
         #endregion
@@ -60,8 +62,7 @@ namespace Galnelio.Artikel.PVM.Data
         /// <returns>Kopie des Objektes</returns>
         public ElektrischeBelastbarkeit Copy()
         {
-            // Copy and Clone share the reference copy of the copy constructor; neither duplicates
-            // the limit values.
+            // Copy and Clone both use the copy constructor, which duplicates the limit values.
             return new ElektrischeBelastbarkeit(this);
         }
 
