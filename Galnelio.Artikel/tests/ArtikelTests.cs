@@ -54,7 +54,7 @@ namespace Galnelio.Artikel.Tests
             return null;
         }
 
-        // Copies used by omron.verwaltung/omron.wechselrichter: equal to the original, with base data, own frame and limits, and unequal when a compared part differs.
+        // Copies used by omron.verwaltung/omron.wechselrichter, and a rail's copy: equal to the original, with base data, own frame and limits, and unequal when a compared part differs.
         [Fact]
         public void Kopie_VonModulUndWechselrichter_GleichVollstaendigUndUnabhaengig()
         {
@@ -75,6 +75,12 @@ namespace Galnelio.Artikel.Tests
             Assert.NotEqual(modul, modulKopie);
             modulKopie.ElektrischeBelastbarkeit.MaxSystemspannung.Wert = 1.0;
             Assert.Equal(1000, modul.ElektrischeBelastbarkeit.MaxSystemspannung.Wert);
+
+            Profil.Einlegeschienentyp schiene = new Profil.Einlegeschienentyp();
+            Profil.Einlegeschienentyp schieneKopie = new Profil.Einlegeschienentyp(schiene);
+            Assert.True(schiene == schieneKopie);
+            schieneKopie.Kabelkanal = true;
+            Assert.False(schiene == schieneKopie);
         }
     }
 }

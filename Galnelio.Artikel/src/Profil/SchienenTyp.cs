@@ -166,10 +166,9 @@ namespace Galnelio.Artikel.Profil
             // Primaerschluessel.
             if (!p_ObjA.GetType().Equals(p_ObjB.GetType()))
                 return false;
-            // Only an exact Schienentyp is compared field by field here. For a derived type this
-            // returns true, so the derived Equals must check its own fields after calling this
-            // one.
-            if (!p_ObjA.GetType().Equals(typeof(Schienentyp)))
+            // A Schienentyp or a derived type is compared field by field here. The derived Equals
+            // must check its own fields after calling this one.
+            if (!(p_ObjA is Schienentyp))
                 return true;
             Schienentyp lA = p_ObjA as Schienentyp;
             Schienentyp lB = p_ObjB as Schienentyp;
