@@ -93,4 +93,17 @@ Public Class ProjektSpeichernTests
         Assert.True(Kombination.Data.Equals(l_Kombination, Lies(Schreibe(l_Kombination))))
     End Sub
 
+    <Fact>
+    Public Sub OptimiererAdapterUndStrangkoppelleitungBehaltenIhreAnzahl()
+        Dim l_Kombination As Kombination.Data = Auslegung()
+        Dim l_Geschrieben As Verschaltung = l_Kombination.getVerschaltungen(False).Single()
+        l_Geschrieben.DCOptimierer = New Stufe.DCOptimierer(New TestDCOptimierer With {.Artikelnummer = "DCO-350"}, 26)
+        l_Geschrieben.AdapterStufe = New Stufe.Adapter With {.Anzahl = 2}
+        l_Geschrieben.Strangkoppelleitung = New Stufe.StrangkoppelleitungStufe With {.Anzahl = 3}
+
+        Dim l_V As Verschaltung = Lies(Schreibe(l_Kombination)).getVerschaltungen(False).Single()
+        Assert.Equal({26, 2, 3}, {l_V.DCOptimierer.Anzahl, l_V.AdapterStufe.Anzahl, l_V.Strangkoppelleitung.Anzahl})
+        Assert.Equal("DCO-350", l_V.DCOptimierer.Optimierer.Artikelnummer)
+    End Sub
+
 End Class

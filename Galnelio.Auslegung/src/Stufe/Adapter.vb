@@ -46,8 +46,8 @@ Partial Public Class Adapter
 
                 If reader.NodeType = Xml.XmlNodeType.Element Then
                     Select Case reader.LocalName
-                        Case "Anzahl"
-                            ' The base class reads its own Anzahl element.
+                        Case "Base"
+                            ' The base class reads its own element, which holds Anzahl.
                             MyBase.ReadXml(reader)
                         Case "AdapterStecker"
                             strTypeAdapterStecker = reader.GetAttribute("type")

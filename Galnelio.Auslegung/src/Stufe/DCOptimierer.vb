@@ -40,7 +40,7 @@ Partial Public Class DCOptimierer
                 If reader.NodeType = XmlNodeType.Element Then
 
                     Select Case reader.LocalName
-                        Case "Anzahl"
+                        Case "Base"
                             MyBase.ReadXml(reader)
 
                         Case "jg"

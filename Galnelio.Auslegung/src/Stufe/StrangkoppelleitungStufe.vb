@@ -50,7 +50,7 @@ Namespace Stufe
 
                         l_strValue = reader.LocalName
 
-                        If l_strValue = "UnreadableElementName" Then
+                        If l_strValue = "Base" Then
 
                             ' The base class reads its own fields from this child element.
                             MyBase.ReadXml(reader)
