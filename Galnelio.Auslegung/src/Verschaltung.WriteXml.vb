@@ -23,22 +23,21 @@ Partial Public Class Verschaltung
     ''' written empty, so a section appears only where that part exists.
     ''' </summary>
     Public Sub WriteXml(ByVal writer As XmlWriter) Implements IXmlSerializable.WriteXml
-        ' CStr formats each Double with the current culture, so the decimal separator in the
-        ' output depends on the machine's settings. Values written here must be parsed with
-        ' the same culture.
-        writer.WriteElementString("EnergieErtrag_kWh", CStr(Me.m_EnergieErtrag_kWh))
-        writer.WriteElementString("PerformanceRatio_Prozent", CStr(Me.m_PerformanceRatio_prozent))
-        writer.WriteElementString("SolarLeistung", CStr(Me.m_SolarLeistung))
+        ' Double2String writes each Double in XmlConvert's culture-independent form, so the
+        ' file reads the same on a machine with another decimal separator.
+        writer.WriteElementString("EnergieErtrag_kWh", Double2String(Me.m_EnergieErtrag_kWh))
+        writer.WriteElementString("PerformanceRatio_Prozent", Double2String(Me.m_PerformanceRatio_prozent))
+        writer.WriteElementString("SolarLeistung", Double2String(Me.m_SolarLeistung))
         ' CStr turns a Boolean into "True" or "False".
         writer.WriteElementString("ModulverteilerBenoetigt", CStr(Me.m_ModulverteilerBenoetigt))
         writer.WriteElementString("TechnischOK", CStr(Me.m_TechnischOK))
         writer.WriteElementString("Warnung", CStr(Me.m_Warnung))
-        writer.WriteElementString("CosPhiEingestellt", CStr(Me.m_CosPhi_Eingestellt))
-        writer.WriteElementString("EnergieErtragSpezifisch_Gedaempft_kWhProkWp", CStr(Me.m_EnergieErtragSpezifisch_Gedaempft_kWhProkWp))
-        writer.WriteElementString("EnergieErtrag_Gedaempft_kWh", CStr(Me.m_EnergieErtrag_Gedaempft_kWh))
-        writer.WriteElementString("PerformanceRatio_Gedaempft_Prozent", CStr(Me.m_PerformanceRatio_Gedaempft_prozent))
-        writer.WriteElementString("EnergieErtragSpezifisch_kWhProkWp", CStr(Me.m_EnergieErtragSpezifisch_kWhProkWp))
-        writer.WriteElementString("MaxModulAnzahlPvWattPeek_WproQm", CStr(Me.m_LeistungsPeak_WproQm))
+        writer.WriteElementString("CosPhiEingestellt", Double2String(Me.m_CosPhi_Eingestellt))
+        writer.WriteElementString("EnergieErtragSpezifisch_Gedaempft_kWhProkWp", Double2String(Me.m_EnergieErtragSpezifisch_Gedaempft_kWhProkWp))
+        writer.WriteElementString("EnergieErtrag_Gedaempft_kWh", Double2String(Me.m_EnergieErtrag_Gedaempft_kWh))
+        writer.WriteElementString("PerformanceRatio_Gedaempft_Prozent", Double2String(Me.m_PerformanceRatio_Gedaempft_prozent))
+        writer.WriteElementString("EnergieErtragSpezifisch_kWhProkWp", Double2String(Me.m_EnergieErtragSpezifisch_kWhProkWp))
+        writer.WriteElementString("MaxModulAnzahlPvWattPeek_WproQm", Double2String(Me.m_LeistungsPeak_WproQm))
         writer.WriteElementString("IsSymetrisch", CStr(Me.m_IsSymetrisch))
         writer.WriteElementString("FehlerMaxStrom", CStr(Me.m_FehlerMaxStrom))
         writer.WriteElementString("FehlerMppSpannungMax", CStr(Me.m_FehlerMppSpannungMax))

@@ -132,13 +132,13 @@ Partial Public Class Verschaltung
                     Select Case reader.Name
 #Region "Analyseergebniss der Verschaltung"
                         Case "EnergieErtrag_kWh"
-                            ' CDbl parses with the current culture, so "1.5" and "1,5" are
-                            ' read differently depending on the decimal separator.
-                            Me.EnergieErtrag_kWh = CDbl(reader.ReadElementContentAsString)
+                            ' XMLStringToDouble reads XmlConvert's form, and the current
+                            ' culture's form of files written before.
+                            Me.EnergieErtrag_kWh = Helper.XML.XMLStringToDouble(reader.ReadElementContentAsString)
                         Case "PerformanceRatio_Prozent"
-                            Me.PerformanceRatio_Prozent = CDbl(reader.ReadElementContentAsString)
+                            Me.PerformanceRatio_Prozent = Helper.XML.XMLStringToDouble(reader.ReadElementContentAsString)
                         Case "SolarLeistung"
-                            Me.SolarLeistung = CDbl(reader.ReadElementContentAsString)
+                            Me.SolarLeistung = Helper.XML.XMLStringToDouble(reader.ReadElementContentAsString)
 #End Region
                         ' "k" and "k2" are the tag names for the module distributors of stage
                         ' 1 and stage 2. Renaming them would make saved files load without
@@ -226,19 +226,19 @@ Partial Public Class Verschaltung
                         Case "Warnung"
                             m_Warnung = CBool(reader.ReadElementContentAsString)
                         Case "CosPhiEingestellt"
-                            m_CosPhi_Eingestellt = CDbl(reader.ReadElementContentAsString)
+                            m_CosPhi_Eingestellt = Helper.XML.XMLStringToDouble(reader.ReadElementContentAsString)
                         Case "EnergieErtragSpezifisch_Gedaempft_kWhProkWp"
-                            m_EnergieErtragSpezifisch_Gedaempft_kWhProkWp = CDbl(reader.ReadElementContentAsString)
+                            m_EnergieErtragSpezifisch_Gedaempft_kWhProkWp = Helper.XML.XMLStringToDouble(reader.ReadElementContentAsString)
                         Case "EnergieErtrag_Gedaempft_kWh"
-                            m_EnergieErtrag_Gedaempft_kWh = CDbl(reader.ReadElementContentAsString)
+                            m_EnergieErtrag_Gedaempft_kWh = Helper.XML.XMLStringToDouble(reader.ReadElementContentAsString)
                         Case "PerformanceRatio_Gedaempft_Prozent"
-                            m_PerformanceRatio_Gedaempft_prozent = CDbl(reader.ReadElementContentAsString)
+                            m_PerformanceRatio_Gedaempft_prozent = Helper.XML.XMLStringToDouble(reader.ReadElementContentAsString)
                         Case "EnergieErtragSpezifisch_kWhProkWp"
-                            m_EnergieErtragSpezifisch_kWhProkWp = CDbl(reader.ReadElementContentAsString)
+                            m_EnergieErtragSpezifisch_kWhProkWp = Helper.XML.XMLStringToDouble(reader.ReadElementContentAsString)
                         ' The tag name differs from the field name, and both must stay as they
                         ' are for saved files to load.
                         Case "MaxModulAnzahlPvWattPeek_WproQm"
-                            m_LeistungsPeak_WproQm = CDbl(reader.ReadElementContentAsString)
+                            m_LeistungsPeak_WproQm = Helper.XML.XMLStringToDouble(reader.ReadElementContentAsString)
                         Case "IsSymetrisch"
                             m_IsSymetrisch = CBool(reader.ReadElementContentAsString)
                         Case "FehlerMaxStrom"

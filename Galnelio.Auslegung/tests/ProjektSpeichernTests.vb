@@ -106,4 +106,21 @@ Public Class ProjektSpeichernTests
         Assert.Equal("DCO-350", l_V.DCOptimierer.Optimierer.Artikelnummer)
     End Sub
 
+    <Fact>
+    Public Sub AuslegungAusDeutscherKulturWirdInAndererGleichGelesen()
+        Dim l_Kultur As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Dim l_Deutsch As New Globalization.CultureInfo("de-DE")
+            Threading.Thread.CurrentThread.CurrentCulture = l_Deutsch
+            Dim l_Xml As String = Schreibe(Auslegung())
+            ' Read on a machine with a point, and on the same machine.
+            For Each l_Lesen In {Globalization.CultureInfo.InvariantCulture, l_Deutsch}
+                Threading.Thread.CurrentThread.CurrentCulture = l_Lesen
+                Assert.Equal(7650.5, Lies(l_Xml).getVerschaltungen(False).Single().EnergieErtrag_kWh)
+            Next
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = l_Kultur
+        End Try
+    End Sub
+
 End Class

@@ -54,6 +54,18 @@ Namespace Global.Galnelio.Helper
         End Function
 
         ''' <summary>
+        ''' Wandelt den Text in eine Gleitkommazahl in der Form von XmlConvert; Text in der aktuellen Kultur, wie ihn
+        ''' früher gespeicherte Dateien enthalten (z. B. "7650,5"), wird in dieser gelesen.
+        ''' </summary>
+        Public Function XMLStringToDouble(ByVal p_Text As String) As Double
+            Try
+                Return XmlConvert.ToDouble(p_Text)
+            Catch ex As FormatException
+                Return CDbl(p_Text)
+            End Try
+        End Function
+
+        ''' <summary>
         ''' Schreibt ein Element mit dem Namen p_Name und je einem Kindelement pro Wert.
         ''' </summary>
         Public Sub WriteIntegerArray(ByVal p_Writer As XmlWriter, ByVal p_Name As String, ByVal p_Werte As Integer())
