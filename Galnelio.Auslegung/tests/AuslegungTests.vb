@@ -256,4 +256,19 @@ Public Class AuslegungTests
         Assert.Empty(l_Thread.Ergebnis)
     End Sub
 
+    <Fact>
+    Public Sub OptimiererWirdAmModulDerKlemmeGeprueft()
+        ' The wiring's own module (400 W) is too strong for the 350 W optimizer; its terminal holds the 300 W module.
+        Dim l_Stark As TestPVModul = Modul()
+        l_Stark.Pmpp_W = 400D
+        Dim l_Moeglich As New Verschaltung With {.Wechselrichter = Wechselrichter("WR-5000-1", 1, 5000D), .PVModul = l_Stark, .ArrAnschlussklemmen = New Anschlussklemme.DataList}
+        l_Moeglich.ArrAnschlussklemmen.setAnschlussklemme(2, 0, 1, 1, 0, 0, 30, 0, Modul())
+        Dim l_Optimierer As New TestDCOptimierer With {.Artikelnummer = "DCO-350", .Eingangleistung_DC_Watt = 350, .Ausgangsstrom_Max_Ampere = 15,
+            .DCO_pro_Strang_Min_3Phasig = 1, .DCO_pro_Strang_Max_3Phasig = 50}
+        Dim l_Liste As List(Of Verschaltung) = Nothing
+        Call New Galnelio.Auslegung.Module.Zubehoer().SetzeKlemmenSolarEdge(l_Liste, l_Moeglich, Galnelio.Auslegung.Enum.AuslegungsVariante.SolarEdgeStandard,
+            New UebergabeParameter_getVerschaltungen With {.m_listeVonDCOptmierer = New List(Of IDCOptimierer) From {l_Optimierer}}, New AuslegungCancel)
+        Assert.Equal("DCO-350", l_Liste.Single().DCOptimierer.Optimierer.Artikelnummer)
+    End Sub
+
 End Class

@@ -111,7 +111,7 @@ Namespace [Module]
                     For Each dc As [Interface].Elektrik.IDCOptimierer In p_UbergabeParameter.m_listeVonDCOptmierer
 
                         Dim istKompatibel As Boolean = Controller.DCOptimiererController.IstKompatibel(dc,
-                                                                                                       p_TechnischMoeglicheVerschaltung.PVModul,
+                                                                                                       basisVerschaltung.PVModul,
                                                                                                        p_TechnischMoeglicheVerschaltung.Wechselrichter,
                                                                                                        CDec(p_UbergabeParameter.m_minTemperatur_gradFuerMpp),
                                                                                                        CDec(p_UbergabeParameter.m_maxTemperatur_grad))
