@@ -145,7 +145,7 @@ Partial Public Class Verschaltung
                     If anzahlProStrang < minModule Then
                         modulProStrang = 0
                     ElseIf anzahlProStrang <= maxModule Then
-                        modulProStrang = Math.Min(anzahlProStrang, 1)
+                        modulProStrang = Math.Min(modulProStrang, 1)
                     Else
                         modulProStrang = 0
                     End If

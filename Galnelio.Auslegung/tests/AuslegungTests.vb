@@ -271,4 +271,13 @@ Public Class AuslegungTests
         Assert.Equal("DCO-350", l_Liste.Single().DCOptimierer.Optimierer.Artikelnummer)
     End Sub
 
+    <Fact>
+    Public Sub KeineOptimiererWennEinStrangUnterDerMindestanzahlLiegt()
+        ' 16 to 50 optimizers a string: the first string of 10 modules is too short, the second of 20 fits.
+        Dim l_Verschaltung As New Verschaltung With {.Wechselrichter = Wechselrichter("WR-10000", 1, 10000D), .PVModul = Modul(), .ArrAnschlussklemmen = New Anschlussklemme.DataList}
+        l_Verschaltung.ArrAnschlussklemmen.setAnschlussklemme(2, 0, 10, 1, 0, 0, 30, 0, Modul())
+        l_Verschaltung.ArrAnschlussklemmen.setAnschlussklemme(2, 1, 20, 1, 0, 0, 30, 0, Modul())
+        Assert.Equal(0, l_Verschaltung.getAnzahlOptimizer(-10D, New TestDCOptimierer With {.DCO_pro_Strang_Min_3Phasig = 16, .DCO_pro_Strang_Max_3Phasig = 50}))
+    End Sub
+
 End Class
