@@ -280,4 +280,16 @@ Public Class AuslegungTests
         Assert.Equal(0, l_Verschaltung.getAnzahlOptimizer(-10D, New TestDCOptimierer With {.DCO_pro_Strang_Min_3Phasig = 16, .DCO_pro_Strang_Max_3Phasig = 50}))
     End Sub
 
+    <Fact>
+    Public Sub KombinationslisteFuelltDieKlemmenJederVerschaltungAuf()
+        Dim l_Parameter = Parameter(New List(Of DachInfo) From {Dach(0, 18, 30, 0)}, Wechselrichter("WR-5000-1", 1, 5000D))
+        l_Parameter.m_schreibeDebugstringKombinatonen = True
+        l_Parameter.m_DebugstringKombinatonen = New Text.StringBuilder
+        ModHochskallieren.getKombinationen(l_Parameter)
+        ' Two terminal lines, then one blank line more than the largest terminal count (2) has, then the ratio.
+        Dim l_Zeilen As List(Of String) = l_Parameter.m_DebugstringKombinatonen.ToString().Split({vbNewLine}, StringSplitOptions.None).ToList()
+        Dim l_Klemmen As Integer = l_Zeilen.FindIndex(Function(z) z.Contains("Leverh")) - l_Zeilen.FindIndex(Function(z) z.StartsWith("getModuleAufMPP")) - 1
+        Assert.Equal(3, l_Klemmen)
+    End Sub
+
 End Class

@@ -50,7 +50,7 @@ Namespace [Module]
                     ' getVerschaltungen and in the same order.
                     For indexV As Integer = 0 To kombi.getVerschaltungen.Count - 1
 
-                        SchreibeVerschaltungMehrereDaecherInString(kombi.getVerschaltungen()(indexV), p_DachInfo, kombi.m_listVerschaltungenWieOft(indexV), p_Debugstring, l_MaxAnzahlAnschlussklemmen)
+                        SchreibeVerschaltungMehrereDaecherInString(kombi.getVerschaltungen()(indexV), p_DachInfo, kombi.m_listVerschaltungenWieOft(indexV), p_Debugstring, kombi.getVerschaltungen()(indexV).CosPhi_Eingestellt, l_MaxAnzahlAnschlussklemmen)
 
                     Next
 
@@ -327,7 +327,7 @@ Namespace [Module]
             l_enumerator.Reset()
             While l_enumerator.MoveNext
 
-                SchreibeVerschaltungInString(CType(l_enumerator.Value, Verschaltung), p_Debugstring, l_MaxAnzahlAnschlussklemmen, -1)
+                SchreibeVerschaltungInString(CType(l_enumerator.Value, Verschaltung), p_Debugstring, CType(l_enumerator.Value, Verschaltung).CosPhi_Eingestellt, l_MaxAnzahlAnschlussklemmen)
             End While
 
         End Sub
@@ -393,7 +393,7 @@ Namespace [Module]
                     p_Debugstring.Append("Anzahl_Modulverteiler:" & kombi.getAnzahlModulverteiler & vbNewLine)
 
                     For Each v As Verschaltung In kombi.getVerschaltungen
-                        SchreibeVerschaltungInString(v, p_Debugstring, l_MaxAnzahlAnschlussklemmen, -1)
+                        SchreibeVerschaltungInString(v, p_Debugstring, v.CosPhi_Eingestellt, l_MaxAnzahlAnschlussklemmen)
                     Next
 
                 Next
