@@ -123,6 +123,13 @@ namespace omron.ergebnis.Tests
             double spezifisch = ertrag.Gesamtertrag / 11.8;
             Assert.InRange(spezifisch, 750, 1250);
             Assert.InRange(ertrag.PerformanceRatio, 0.65, 0.95);
+
+            // Dach 2 nach Norden, als 360° eingegeben: auch dafür gibt es einen Ertrag
+            container = Starte(NeuerOrdner());
+            Projekt(container).SpeicherTeilgenerator(2, "HA", "PV-A60P-270", 20, 20, 360, container.Resolve<IGeneratorService>().GetPvModul("PV-A60P-270").Daten);
+            container.Resolve<IEventAggregator>().GetEvent<GeneratorChangedEvent>().Publish(Tuple.Create(2, 20, "A 270", 20.0, 360.0));
+            Auslegen(container);
+            Assert.True(container.Resolve<IErgebnisOberflaecheService>().GetErtag().Erfolgreich);
         }
 
         [Fact]

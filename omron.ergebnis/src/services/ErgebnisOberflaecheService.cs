@@ -761,6 +761,8 @@ namespace omron.ergebnis.services
                             L_PVModuls.Add(L_VErschaltung.getPVModulAnMPPT(j));
 
                             int ausrichtung = (int)L_VErschaltung.getAusrichtungAnMPPT(j);
+                            if (ausrichtung == 360)
+                                ausrichtung = 0;
                             int neigung = (int)L_VErschaltung.getNeigungAnMPPT(j);
 
                             // A tracker orientation missing from the cache triggers a full
