@@ -21,6 +21,12 @@ namespace omron.ergebnis.Tests
 {
     public class ErgebnisTests
     {
+        static ErgebnisTests()
+        {
+            // Mono hat kein PresentationFramework: das Fenster, das DiagrammVm hält, steht unten in dieser Assembly.
+            AppDomain.CurrentDomain.AssemblyResolve += (p_S, p_E) => p_E.Name.StartsWith("PresentationFramework,") ? typeof(ErgebnisTests).Assembly : null;
+        }
+
         // Ein Programmstart wie im Bootstrapper (omron.shell): seine Prism-Dienste, dann die Module in seiner Reihenfolge, von
         // Verwaltung (omron.verwaltung), Generator (omron.generator), Wechselrichter (omron.wechselrichter) und Ergebnis (omron.ergebnis) die Dienste ohne die Ansichten
         // (WPF läuft unter Mono nicht); %APPDATA% in einem eigenen Ordner.
@@ -192,6 +198,15 @@ namespace omron.ergebnis.Tests
             Assert.True(kalt.Max(p_P => p_P.X) > mittel.Max(p_P => p_P.X) && heiss.Max(p_P => p_P.X) < mittel.Max(p_P => p_P.X));
             Assert.Equal(mittel.Select(p_P => p_P.X * p_P.Y), puMittel.Select(p_P => p_P.Y));
             Assert.Equal(new[] { (double)v.Wechselrichter.UmppMin_V, (double)v.Wechselrichter.UmppMin_V, (double)v.Wechselrichter.UmppMax_V, (double)v.Wechselrichter.UmppMax_V }, grenze.Select(p_P => p_P.X));
+
+            // Das Diagramm: ist danach keine Verschaltung gewählt, bleiben auch Nenn- und Empfehlungspunkt nicht stehen
+            var diagramm = container.Resolve<viewmodels.DiagrammVm>();
+            var gewaehlt = container.Resolve<IEventAggregator>().GetEvent<VerschaltungGewaehltEvent>();
+            gewaehlt.Publish(v);
+            Assert.Single(diagramm.Rated);
+            gewaehlt.Publish(null);
+            Assert.Empty(diagramm.Rated);
+            Assert.Empty(diagramm.Recommended);
         }
 
         [Fact]
@@ -295,4 +310,9 @@ namespace omron.ergebnis.Tests
             Assert.Null(geoeffnet.Resolve<IAuslegungsService>().StarteAuslegung());
         }
     }
+}
+
+namespace System.Windows
+{
+    public class Window { }
 }

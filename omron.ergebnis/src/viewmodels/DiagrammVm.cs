@@ -169,11 +169,11 @@ namespace omron.ergebnis.viewmodels
             ObservableCollection<Point> P__U_Min = new ObservableCollection<Point>();
             ObservableCollection<Point> limitMitVeraenderung = new ObservableCollection<Point>();
 
+            Recommended.Clear();
+            Rated.Clear();
+            Limit.Clear();
             if (m_Model.Verschaltung != null && m_Model.Verschaltung.getPVModulAnMPPT(m_Model.AktuellerMppt) != null)
             {
-                Recommended.Clear();
-                Rated.Clear();
-                Limit.Clear();
                 // The service fills the lists and the rated and recommended points through the ref
                 // arguments. The string count is converted to double for the call.
                 m_ErgebnisOberflaecheService.GetDiagrammPunkte(m_Model.Verschaltung.getPVModulAnMPPT(m_Model.AktuellerMppt), m_Model.Verschaltung.Wechselrichter, m_Model.Verschaltung.getModuleProStringAmMPPT(m_Model.AktuellerMppt), Convert.ToDouble(m_Model.Verschaltung.getAnzahlStraengeAnMPPT(m_Model.AktuellerMppt)), m_Model.AktuellerMppt, ref U_I_75_0, ref U_I_25_0, ref U_I_5_0, ref limit, ref P_U_Max, ref P_U_Mit, ref P_U_Min, ref rated, ref recommended);
