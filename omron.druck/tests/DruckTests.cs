@@ -45,6 +45,18 @@ namespace omron.druck.Tests
         }
     }
 
+    /// <summary>Eine kurze Seite: 180 mm unterer Rand (auf A4 bleiben 100 mm).</summary>
+    public class KurzeSeite : AufzeichnendeEngine
+    {
+        public KurzeSeite(IVerwaltungsService p_VerwaltungsService) : base(p_VerwaltungsService) { }
+
+        public override void DefaultBorder_mm(ref float r_Links, ref float r_Oben, ref float r_Rechts, ref float r_Unten)
+        {
+            base.DefaultBorder_mm(ref r_Links, ref r_Oben, ref r_Rechts, ref r_Unten);
+            r_Unten = 180;
+        }
+    }
+
     /// <summary>
     /// Der Ergebnisdienst des Moduls omron.ergebnis; nur seine Diagramme rendert WPF (XamChart), das unter Mono fehlt: hier ein
     /// leeres Bild mit 96 dpi in der verlangten Größe (libgdiplus gibt neuen Bildern 0 dpi).
@@ -163,6 +175,22 @@ namespace omron.druck.Tests
             Assert.True(seiten >= 1);
             Assert.Equal(Enumerable.Range(1, seiten).Concat(Enumerable.Range(1, seiten)), Fusszeilen(engine).Select(f => f[0]));
             Assert.All(Fusszeilen(engine), f => Assert.Equal(seiten, f[2]));
+        }
+
+        // Passt die Standorttabelle nicht auf die Seite, geht sie auf der nächsten weiter, bis zur letzten Zeile.
+        [Fact]
+        public void StandortUeberZweiSeiten()
+        {
+            IUnityContainer container = Starte(new List<string>());
+            container.RegisterType<IPrintEngine, KurzeSeite>();
+            var konfiguration = container.Resolve<IDruckKonfiguration>();
+            konfiguration.Generator = konfiguration.Auslegung = konfiguration.Ertrag = false;
+
+            container.Resolve<IDruckService>().Drucken(konfiguration);
+
+            List<string> texte = AufzeichnendeEngine.Erzeugt.Single().Texte;
+            Assert.Contains("Projektdaten (Fortsetzung)", texte);
+            Assert.Contains("Höhe über NN", texte);
         }
 
         // Ist der Standort nicht zu finden, gibt GetStandort eine Warnung statt einer Ausnahme, und der Bericht lässt

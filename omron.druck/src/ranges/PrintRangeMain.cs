@@ -358,10 +358,10 @@ namespace omron.druck.ranges
         }
 
         /// <summary>
-        /// Prints the site table and, where it applies, a two-line notice. It returns false only
-        /// when not even the headline plus one blank line fits. Table continuation is tracked
-        /// through m_PrintProjektdaten and m_ProjektdatenLastKey, which doPrintTable updates by
-        /// reference.
+        /// Prints the site table and, where it applies, a two-line notice. It returns false when
+        /// the headline plus one blank line, the rest of the table or the notice does not fit.
+        /// Table continuation is tracked through m_PrintProjektdaten and m_ProjektdatenLastKey,
+        /// which doPrintTable updates by reference.
         /// </summary>
         public bool DoPrintProjektdaten(ref RectangleF p_PrintingArea)
         {
@@ -425,7 +425,7 @@ namespace omron.druck.ranges
             // finished on a later page.
             if (!String.IsNullOrEmpty(m_ProjektdatenLastKey))
             {
-                return true;
+                return false;
             }
 
             string language = m_VerwaltungsService.LadeLand();
