@@ -595,9 +595,7 @@ Namespace MehrereDaecher
                                                 ' The running sum restarts from the partial
                                                 ' verschaltung's power for every candidate. The
                                                 ' check below is therefore: total including this
-                                                ' tracker ≤ bezugsLeistung × maximum ratio. The
-                                                ' addition after the check is overwritten by the next
-                                                ' candidate.
+                                                ' tracker ≤ bezugsLeistung × maximum ratio.
                                                 summeAllerLeistungenAufEinemMPPTracker = verschaltungMPPT1.getGesamtPVLeistung_W(False)
                                                 If iAnzahlModuleString * iAnzahlString * PVModulAufEinemMPPTracker.Pmpp_W > Controller.WechselrichterController.getPdcMax_W(MPPTracker, aktuellerWechselrichter) Then
                                                     Continue For
@@ -605,7 +603,6 @@ Namespace MehrereDaecher
                                                 If summeAllerLeistungenAufEinemMPPTracker + iAnzahlModuleString * iAnzahlString * PVModulAufEinemMPPTracker.Pmpp_W > bezugsLeistung * leistungsVerhaeltnisMaximal Then
                                                     Continue For
                                                 End If
-                                                summeAllerLeistungenAufEinemMPPTracker += iAnzahlModuleString * iAnzahlString * PVModulAufEinemMPPTracker.Pmpp_W
                                             End If
 
                                             If p_Verschaltungsgrenzen(Dachnummer).AuslegungsVariante = Auslegung.Enum.AuslegungsVariante.DiehlAkoStandard OrElse _
