@@ -81,6 +81,8 @@ namespace Galnelio.Artikel.Tests
             Assert.True(schiene == schieneKopie);
             schieneKopie.Kabelkanal = true;
             Assert.False(schiene == schieneKopie);
+            schieneKopie = (Profil.Einlegeschienentyp)((System.ICloneable)schiene).Clone();
+            Assert.True(schiene == schieneKopie);
         }
     }
 }

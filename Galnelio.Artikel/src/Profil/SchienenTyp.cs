@@ -240,7 +240,7 @@ namespace Galnelio.Artikel.Profil
         ///   Clone
         /// </summary>
         /// <returns>Clone</returns>
-        public object Clone()
+        public virtual object Clone()
         {
             // The new object receives this object's property values unchanged through the copy
             // constructor. Whether tables and lists end up shared depends on those values alone.
@@ -261,7 +261,7 @@ namespace Galnelio.Artikel.Profil
 
         object ICloneable.Clone()
         {
-            return new Schienentyp(this);
+            return Clone();
         }
     }
 
@@ -376,6 +376,15 @@ namespace Galnelio.Artikel.Profil
         public static bool operator !=(Einlegeschienentyp p_ObjA, Einlegeschienentyp p_ObjB)
         {
             return !Equals((Object)p_ObjA, (Object)p_ObjB);
+        }
+
+        /// <summary>
+        ///   Clone
+        /// </summary>
+        /// <returns>Clone</returns>
+        public override object Clone()
+        {
+            return new Einlegeschienentyp(this);
         }
 
         /// <summary>
