@@ -83,6 +83,8 @@ namespace Galnelio.Artikel.Tests
             Assert.False(schiene == schieneKopie);
             schieneKopie = (Profil.Einlegeschienentyp)((System.ICloneable)schiene).Clone();
             Assert.True(schiene == schieneKopie);
+            schieneKopie.MaximaleModuldicke = new WertMitEinheit(40, Unit.MILLIMETER);
+            Assert.False(((System.IEquatable<Galnelio.Common.Interface.IPrimaerschluesselObjekt>)schiene).Equals(schieneKopie));
         }
     }
 }

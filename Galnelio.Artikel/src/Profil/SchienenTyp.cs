@@ -254,9 +254,9 @@ namespace Galnelio.Artikel.Profil
 
         bool IEquatable<IPrimaerschluesselObjekt>.Equals(IPrimaerschluesselObjekt other)
         {
-            // This compares all fields through the static Equals, so a different runtime type
-            // gives false.
-            return Equals((Object)this, (Object)other);
+            // This compares all fields through the overridden Equals(Object), so a derived type's
+            // own fields count too and a different runtime type gives false.
+            return Equals((Object)other);
         }
 
         object ICloneable.Clone()
