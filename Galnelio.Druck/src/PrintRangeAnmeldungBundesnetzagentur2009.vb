@@ -621,8 +621,9 @@ Public Class PrintRangeAnmeldungBundesnetzagentur2009
 	End Function
 	
 	''' <summary>
-	''' Draws the notice-type box on page 2: a heading line and three checkboxes. Only the first
-	''' checkbox follows p_erstmaligeMeldung; the other two are always printed unticked.
+	''' Draws the notice-type box on page 2: a heading line and three checkboxes. Only the
+	''' "erstmalige Meldung" checkbox follows p_erstmaligeMeldung; the other two are always
+	''' printed unticked.
 	''' </summary>
 	Private Function AngabenBlock(ByVal p_printingArea As RectangleF, p_erstmaligeMeldung As Boolean) As Decimal
 		Dim returnValue As Decimal
@@ -638,11 +639,11 @@ Public Class PrintRangeAnmeldungBundesnetzagentur2009
 		Me.PrintEngine.doPrintLine(Me.m_pen, p_printingArea.Left, p_printingArea.Top + 12, p_printingArea.Width + p_printingArea.Left, p_printingArea.Top + 12)
 		p_printingArea = Me.PrintEngine.transformRectangleF(p_printingArea, 0, 14)			
 		
-		Me.doPrintCheckBox(p_erstmaligeMeldung, New RectangleF(p_printingArea.Left + 6, p_printingArea.Top, p_printingArea.Width, p_printingArea.Height), "nachfolgende EEG-Inbetriebnahmemeldung", Me.m_fontArial9Regular, Brushes.Black, Alignment.LeftTop, 0.6F, 4, 4, 6)									
+		Me.doPrintCheckBox(False, New RectangleF(p_printingArea.Left + 6, p_printingArea.Top, p_printingArea.Width, p_printingArea.Height), "nachfolgende EEG-Inbetriebnahmemeldung", Me.m_fontArial9Regular, Brushes.Black, Alignment.LeftTop, 0.6F, 4, 4, 6)									
 		Me.PrintEngine.doPrintLine(Me.m_pen, p_printingArea.Left + 6, p_printingArea.Top + 8, p_printingArea.Width + p_printingArea.Left - 6, p_printingArea.Top + 8)
 		p_printingArea = Me.PrintEngine.transformRectangleF(p_printingArea, 0, 12)			
 		
-		Me.doPrintCheckBox(False, New RectangleF(p_printingArea.Left + 6, p_printingArea.Top, p_printingArea.Width, p_printingArea.Height), "erstmalige Meldung", Me.m_fontArial9Regular, Brushes.Black, Alignment.LeftTop, 0.6F, 4, 4, 6)				
+		Me.doPrintCheckBox(p_erstmaligeMeldung, New RectangleF(p_printingArea.Left + 6, p_printingArea.Top, p_printingArea.Width, p_printingArea.Height), "erstmalige Meldung", Me.m_fontArial9Regular, Brushes.Black, Alignment.LeftTop, 0.6F, 4, 4, 6)				
 		p_printingArea = Me.PrintEngine.transformRectangleF(p_printingArea, 0, 9)			
 		
 		m_sz = Me.PrintEngine.MeasureString("Anmeldung Anlagenbetreiber", Me.m_fontArial10Bold)

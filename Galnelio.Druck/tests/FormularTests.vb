@@ -28,6 +28,9 @@ Public Class FormularTests
         Assert.Contains("Kassel", engine.Texte)
         Assert.Contains((9.87D).ToString(), engine.Texte)
         Assert.Contains("Muster", engine.Texte)
+        ' Erstmalige Meldung: das Kästchen "erstmalige Meldung" ist angekreuzt, "nachfolgende EEG-Inbetriebnahmemeldung" nicht.
+        Assert.True(AufzeichnendeEngine.Pixel(engine.Bilder(1), 28, 38).GetBrightness() < 0.9F)
+        Assert.True(AufzeichnendeEngine.Pixel(engine.Bilder(1), 28, 26).GetBrightness() > 0.9F)
     End Sub
 
     <Fact>
