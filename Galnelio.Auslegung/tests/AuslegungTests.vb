@@ -292,4 +292,15 @@ Public Class AuslegungTests
         Assert.Equal(3, l_Klemmen)
     End Sub
 
+    <Fact>
+    Public Sub PhasenschieflastUebergehtVerschaltungOhneWechselrichter()
+        ' A 4600 VA single-phase inverter loads one phase alone; the wiring without an inverter loads none.
+        Dim l_WR As TestWechselrichter = Wechselrichter("WR-4600-1", 1, 4600D)
+        l_WR.AnzahlEinspeisePhasen = 1
+        Dim l_Kombination As New Kombination.Data
+        l_Kombination.addVerschaltung(EinTracker(l_WR, 9, 2), 1)
+        l_Kombination.addVerschaltung(New Verschaltung, 1)
+        Assert.Equal(4600.0, l_Kombination.getPhasenschieflast_W())
+    End Sub
+
 End Class

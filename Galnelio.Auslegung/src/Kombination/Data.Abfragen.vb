@@ -130,9 +130,9 @@ Namespace Kombination
             If Not m_listVerschaltungen Is Nothing Then
                 For Each v As Verschaltung In m_listVerschaltungen
                     ' Three-phase inverters load all phases equally and would not change the
-                    ' max-min difference, so they are skipped. Every wiring must have a
-                    ' Wechselrichter here.
-                    If v.Wechselrichter.AnzahlEinspeisePhasen = 3 Then Continue For
+                    ' max-min difference, so they are skipped, as are wirings without a
+                    ' Wechselrichter, which load no phase.
+                    If v.Wechselrichter Is Nothing OrElse v.Wechselrichter.AnzahlEinspeisePhasen = 3 Then Continue For
 
                     ' Each phase share goes to the phase with the lowest load, and ties go to A,
                     ' then B, then C. For example, a 6000 W two-phase inverter puts 3000 on A and
