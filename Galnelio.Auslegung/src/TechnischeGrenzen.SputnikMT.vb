@@ -49,9 +49,9 @@ Partial Public Class TechnischeGrenzen
             If i_SpannungsFaktor <= 0 Then
                 i_SpannungsFaktor = 1
             End If
-            ' Math.Max keeps the largest candidate, so this and the next bound can only raise the
-            ' limit from the line above, never lower it.
-            Me.m_maxAnzModuleProString(i_MPPTracker) = Math.Max(m_maxAnzModuleProString(i_MPPTracker),
+            ' Math.Min keeps the smallest candidate, so this bound can only lower the limit from
+            ' the line above, never raise it.
+            Me.m_maxAnzModuleProString(i_MPPTracker) = Math.Min(m_maxAnzModuleProString(i_MPPTracker),
                                                                 CInt(Math.Floor(m_PVModul.UmaxSystem_V * i_SpannungsFaktor / getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul))))
 
             Me.m_maxAnzModuleProString(i_MPPTracker) = Math.Max(m_maxAnzModuleProString(i_MPPTracker),
