@@ -49,12 +49,12 @@ Partial Public Class TechnischeGrenzen
             If i_SpannungsFaktor <= 0 Then
                 i_SpannungsFaktor = 1
             End If
-            ' Math.Min keeps the smallest candidate, so this bound can only lower the limit from
-            ' the line above, never raise it.
+            ' Math.Min keeps the smallest candidate, so this and the next bound can only lower the
+            ' limit from the line above, never raise it.
             Me.m_maxAnzModuleProString(i_MPPTracker) = Math.Min(m_maxAnzModuleProString(i_MPPTracker),
                                                                 CInt(Math.Floor(m_PVModul.UmaxSystem_V * i_SpannungsFaktor / getUOC(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, m_minTemperaturFuerMpp_grad, m_PVModul))))
 
-            Me.m_maxAnzModuleProString(i_MPPTracker) = Math.Max(m_maxAnzModuleProString(i_MPPTracker),
+            Me.m_maxAnzModuleProString(i_MPPTracker) = Math.Min(m_maxAnzModuleProString(i_MPPTracker),
                                                                 CInt(Math.Floor(Me.m_Wechselrichter.UmppMax_V / getUMPP(m_AuslegungsVariante, p_InitialwerteVerwenden, m_Einstrahlung_W_pro_qm, Me.m_minTemperaturFuerMpp_grad, Me.m_PVModul))))
 
             i_minSpannung = m_Wechselrichter.UmppMin_V

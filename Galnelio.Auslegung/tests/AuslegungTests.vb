@@ -167,6 +167,7 @@ Public Class AuslegungTests
     <Theory>
     <InlineData(Galnelio.Auslegung.Enum.AuslegungsVariante.Standard)>
     <InlineData(Galnelio.Auslegung.Enum.AuslegungsVariante.Tripower)>
+    <InlineData(Galnelio.Auslegung.Enum.AuslegungsVariante.SputnikMTSerie)>
     Public Sub TechnischeGrenzenHaltenMaximaleEingangsspannungMitLeerlaufspannung(ByVal p_Variante As Galnelio.Auslegung.Enum.AuslegungsVariante)
         Dim l_WR As TestWechselrichter = Wechselrichter("WR-600", 2, 5000D)
         l_WR.UdcMax_V = 600D
