@@ -102,6 +102,10 @@ Partial Public Class Verschaltung
 
         For i As Integer = 0 To Me.Wechselrichter.AnzahlMppTracker - 1
             modul = Me.getPVModulAnMPPT(i)
+            ' Trackers without a module are skipped, as in CheckStrom.
+            If modul Is Nothing Then
+                Continue For
+            End If
             Dim leerlaufspannung As Decimal = modul.getUoc_V(p_MinTemperatur, 1000, True)
 
             minModule = p_DCOptimizer.DCO_pro_Strang_Min_3Phasig

@@ -304,4 +304,12 @@ Public Class AuslegungTests
         Assert.Equal(4600.0, l_Kombination.getPhasenschieflast_W())
     End Sub
 
+    <Fact>
+    Public Sub OptimiererZaehlenNurTrackerMitModulen()
+        ' Tracker 1 carries no module: the one string of 20 modules on tracker 0 takes 20 optimizers.
+        Dim l_Verschaltung As New Verschaltung With {.Wechselrichter = Wechselrichter("WR-8000-2", 2, 8000D), .PVModul = Modul(), .ArrAnschlussklemmen = New Anschlussklemme.DataList}
+        l_Verschaltung.ArrAnschlussklemmen.setAnschlussklemme(2, 0, 20, 1, 0, 0, 30, 0, Modul())
+        Assert.Equal(20, l_Verschaltung.getAnzahlOptimizer(-10D, New TestDCOptimierer With {.DCO_pro_Strang_Min_3Phasig = 16, .DCO_pro_Strang_Max_3Phasig = 50}))
+    End Sub
+
 End Class
