@@ -312,4 +312,9 @@ Public Class AuslegungTests
         Assert.Equal(20, l_Verschaltung.getAnzahlOptimizer(-10D, New TestDCOptimierer With {.DCO_pro_Strang_Min_3Phasig = 16, .DCO_pro_Strang_Max_3Phasig = 50}))
     End Sub
 
+    <Fact>
+    Public Sub StufenMitVerschiedenerAnzahlOderLeitungSindNichtGleich()
+        Assert.False(New Stufe.Reduzierer With {.Anzahl = 1} = New Stufe.Reduzierer With {.Anzahl = 2})
+    End Sub
+
 End Class

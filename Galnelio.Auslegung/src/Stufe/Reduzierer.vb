@@ -165,7 +165,7 @@ Namespace Stufe
             End If
 
             If (p_objA.Freischalter Is Nothing And p_objB.Freischalter Is Nothing) Then
-                Return True
+                Return p_objA.Anzahl = p_objB.Anzahl
             Else
                 If (p_objA.Freischalter.Equals(p_objB.Freischalter) = False) Then Return False
             End If
