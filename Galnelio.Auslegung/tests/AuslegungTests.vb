@@ -315,6 +315,9 @@ Public Class AuslegungTests
     <Fact>
     Public Sub StufenMitVerschiedenerAnzahlOderLeitungSindNichtGleich()
         Assert.False(New Stufe.Reduzierer With {.Anzahl = 1} = New Stufe.Reduzierer With {.Anzahl = 2})
+        Dim l_Zwei As New Stufe.Strangkoppelleitung.DataList(New List(Of Stufe.Strangkoppelleitung.Data) From {New Stufe.Strangkoppelleitung.Data With {.AnzahlKnoten = 2}})
+        Dim l_Drei As New Stufe.Strangkoppelleitung.DataList(New List(Of Stufe.Strangkoppelleitung.Data) From {New Stufe.Strangkoppelleitung.Data With {.AnzahlKnoten = 3}})
+        Assert.False(Stufe.Strangkoppelleitung.DataList.Equals(l_Zwei, l_Drei))
     End Sub
 
 End Class

@@ -140,6 +140,9 @@ Public Class DataList
                     Return False
                 End If
             End If
+            If (Strangkoppelleitung.Data.Equals(objA.StrangkoppelleitungData.Item(i), objB.StrangkoppelleitungData.Item(i)) = False) Then
+                Return False
+            End If
         Next
         Return True
     End Function
