@@ -320,4 +320,12 @@ Public Class AuslegungTests
         Assert.False(Stufe.Strangkoppelleitung.DataList.Equals(l_Zwei, l_Drei))
     End Sub
 
+    <Fact>
+    Public Sub AdapterMitUnbekanntemElementMitInhaltMeldetDenLesefehler()
+        ' A file from a newer program with an element the adapter does not know, holding a child element.
+        Dim l_Reader As Xml.XmlReader = Xml.XmlReader.Create(New IO.StringReader("<Adapter><Base><Anzahl>2</Anzahl></Base><Neu><Teil /></Neu></Adapter>"))
+        l_Reader.MoveToContent()
+        Assert.Throws(Of Xml.XmlException)(Sub() Call New Stufe.Adapter().ReadXml(l_Reader))
+    End Sub
+
 End Class

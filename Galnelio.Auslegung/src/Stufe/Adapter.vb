@@ -94,16 +94,17 @@ Partial Public Class Adapter
             reader.ReadEndElement()
 
         Catch ex As Exception
-            ' Errors are only logged, and the caller gets no exception.
+            ' Errors are logged and passed on to the caller.
             Console.WriteLine("..." & ex.Message & "..." & ex.StackTrace)
+            Throw
         End Try
     End Sub
 
     Private Shared Sub PruefeVerbindungsTyp(ByVal p_Type As Type)
         If p_Type.IsAbstract OrElse
             Not GetType(Galnelio.Interface.Elektrik.IVerbindung).IsAssignableFrom(p_Type) Then
-            ' This exception is caught in ReadXml, so reading stops and the adapter keeps only the
-            ' values read so far.
+            ' ReadXml logs this exception and passes it on, so reading stops and the adapter keeps
+            ' only the values read so far.
             Throw New InvalidCastException(p_Type.FullName)
         End If
     End Sub
