@@ -244,6 +244,10 @@ namespace omron.ergebnis.Tests
             Assert.Same(neu.Verschaltung, optimal.getVerschaltungen(false)[0]);
             Assert.Equal(alt.getAnzahlModuleProStrangAnMPPT(0) - 1, neu.MpptListe[0].ModuleAnzahl);
             Assert.True(ertrag.Gesamtertrag < vorher);
+            // Ertrag und PR der Zeile sind die der neuen Verschaltung, nicht die der alten
+            IVerschaltungsErtrag zeile = ertrag.VerschaltungsErtraege.First(p_Ve => p_Ve.Index == 0);
+            Assert.Equal(zeile.Ertrag, neu.Jahresertrag);
+            Assert.Equal(zeile.PerformanceRatio, neu.PerformanceRation);
             string pvLeistung = anlage.PvLeistungGesamt;
             Assert.Equal((optimal.getGesamtPVLeistung_W(true) / 1000).ToString("F2", CultureInfo.CurrentUICulture), pvLeistung);
             Assert.NotEqual((11.8).ToString("F2", CultureInfo.CurrentUICulture), pvLeistung);

@@ -473,9 +473,11 @@ namespace omron.ergebnis.services
             g_Neu.Verschaltung = g_Verschaltungen;
             g_Neu.Leistungsverhaeltnis = g_Verschaltungen.getLeistungsverhaeltnis_prozent(true, true, g_CosPhi);
             g_Neu.MpptListe = new System.Collections.ObjectModel.ObservableCollection<IMpptEingabeM>();
-            // Yield is computed for the whole result. A failed calculation leaves Jahresertrag and
-            // PerformanceRation unset.
-            var g_AntwortObjekt = m_ErgebnisOberflaecheService.CalcErtrag();
+            // Yield is computed for a copy of the combination with the new wiring in the old one's
+            // place. A failed calculation leaves Jahresertrag and PerformanceRation unset.
+            var g_Kombination = GetKombination().getKombination(0).Copy();
+            g_Kombination.setVerschaltung(GetKombination().getKombination(0).getVerschaltungen(false).IndexOf(p_VerschaltungM.Verschaltung), g_Verschaltungen);
+            var g_AntwortObjekt = m_ErgebnisOberflaecheService.CalcErtrag(g_Kombination);
             if (g_AntwortObjekt.Erfolgreich)
             {
                 // The entries carry the index of their wiring in the combination.
