@@ -348,8 +348,10 @@ namespace omron.ergebnis.services
 
                 MemoryStream L_Stream = new MemoryStream();
                 encoder.Save(L_Stream);
+                // The image is read from the start of the stream and keeps using it, so the stream
+                // stays open.
+                L_Stream.Position = 0;
                 Image L_Image = System.Drawing.Image.FromStream(L_Stream);
-                L_Stream.Close();
 
                 tempReturn = m_AntwortHelperService.GetAntwortObjekt<Image>(true, L_Image);
                 diagramWindow.Close();
