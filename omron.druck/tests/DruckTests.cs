@@ -13,6 +13,7 @@ using omron.contracts.antwort;
 using omron.contracts.druck;
 using omron.contracts.enums;
 using omron.contracts.events;
+using omron.contracts.models;
 using omron.contracts.services;
 using omron.ergebnis.Tests;
 using Xunit;
@@ -76,6 +77,22 @@ namespace omron.druck.Tests
             var bild = new Bitmap((int)p_Breite, (int)p_Hoehe);
             bild.SetResolution(96, 96);
             return m_Antwort.GetAntwortObjekt<Image>(true, bild);
+        }
+    }
+
+    /// <summary>Der Standortdienst des Moduls omron.verwaltung, der zu keinem Standort ein Land findet.</summary>
+    public class StandortOhneLand : omron.verwaltung.services.StandortService, IStandortService
+    {
+        private readonly IAntwortHelperService m_Antwort;
+
+        public StandortOhneLand(IFileAccessService p_F, IUnityContainer p_C, IAntwortHelperService p_A) : base(p_F, p_C, p_A)
+        {
+            m_Antwort = p_A;
+        }
+
+        public new IAntwortObjekt<IKategorieM> GetLandByKategorieId(string p_KategorieId)
+        {
+            return m_Antwort.GetAntwortObjekt<IKategorieM>(false, null);
         }
     }
 
@@ -194,7 +211,7 @@ namespace omron.druck.Tests
         }
 
         // Ist der Standort nicht zu finden, gibt GetStandort eine Warnung statt einer Ausnahme, und der Bericht lässt
-        // die Projektdaten weg; Dächer, Ertrag und Auslegung bleiben.
+        // die Projektdaten weg; Dächer, Ertrag und Auslegung bleiben. Fehlt nur sein Land, bleibt das Land leer.
         [Fact]
         public void OhneStandort()
         {
@@ -209,6 +226,12 @@ namespace omron.druck.Tests
             Assert.Contains("Gesamtertrag", texte);
             Assert.Contains(texte, t => t.StartsWith("PV-Generator 2"));
             Assert.Contains(texte, t => t.StartsWith("Verschaltung 1 = "));
+
+            container = Starte(new List<string>());
+            container.RegisterType<IStandortService, StandortOhneLand>(new ContainerControlledLifetimeManager());
+            container.Resolve<IDruckService>().Drucken(container.Resolve<IDruckKonfiguration>());
+            texte = AufzeichnendeEngine.Erzeugt.Single().Texte;
+            Assert.Equal("Frankfurt am Main", texte[texte.IndexOf("Ort") + 1]);
         }
     }
 }

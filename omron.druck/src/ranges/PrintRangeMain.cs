@@ -144,8 +144,8 @@ namespace omron.druck.ranges
                 m_Standort = standort.Daten;
 
                 // The country lookup runs only once the site is known. m_Kategorie can still stay
-                // null when the site loads but the lookup fails, even though
-                // AllowProjektdatenDrucken then returns true.
+                // null when the site loads but the lookup fails; AllowProjektdatenDrucken then
+                // returns true and the country is printed empty.
                 IAntwortObjekt<IKategorieM> kategorie = m_StandortService.GetLandByKategorieId(m_Standort.Item1.KategorieId);
                 if (kategorie.Erfolgreich)
                 {
@@ -390,12 +390,12 @@ namespace omron.druck.ranges
             }
 
             // Name lookup falls back in three steps: the current UI culture, then en-GB, then the
-            // first stored name. First() throws when the names dictionary is empty, and
-            // m_Kategorie must be non-null to get this far.
+            // first stored name. First() throws when the names dictionary is empty. Without a
+            // country (m_Kategorie null) the country name stays empty.
             string culture = Thread.CurrentThread.CurrentUICulture.IetfLanguageTag;
             //culture bezogene Namen im Standort
             string cityName = m_Standort.Item1.Names.ContainsKey(culture) ? m_Standort.Item1.Names[culture] : String.Empty;
-            string countryName = m_Kategorie.Names.ContainsKey(culture) ? m_Kategorie.Names[culture] : String.Empty;
+            string countryName = m_Kategorie != null && m_Kategorie.Names.ContainsKey(culture) ? m_Kategorie.Names[culture] : String.Empty;
 
             //englische Namen im Standort
             culture = new CultureInfo("en-GB").IetfLanguageTag;
@@ -403,7 +403,7 @@ namespace omron.druck.ranges
             {
                 cityName = m_Standort.Item1.Names.ContainsKey(culture) ? m_Standort.Item1.Names[culture] : m_Standort.Item1.Names.First().Value;
             }
-            if (String.IsNullOrEmpty(countryName))
+            if (String.IsNullOrEmpty(countryName) && m_Kategorie != null)
             {
                 countryName = m_Kategorie.Names.ContainsKey(culture) ? m_Kategorie.Names[culture] : m_Kategorie.Names.First().Value;
             }
