@@ -9,6 +9,7 @@ using Galnelio.Auslegung.Kombination;
 using Microsoft.Practices.Prism.Events;
 using Microsoft.Practices.Prism.Regions;
 using Microsoft.Practices.Unity;
+using omron.contracts.antwort;
 using omron.contracts.data;
 using omron.contracts.enums;
 using omron.contracts.events;
@@ -101,6 +102,12 @@ namespace omron.generator.Tests
             Assert.Equal(new[] { "HB", "PV-B72M-370", "15", "35.5", "190" }, new[] { wieder.ModulHersteller, wieder.ModulTyp, wieder.ModulAnzahl, wieder.Neigung, wieder.Ausrichtung });
             // Das Modul des Dachs behält seine Temperaturkoeffizienten
             Assert.True(geoeffnet.Resolve<IVerwaltungsService>().LadeTeilgenerator(1).Modul.TkLeerlaufspannungMvProK < 0);
+
+            // Eine neu geladene Datenbank ohne Hersteller lässt die Herstellerliste leer
+            geoeffnet.RegisterType<IGeneratorService, NeuGeladenOhneHersteller>(new ContainerControlledLifetimeManager());
+            var leer = geoeffnet.Resolve<IGeneratorVm>();
+            geoeffnet.Resolve<IEventAggregator>().GetEvent<DatenbankNeugeladenEvent>().Publish(null);
+            Assert.True(leer.HerstellerListe.IsEmpty);
         }
 
         // Standort, Land, cos phi, Grenzen, Schieflast, Temperaturen und Einstrahlungsanpassung gehen beim Verlassen
@@ -171,6 +178,23 @@ namespace omron.generator.Tests
             Thread.CurrentThread.CurrentUICulture = new CultureInfo("en-GB");
             modul.Wirkungsgrad = "19.5";
             Assert.Equal(0.195, modul.GetModel().Wirkungsgrad, 6);
+        }
+    }
+
+    // Der Dienst des Moduls, dessen neu geladene Datenbank keinen Hersteller hat.
+    class NeuGeladenOhneHersteller : omron.generator.services.GeneratorService, IGeneratorService
+    {
+        private readonly IAntwortHelperService m_Antwort;
+
+        public NeuGeladenOhneHersteller(IUnityContainer p_C, IAntwortHelperService p_A, IVerwaltungsService p_V, IFileAccessService p_F, IEventAggregator p_E)
+            : base(p_C, p_A, p_V, p_F, p_E)
+        {
+            m_Antwort = p_A;
+        }
+
+        public new IAntwortObjekt<System.Collections.ObjectModel.ObservableCollection<IHerstellerM>> GetPvModulHersteller(bool p_Force = false)
+        {
+            return p_Force ? m_Antwort.GetAntwortObjekt(true, new System.Collections.ObjectModel.ObservableCollection<IHerstellerM>()) : base.GetPvModulHersteller(p_Force);
         }
     }
 

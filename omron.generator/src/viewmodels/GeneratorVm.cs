@@ -169,10 +169,11 @@ namespace omron.generator.viewmodels
                     HerstellerListe.MoveCurrentToFirst();
                 }
 
-                // currentHersteller is read again here and dereferenced without a check, so an
-                // empty maker list throws.
+                // currentHersteller is read again here; with an empty maker list there is none
+                // and no module list to load.
                 currentHersteller = HerstellerListe.CurrentItem as IHerstellerVm;
                 HerstellerListe.CurrentChanged += HerstellerListeCurrentChanged;
+                if (currentHersteller == null) return;
 
                 ModulHersteller = currentHersteller.Id;
                 antwortModelModul = m_GeneratorService.GetPvModulTypen(currentHersteller);
