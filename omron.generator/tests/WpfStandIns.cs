@@ -138,19 +138,3 @@ namespace System.Windows.Controls
     public class TabControl { }
     public class ComboBox { }
 }
-
-namespace System.Windows.Input
-{
-    // Der Wartecursor beim Neuladen der Datenbanken.
-    public class Cursor { }
-
-    public static class Cursors
-    {
-        public static Cursor Wait { get { return new Cursor(); } }
-    }
-
-    public static class Mouse
-    {
-        public static Cursor OverrideCursor { get; set; }
-    }
-}

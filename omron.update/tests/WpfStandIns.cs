@@ -2,7 +2,7 @@
 // die ViewModels und der Dialogdienst (omron.verwaltung) laden, stehen hier unter ihren WPF-Namen; UpdateTests leitet die Suche nach
 // beiden Assemblies auf diese Assembly um (wie die Tests von omron.generator; stubs/PresentationCore.Mono hat kein ImageSource, das
 // IModalDialogService nennt). Es läuft keine Anwendung (Current bleibt null); MessageBox merkt sich die Titel und gibt
-// die vorgegebene Antwort (ohne Vorgabe None, wie ein geschlossenes Fenster), der Wartecursor wird nur gemerkt.
+// die vorgegebene Antwort (ohne Vorgabe None, wie ein geschlossenes Fenster); der Wartecursor steht in WpfCursor.cs.
 using System.Collections.Generic;
 
 namespace System.Windows
@@ -44,19 +44,4 @@ namespace System.Windows.Controls
 namespace System.Windows.Media
 {
     public class ImageSource { }
-}
-
-namespace System.Windows.Input
-{
-    public class Cursor { }
-
-    public static class Cursors
-    {
-        public static Cursor Wait { get { return new Cursor(); } }
-    }
-
-    public static class Mouse
-    {
-        public static Cursor OverrideCursor { get; set; }
-    }
 }
