@@ -312,6 +312,30 @@ namespace omron.verwaltung.Tests
             Directory.CreateDirectory(datei);
             Assert.False(service.SpeichereProjekt());
         }
+
+        // Beim Öffnen behält ein Dach mit einem eigenen Modul dessen Nummer, ein fremdes Modul wird unter seiner neuen
+        // Nummer gefunden, und kein Modul kommt doppelt in die eigenen Module, auch nicht beim Öffnen des danach
+        // gespeicherten Projekts.
+        [Fact]
+        public void ProjektOeffnen_EigeneModuleNichtDoppelt()
+        {
+            string ordner = NeuerOrdner();
+            string datei = Path.Combine(ordner, "halle.pvp");
+            var gespeichert = SpeichereProjekt(Starte(ordner), datei);
+            gespeichert.SpeichereBenutzerPvModulDatenbank(new List<IPvModulM> { Modul("8001", "Eigen 260") });
+            gespeichert.SpeicherTeilgenerator(3, "Eigen", "8001", 10, 20, 180, Modul("8001", "Eigen 260"));
+            Assert.True(gespeichert.SpeichereProjekt());
+
+            var service = Starte(ordner).Resolve<IVerwaltungsService>();
+            for (int i = 0; i < 2; i++)
+            {
+                service.OeffneProjekt(datei);
+                Assert.Equal(new[] { "8002", "8001" }, new[] { service.LadeTeilgenerator(2).PvModulSolSArtNr, service.LadeTeilgenerator(3).Modul.ArtNr });
+                Assert.NotNull(service.GetAuslegungsPvModul(2));
+                Assert.Equal(new[] { "8001", "8002" }, service.GetBenutzerPvModulDatenbank().Daten.Select(p_M => p_M.ArtNr));
+                Assert.True(service.SpeichereProjekt());
+            }
+        }
     }
 
     // Stand-in fuer den Auslegungsdienst (omron.ergebnis): merkt sich nur das Laden.

@@ -408,13 +408,18 @@ namespace omron.verwaltung.services
                         }
                         else
                         {
-                            // A sub-array whose module is not in the catalogue is registered as a
-                            // user module under a new number: 8000 when there are no user modules,
-                            // otherwise the highest numeric user number plus one.
+                            // A sub-array whose module is not in the catalogue keeps it when a
+                            // user module has its article number; otherwise the module is
+                            // registered as a user module under a new number: 8000 when there are
+                            // no user modules, otherwise the highest numeric user number plus one.
                             int tempNr = 8000;
                             // Called for its side effect of filling m_BenutzerModule from the
                             // file; the returned answer is not used.
                             this.GetBenutzerPvModulDatenbank();
+                            if (m_BenutzerModule.Any(p_M => p_M.ArtNr == tg.Value.PvModulSolSArtNr))
+                            {
+                                continue;
+                            }
                             if (m_BenutzerModule != null && m_BenutzerModule.Any())
                             {
                                 List<string> artNrs = m_BenutzerModule.Select(p_M => p_M.ArtNr).ToList();
@@ -429,10 +434,12 @@ namespace omron.verwaltung.services
                                     tempNr = nrs.Max() + 1;
                                 }
                             }
-                            // Overwrites the article number on the sub-array's own module object,
-                            // so the project now carries the new number for that module. The user
-                            // list gains it in memory only; nothing is written to disk here.
+                            // Overwrites the article number on the sub-array's own module object
+                            // and the sub-array's, so the project now carries the new number for
+                            // that module. The user list gains it in memory only; nothing is
+                            // written to disk here.
                             tg.Value.Modul.ArtNr = tempNr.ToString(System.Globalization.CultureInfo.InvariantCulture);
+                            tg.Value.PvModulSolSArtNr = tg.Value.Modul.ArtNr;
                             m_BenutzerModule.Add(tg.Value.Modul);
 
                             m_EventAggregator.GetEvent<DatenbankNeugeladenEvent>().Publish(null);
