@@ -336,6 +336,19 @@ namespace omron.verwaltung.Tests
                 Assert.True(service.SpeichereProjekt());
             }
         }
+
+        // Ein Zahlenfeld, dessen gebundene Eigenschaft noch null ist, gilt als ungültig und meldet den Fehlertext.
+        [Fact]
+        public void ZahlenfeldOhneWertIstUngueltig()
+        {
+            var regel = new omron.verwaltung.validation.LimitedNumberAttribute { MinValue = 0, ErrorKey = "FehlerZahl" };
+            var feld = new System.Windows.Data.BindingExpression { DataItem = new PvModulM(), ParentBinding = new System.Windows.Data.Binding { Path = new PropertyPath { Path = "ArtNr" } } };
+            string meldung;
+            Assert.False(regel.Validate(feld, out meldung));
+            Assert.Equal(Resources.FehlerZahl, meldung);
+            Assert.False(regel.Validate(null, out meldung));
+            Assert.True(regel.Validate("12", out meldung));
+        }
     }
 
     // Stand-in fuer den Auslegungsdienst (omron.ergebnis): merkt sich nur das Laden.

@@ -60,8 +60,9 @@ namespace omron.verwaltung.validation
          double l_Value;
          // Parsing uses the UI culture's number format, so separators follow the chosen language.
          // With de-DE, "1.234,5" parses as 1234.5; NumberStyles.Number allows a sign, a decimal
-         // point and group separators.
-         bool l_Valid = double.TryParse(l_StringToCheck.ToString(), NumberStyles.Number, Thread.CurrentThread.CurrentUICulture.NumberFormat, out l_Value);
+         // point and group separators. Convert.ToString turns null into an empty string, so a
+         // null value counts as invalid.
+         bool l_Valid = double.TryParse(Convert.ToString(l_StringToCheck), NumberStyles.Number, Thread.CurrentThread.CurrentUICulture.NumberFormat, out l_Value);
          if (l_Valid && Math.Abs(MinValue - double.MinValue) > double.Epsilon)
          {
             l_Valid = l_Value >= MinValue;
