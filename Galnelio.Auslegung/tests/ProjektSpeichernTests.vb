@@ -123,4 +123,16 @@ Public Class ProjektSpeichernTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub GeaenderteStreckenlisteErsetztDieAlteUndIndizesZaehlenBeimVergleich()
+        Dim l_Listen As Verkabelung.StreckeListeArray = Auslegung().getVerschaltungen(False).Single().Verkabelung.KabelStreckeListeArr
+        ' Same start and end index and as many runs as before, but a longer run.
+        Dim l_Neu As New Verkabelung.StreckeList(2, 5)
+        l_Neu.m_arrVerkableungStreckeListe = {New Verkabelung.Strecke(Nothing, 20D, Nothing, Nothing, Nothing, 1)}
+        Assert.True(l_Listen.addStreckeliste(l_Neu))
+        Assert.Equal(20.0, l_Listen.getkabelstreckenlistenarr().Single().m_arrVerkableungStreckeListe.Single().EinfacheLaenge_m)
+        Assert.False(l_Listen.addStreckeliste(l_Neu))
+        Assert.False(Verkabelung.StreckeList.Equals(New Verkabelung.StreckeList(2, 5), New Verkabelung.StreckeList(3, 5)))
+    End Sub
+
 End Class

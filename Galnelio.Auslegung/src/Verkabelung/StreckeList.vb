@@ -292,6 +292,10 @@ Public Class StreckeList
             Return True
         End If
 
+        If (objA.StartIndex <> objB.StartIndex Or objA.EndIndex <> objB.EndIndex) Then
+            Return False
+        End If
+
         If (objA.m_arrVerkableungStreckeListe Is Nothing And objB.m_arrVerkableungStreckeListe IsNot Nothing) Then
             Return False
         End If
@@ -307,6 +311,19 @@ Public Class StreckeList
         If (objA.m_arrVerkableungStreckeListe.GetLength(0) <> objB.m_arrVerkableungStreckeListe.GetLength(0)) Then
             Return False
         End If
+
+        ' Die Strecken werden an gleicher Position mit ihren Werten verglichen.
+        For i As Integer = 0 To objA.m_arrVerkableungStreckeListe.GetLength(0) - 1
+            Dim streckeA As IStrecke = objA.m_arrVerkableungStreckeListe(i)
+            Dim streckeB As IStrecke = objB.m_arrVerkableungStreckeListe(i)
+            If streckeA Is Nothing Or streckeB Is Nothing Then
+                If streckeA IsNot streckeB Then Return False
+            ElseIf streckeA.EinfacheLaenge_m <> streckeB.EinfacheLaenge_m Or streckeA.DachID <> streckeB.DachID _
+                Or Not Object.Equals(streckeA.Anschluss, streckeB.Anschluss) Or Not Object.Equals(streckeA.Stecker, streckeB.Stecker) _
+                Or Not Object.Equals(streckeA.StreckenTyp, streckeB.StreckenTyp) Or Not Object.Equals(streckeA.Kabel, streckeB.Kabel) Then
+                Return False
+            End If
+        Next
         Return True
     End Function
 
