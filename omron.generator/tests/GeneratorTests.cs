@@ -153,6 +153,34 @@ namespace omron.generator.Tests
             Assert.False(seite.DenmarkKp100LOnly);
             Assert.Equal("80", seite.LeistungsverhaeltnisMin);
         }
+
+        // Eine neu geladene Datenbank gibt dem Dach das Modul, das die Liste zeigt: mit geänderten Daten, und
+        // ein anderes, wenn das gewählte fehlt.
+        [Fact]
+        public void NeuGeladeneDatenbankGibtDemDachDasGezeigteModul()
+        {
+            var container = Starte(NeuerOrdner(), true);
+            container.RegisterType<IGeneratorService, NeuGeladenMitGeaendertenModulen>(new ContainerControlledLifetimeManager());
+            var dienst = (NeuGeladenMitGeaendertenModulen)container.Resolve<IGeneratorService>();
+            var verwaltung = container.Resolve<IVerwaltungsService>();
+            var dach = container.Resolve<IGeneratorVm>();
+            dach.Selected = true;
+            Waehle<IHerstellerVm>(dach.HerstellerListe, p_H => p_H.Id == "HB");
+            Waehle<IPvModulVm>(dach.ModulListe, p_M => p_M.ArtNr == "PV-B72M-370");
+
+            dienst.Tk = -1.5;
+            container.Resolve<IEventAggregator>().GetEvent<DatenbankNeugeladenEvent>().Publish(null);
+            dach.Selected = false;
+            Assert.Equal(-1.5, verwaltung.LadeTeilgenerator(1).Modul.TkLeerlaufspannungMvProK);
+
+            dach.Selected = true;
+            dienst.Fehlt = "PV-B72M-370";
+            container.Resolve<IEventAggregator>().GetEvent<DatenbankNeugeladenEvent>().Publish(null);
+            dach.Selected = false;
+            ITeilgenerator teil = verwaltung.LadeTeilgenerator(1);
+            Assert.Equal(new[] { "PV-B-CDTE-117", "PV-B-CDTE-117", "PV-B-CDTE-117" },
+                         new[] { ((IPvModulVm)dach.ModulListe.CurrentItem).ArtNr, teil.PvModulSolSArtNr, teil.Modul.ArtNr });
+        }
     }
 
     public class PvModulTests
@@ -195,6 +223,30 @@ namespace omron.generator.Tests
         public new IAntwortObjekt<System.Collections.ObjectModel.ObservableCollection<IHerstellerM>> GetPvModulHersteller(bool p_Force = false)
         {
             return p_Force ? m_Antwort.GetAntwortObjekt(true, new System.Collections.ObjectModel.ObservableCollection<IHerstellerM>()) : base.GetPvModulHersteller(p_Force);
+        }
+    }
+
+    // Der Dienst des Moduls, dessen neu geladene Datenbank die Module mit anderem Temperaturkoeffizienten oder ohne
+    // ein Modul liefert.
+    class NeuGeladenMitGeaendertenModulen : omron.generator.services.GeneratorService, IGeneratorService
+    {
+        public double Tk;
+        public string Fehlt;
+
+        public NeuGeladenMitGeaendertenModulen(IUnityContainer p_C, IAntwortHelperService p_A, IVerwaltungsService p_V, IFileAccessService p_F, IEventAggregator p_E)
+            : base(p_C, p_A, p_V, p_F, p_E)
+        {
+        }
+
+        public new IAntwortObjekt<System.Collections.ObjectModel.ObservableCollection<IPvModulM>> GetPvModulTypen(IHerstellerVm p_Hersteller)
+        {
+            var antwort = base.GetPvModulTypen(p_Hersteller);
+            foreach (IPvModulM modul in antwort.Daten.ToList())
+            {
+                if (modul.ArtNr == Fehlt) antwort.Daten.Remove(modul);
+                else if (Tk != 0) modul.TkLeerlaufspannungMvProK = Tk;
+            }
+            return antwort;
         }
     }
 

@@ -190,6 +190,9 @@ namespace omron.generator.viewmodels
                 }
 
                 ModulListe = new ListCollectionView(viewModelModul);
+                // Unlike the maker list, the handler is attached before the sort and the
+                // selection, so the model takes the module the list shows, with its reloaded data.
+                ModulListe.CurrentChanged += ModulListeCurrentChanged;
                 ModulListe.SortDescriptions.Add(new SortDescription("Name", ListSortDirection.Ascending));
                 if (currentModul != null)
                 {
@@ -206,7 +209,6 @@ namespace omron.generator.viewmodels
                 {
                     ModulListe.MoveCurrentToFirst();
                 }
-                ModulListe.CurrentChanged += ModulListeCurrentChanged;
 
 
                 RaisePropertyChanged(() => TkLeerlaufspannung);
