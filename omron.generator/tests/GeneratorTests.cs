@@ -181,6 +181,20 @@ namespace omron.generator.Tests
             Assert.Equal(new[] { "PV-B-CDTE-117", "PV-B-CDTE-117", "PV-B-CDTE-117" },
                          new[] { ((IPvModulVm)dach.ModulListe.CurrentItem).ArtNr, teil.PvModulSolSArtNr, teil.Modul.ArtNr });
         }
+
+        // Ohne gespeicherten Teilgenerator nimmt das Dach den ersten Hersteller und sein erstes Modul samt Daten,
+        // auch wenn der erste Hersteller schon gewählt ist.
+        [Fact]
+        public void DachOhneTeilgeneratorNimmtErstenHerstellerUndModul()
+        {
+            var container = Starte(NeuerOrdner(), true);
+            var dach = container.Resolve<IGeneratorVm>();
+            dach.Selected = true;
+            dach.Selected = false;
+            ITeilgenerator teil = container.Resolve<IVerwaltungsService>().LadeTeilgenerator(1);
+            string gezeigt = ((IPvModulVm)dach.ModulListe.CurrentItem).ArtNr;
+            Assert.Equal(new[] { "HA", gezeigt, gezeigt }, new[] { teil.PvModulHersteller, teil.PvModulSolSArtNr, teil.Modul == null ? null : teil.Modul.ArtNr });
+        }
     }
 
     public class PvModulTests

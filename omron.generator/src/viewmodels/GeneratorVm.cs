@@ -408,9 +408,11 @@ namespace omron.generator.viewmodels
             if (project == null)
             {
                 // With no saved sub-generator under this number, the model is reset and the first
-                // maker is selected, which reloads its modules.
+                // maker is selected, which reloads its modules; the Refresh runs the handler also
+                // when the first maker was already selected, so the model takes maker and module.
                 m_GeneratorService.ResetModel(ref m_Model);
                 HerstellerListe.MoveCurrentToFirst();
+                HerstellerListe.Refresh();
                 RaisePropertyChanged(String.Empty);
                 OnGeneratorChanged();
                 return;
