@@ -195,6 +195,29 @@ namespace omron.generator.Tests
             string gezeigt = ((IPvModulVm)dach.ModulListe.CurrentItem).ArtNr;
             Assert.Equal(new[] { "HA", gezeigt, gezeigt }, new[] { teil.PvModulHersteller, teil.PvModulSolSArtNr, teil.Modul == null ? null : teil.Modul.ArtNr });
         }
+
+        // Ein aus dem Projekt geladenes Dach meldet seine Anzahl, Neigung und Ausrichtung.
+        [Fact]
+        public void GeladenesDachMeldetAnzahlNeigungUndAusrichtung()
+        {
+            string ordner = NeuerOrdner();
+            var container = Starte(ordner, true);
+            var dach = container.Resolve<IGeneratorVm>();
+            dach.Selected = true;
+            Waehle<IHerstellerVm>(dach.HerstellerListe, p_H => p_H.Id == "HB");
+            dach.ModulAnzahl = "15";
+            dach.Neigung = "35.5";
+            dach.Ausrichtung = "190";
+            dach.Selected = false;
+            Assert.True(container.Resolve<IVerwaltungsService>().SpeichereProjekt());
+
+            var geoeffnet = Starte(ordner, false);
+            var gemeldet = new List<Tuple<int, int, string, double, double>>();
+            geoeffnet.Resolve<IEventAggregator>().GetEvent<GeneratorChangedEvent>().Subscribe(p_T => gemeldet.Add(p_T));
+            geoeffnet.Resolve<IGeneratorVm>().Selected = true;
+            Tuple<int, int, string, double, double> zuletzt = gemeldet.Last();
+            Assert.Equal(new object[] { 1, 15, 35.5, 190.0 }, new object[] { zuletzt.Item1, zuletzt.Item2, zuletzt.Item4, zuletzt.Item5 });
+        }
     }
 
     public class PvModulTests

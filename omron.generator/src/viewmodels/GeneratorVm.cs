@@ -435,15 +435,18 @@ namespace omron.generator.viewmodels
                     ModulListe.MoveCurrentTo(item);
                 }
             }
-            // These values are written straight into the model, so their setters and
-            // OnGeneratorChanged do not run; the RaisePropertyChanged below refreshes the
-            // bindings.
+            // These values are written straight into the model, so their setters do not run; the
+            // RaisePropertyChanged below refreshes the bindings, and OnGeneratorChanged publishes
+            // the values when they differ from the model's, so selecting an unchanged
+            // sub-generator publishes nothing.
+            Boolean geaendert = m_Model.ModulAnzahl != project.Modulanzahl || m_Model.Neigung != project.Neigung || m_Model.Ausrichtung != project.Ausrichtung;
             m_Model.ModulAnzahl = project.Modulanzahl;
             m_Model.Neigung = project.Neigung;
             m_Model.Ausrichtung = project.Ausrichtung;
 
 
             RaisePropertyChanged(String.Empty);
+            if (geaendert) OnGeneratorChanged();
         }
         #endregion
 
