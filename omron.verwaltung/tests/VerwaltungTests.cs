@@ -332,7 +332,7 @@ namespace omron.verwaltung.Tests
                 service.OeffneProjekt(datei);
                 Assert.Equal(new[] { "8002", "8001" }, new[] { service.LadeTeilgenerator(2).PvModulSolSArtNr, service.LadeTeilgenerator(3).Modul.ArtNr });
                 Assert.NotNull(service.GetAuslegungsPvModul(2));
-                Assert.Equal(new[] { "8001", "8002" }, service.GetBenutzerPvModulDatenbank().Daten.Select(p_M => p_M.ArtNr));
+                Assert.Equal(new[] { "8001", "8002" }, service.GetBenutzerPvModulDatenbank(true).Daten.Select(p_M => p_M.ArtNr));
                 Assert.True(service.SpeichereProjekt());
             }
         }

@@ -436,11 +436,12 @@ namespace omron.verwaltung.services
                             }
                             // Overwrites the article number on the sub-array's own module object
                             // and the sub-array's, so the project now carries the new number for
-                            // that module. The user list gains it in memory only; nothing is
-                            // written to disk here.
+                            // that module. The user list gains it and is written to its file, so
+                            // the reload announced below, which rereads that file, finds it.
                             tg.Value.Modul.ArtNr = tempNr.ToString(System.Globalization.CultureInfo.InvariantCulture);
                             tg.Value.PvModulSolSArtNr = tg.Value.Modul.ArtNr;
                             m_BenutzerModule.Add(tg.Value.Modul);
+                            this.SpeichereBenutzerPvModulDatenbank(m_BenutzerModule);
 
                             m_EventAggregator.GetEvent<DatenbankNeugeladenEvent>().Publish(null);
                         }
