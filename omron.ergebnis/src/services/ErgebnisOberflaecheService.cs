@@ -73,6 +73,10 @@ namespace omron.ergebnis.services
         /// The key is (azimuth, tilt) as truncated ints, with azimuth 360 stored as 0.
         /// </summary>
         private Dictionary<Tuple<int, int>, IHaeufigkeitenRueckgabe> m_WetsynErgebnisse;
+        /// <summary>
+        /// Held while the caches are rebuilt on the timer's thread and while a yield reads them.
+        /// </summary>
+        private readonly object m_EinstrahlungenSperre = new object();
         private bool m_ErtragNeuBerechnen;
 
         public ErgebnisOberflaecheService(IUnityContainer p_UnityContainer,
@@ -147,6 +151,7 @@ namespace omron.ergebnis.services
                                                  double p_Height)
         {
             IAntwortObjekt<Image> tempReturn = null;
+            Window diagramWindow = null;
 
             try
             {
@@ -324,7 +329,7 @@ namespace omron.ergebnis.services
                 // Showing the window loads the chart and applies its template before rendering.
                 // Placing it at (-width, -height) keeps it outside the visible screen. Measure and
                 // Arrange then fix the layout to the requested size.
-                Window diagramWindow = new Window
+                diagramWindow = new Window
                 {
                     Content = chart,
                     Height = p_Height,
@@ -354,11 +359,15 @@ namespace omron.ergebnis.services
                 Image L_Image = System.Drawing.Image.FromStream(L_Stream);
 
                 tempReturn = m_AntwortHelperService.GetAntwortObjekt<Image>(true, L_Image);
-                diagramWindow.Close();
             }
             catch (Exception ex)
             {
                 tempReturn = m_AntwortHelperService.GetAntwortObjekt<Image>(ex, Microsoft.Practices.Prism.Logging.Category.Warn);
+            }
+            finally
+            {
+                // The off-screen window is closed also when rendering or encoding fails.
+                if (diagramWindow != null) diagramWindow.Close();
             }
 
             return tempReturn;
@@ -689,6 +698,7 @@ namespace omron.ergebnis.services
             // This failed answer is returned as-is when p_Kombination is null.
             IAntwortObjekt<IErtrag> tempReturn = this.m_AntwortHelperService.GetAntwortObjekt<IErtrag>(false, null);
 
+            System.Threading.Monitor.Enter(this.m_EinstrahlungenSperre);
             try
             {
                 // A running timer means a change has not been processed yet. The timer is
@@ -853,6 +863,10 @@ namespace omron.ergebnis.services
             {
                 tempReturn = this.m_AntwortHelperService.GetAntwortObjekt<IErtrag>(ex, Microsoft.Practices.Prism.Logging.Category.Warn);
             }
+            finally
+            {
+                System.Threading.Monitor.Exit(this.m_EinstrahlungenSperre);
+            }
 
             // The flag is cleared on every path, including failure and a null combination.
             this.m_ErtragNeuBerechnen = false;
@@ -903,7 +917,10 @@ namespace omron.ergebnis.services
             // Stopping here turns the auto-resetting timer into a one-shot, so the calculation
             // runs once per burst.
             this.m_Timer.Stop();
-            this.CalcEinstrahlungen();
+            lock (this.m_EinstrahlungenSperre)
+            {
+                this.CalcEinstrahlungen();
+            }
         }
 
         private void AuslegungAbgeschlossen(DataList p_Ergebnis)
