@@ -31,4 +31,12 @@ Public Class DruckSeitenTests
         Dim fehler = Assert.ThrowsAny(Of Exception)(Sub() Call New AufzeichnendeEngine().Drucke())
         Assert.IsType(Of NullReferenceException)(fehler.InnerException)
     End Sub
+
+    ' Findet die Vorschau den Druckknopf ihrer Werkzeugleiste nicht (wie unter Mono), gilt er als nicht sichtbar.
+    <Fact>
+    Public Sub VorschauOhneDruckknopf()
+        Using vorschau As New Galnelio.Printing.PrintPreviewDialog(Nothing, "Test", New System.Drawing.Printing.PrintDocument())
+            Assert.False(vorschau.ShowCloseButtonOnToolStrip)
+        End Using
+    End Sub
 End Class

@@ -187,8 +187,10 @@ Public Class PrintPreviewDialog
 
     Public Property ShowCloseButtonOnToolStrip As Boolean
         Get
-            ' The button is looked up again on every get and set.
-            Return GetCloseButtonOnToolStrip.Visible
+            ' The button is looked up again on every get and set. Without a found button it
+            ' counts as hidden.
+            Dim closeButton As ToolStripButton = GetCloseButtonOnToolStrip()
+            Return closeButton IsNot Nothing AndAlso closeButton.Visible
         End Get
         Set(ByVal value As Boolean)
             ' Ohne gefundenen Button (z.B. andere Steuerelemente des Frameworks) bleibt alles wie es ist.
