@@ -233,5 +233,39 @@ namespace omron.druck.Tests
             texte = AufzeichnendeEngine.Erzeugt.Single().Texte;
             Assert.Equal("Frankfurt am Main", texte[texte.IndexOf("Ort") + 1]);
         }
+
+        // Ein Standort in Dänemark, nur für Anlagen bis 6 kW, mit 11,8 kW: passt der Hinweis darauf nicht mehr unter die
+        // fertige Standorttabelle, steht er oben auf der nächsten Seite, die Tabelle nur einmal, der Ertrag danach.
+        [Fact]
+        public void DaenemarkHinweisAufDerNaechstenSeite()
+        {
+            IUnityContainer container = Starte(new List<string>());
+            var verwaltung = container.Resolve<IVerwaltungsService>();
+            verwaltung.SpeichereLand("10131");
+            verwaltung.SpeicherGeneratorStandort("501", false, -10, 70, 4.6, CosPhiArt.Induktiv, 1.0, 80, 120, true, -10, 10, 0);
+            container.RegisterType<IPrintEngine, HalbeSeite>();
+            var konfiguration = container.Resolve<IDruckKonfiguration>();
+            konfiguration.Generator = konfiguration.Auslegung = false;
+
+            container.Resolve<IDruckService>().Drucken(konfiguration);
+
+            List<string> texte = AufzeichnendeEngine.Erzeugt.Single().Texte;
+            Assert.Equal(1, texte.Count(t => t == "Höhe über NN"));
+            Assert.Equal(new[] { "Höhe über NN", "Projektbericht", "Die Anlagenleistung liegt über 6 kW.", "Gesamtertrag" },
+                         texte.Where(t => t == "Höhe über NN" || t == "Projektbericht" || t.StartsWith("Die Anlagenleistung") || t == "Gesamtertrag").SkipWhile(t => t != "Höhe über NN").Take(4));
+            Assert.Equal("Projektdaten (Fortsetzung)", texte[texte.IndexOf("Die Anlagenleistung liegt über 6 kW.") - 1]);
+        }
+
+        /// <summary>Eine halbe Seite: 100 mm unterer Rand, die Standorttabelle passt, ihr Hinweis nicht mehr.</summary>
+        public class HalbeSeite : AufzeichnendeEngine
+        {
+            public HalbeSeite(IVerwaltungsService p_VerwaltungsService) : base(p_VerwaltungsService) { }
+
+            public override void DefaultBorder_mm(ref float r_Links, ref float r_Oben, ref float r_Rechts, ref float r_Unten)
+            {
+                base.DefaultBorder_mm(ref r_Links, ref r_Oben, ref r_Rechts, ref r_Unten);
+                r_Unten = 100;
+            }
+        }
     }
 }

@@ -361,7 +361,7 @@ namespace omron.druck.ranges
         /// Prints the site table and, where it applies, a two-line notice. It returns false when
         /// the headline plus one blank line, the rest of the table or the notice does not fit.
         /// Table continuation is tracked through m_PrintProjektdaten and m_ProjektdatenLastKey,
-        /// which doPrintTable updates by reference.
+        /// which doPrintTable updates by reference; "meldung" as last key holds back the notice.
         /// </summary>
         public bool DoPrintProjektdaten(ref RectangleF p_PrintingArea)
         {
@@ -371,8 +371,8 @@ namespace omron.druck.ranges
             SizeF size = PrintEngine.MeasureString(PrintRangeProjektdaten.Projektdaten, PrintEngine.FontHeadlineSub);
             lineheight = size.Height;
 
-            // A non-empty last key means the table broke on an earlier page, so the headline gets
-            // the continued suffix.
+            // A non-empty last key means the table or its notice broke on an earlier page, so the
+            // headline gets the continued suffix.
             PrintEngine.doPrintText(String.Format("{0}{1}", PrintRangeProjektdaten.Projektdaten, String.IsNullOrEmpty(m_ProjektdatenLastKey) ? String.Empty : PrintResource.Fortgesetzt),
                                     PrintEngine.FontHeadlineSub, PrintEngine.BrushText,
                                     p_PrintingArea, PrintEngine.Alignment.Left);
@@ -418,8 +418,17 @@ namespace omron.druck.ranges
                              { PrintRangeProjektdaten.HNN, String.Format("{0} {1}", m_Standort.Item2.HNN.ToString(Thread.CurrentThread.CurrentUICulture.NumberFormat), PrintResource.m) }
                          };
 
-            h = PrintEngine.doPrintTable(h, fields,
-                                         PrintRangeProjektdaten.Standort, p_PrintingArea.Bottom, ref m_PrintProjektdaten, ref m_ProjektdatenLastKey);
+            // "meldung" means the table was finished on an earlier page and only the notice is left.
+            if (m_ProjektdatenLastKey == "meldung")
+            {
+                m_ProjektdatenLastKey = String.Empty;
+                m_PrintProjektdaten = false;
+            }
+            else
+            {
+                h = PrintEngine.doPrintTable(h, fields,
+                                             PrintRangeProjektdaten.Standort, p_PrintingArea.Bottom, ref m_PrintProjektdaten, ref m_ProjektdatenLastKey);
+            }
 
             // The table stopped part-way, so the notice below is held back until the table has
             // finished on a later page.
@@ -447,11 +456,13 @@ namespace omron.druck.ranges
                         SizeF sizeText = PrintEngine.MeasureString(PrintRangeProjektdaten.Denmark_KP100L_6kW_MeldungZ1, PrintEngine.FontText);
                         lineheight = sizeText.Height;
                         // Reserves four line heights: two message lines, the gap after them, and
-                        // one spare line. If they do not fit, the notice is left for the next
-                        // page.
+                        // one spare line. If they do not fit, the section stays pending with
+                        // "meldung", so the notice follows on the next page without the table.
                         if (h + lineheight * 4 > p_PrintingArea.Bottom)
                         {
                             // PrintArea ist zuende
+                            m_PrintProjektdaten = true;
+                            m_ProjektdatenLastKey = "meldung";
                             return false;
                         }
 
