@@ -256,6 +256,27 @@ namespace omron.druck.Tests
             Assert.Equal("Projektdaten (Fortsetzung)", texte[texte.IndexOf("Die Anlagenleistung liegt über 6 kW.") - 1]);
         }
 
+        // Misslingen die Diagramme (der Dienst meldet einen Fehler ohne Bild), lässt der Bericht die Diagramme des Trackers
+        // weg und kommt bis zum Ende.
+        [Fact]
+        public void OhneDiagramme()
+        {
+            Thread.CurrentThread.CurrentUICulture = new CultureInfo("de-DE");
+            IUnityContainer container = ErgebnisTests.Starte(ErgebnisTests.NeuerOrdner());
+            container.RegisterType<IErgebnisOberflaecheService, ErgebnisOhneDiagramme>(new ContainerControlledLifetimeManager());
+            ErgebnisTests.Projekt(container);
+            ErgebnisTests.Auslegen(container);
+            container.RegisterType<IPrintEngine, AufzeichnendeEngine>();
+            AufzeichnendeEngine.Erzeugt.Clear();
+
+            container.Resolve<IDruckService>().Drucken(container.Resolve<IDruckKonfiguration>());
+
+            List<string> texte = AufzeichnendeEngine.Erzeugt.Single().Texte;
+            Assert.Contains(texte, t => t.StartsWith("Wechselrichterdaten"));
+            // "MPPT 1" nur im Kopf der Tracker-Tabellen, kein Diagrammtitel
+            Assert.Equal(texte.Count(t => t.StartsWith("Verschaltungsergebnis")), texte.Count(t => t == "MPPT 1"));
+        }
+
         /// <summary>Eine halbe Seite: 100 mm unterer Rand, die Standorttabelle passt, ihr Hinweis nicht mehr.</summary>
         public class HalbeSeite : AufzeichnendeEngine
         {
@@ -265,6 +286,23 @@ namespace omron.druck.Tests
             {
                 base.DefaultBorder_mm(ref r_Links, ref r_Oben, ref r_Rechts, ref r_Unten);
                 r_Unten = 100;
+            }
+        }
+
+        /// <summary>Der Ergebnisdienst des Moduls, dessen Diagramme misslingen: eine Antwort ohne Erfolg und ohne Bild.</summary>
+        public class ErgebnisOhneDiagramme : omron.ergebnis.services.ErgebnisOberflaecheService, IErgebnisOberflaecheService
+        {
+            private readonly IAntwortHelperService m_Antwort;
+
+            public ErgebnisOhneDiagramme(IUnityContainer p_C, IAntwortHelperService p_A, IVerwaltungsService p_V, IGeneratorOberflaecheService p_G, IStandortService p_S, IEventAggregator p_E)
+                : base(p_C, p_A, p_V, p_G, p_S, p_E)
+            {
+                m_Antwort = p_A;
+            }
+
+            public new IAntwortObjekt<Image> GetDiagramm(DiagrammArt p_Art, IWechselrichter p_Wr, IPVModul p_Modul, int p_Mpp, int p_Straenge, int p_Module, double p_Breite, double p_Hoehe)
+            {
+                return m_Antwort.GetAntwortObjekt<Image>(false, null);
             }
         }
     }

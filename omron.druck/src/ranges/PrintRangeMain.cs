@@ -816,6 +816,14 @@ namespace omron.druck.ranges
                                         (DiagrammArt.Udc, mppt.Wechselrichter, mppt.Modul, j, mppt.AnzahlStraenge,
                                         mppt.AnzahlModuleProStrang, 310, 250);
 
+                                    // When a diagram cannot be made this MPPT's row is left out,
+                                    // so h stays and the section still comes to an end.
+                                    if (!p_Image_array.Erfolgreich || p_Image_array.Daten == null ||
+                                        !p_Image_udc.Erfolgreich || p_Image_udc.Daten == null)
+                                    {
+                                        continue;
+                                    }
+
                                     // The current-array diagram goes on the left (offset 0) with
                                     // the MPPT title. Only its failure to fit stops the page and
                                     // records the resume point.
