@@ -46,15 +46,22 @@ namespace omron.druck.Tests
         }
     }
 
-    /// <summary>Eine kurze Seite: 180 mm unterer Rand (auf A4 bleiben 100 mm).</summary>
+    /// <summary>Eine kurze Seite: 180 mm unterer Rand (auf A4 bleiben 100 mm), oder der gegebene.</summary>
     public class KurzeSeite : AufzeichnendeEngine
     {
-        public KurzeSeite(IVerwaltungsService p_VerwaltungsService) : base(p_VerwaltungsService) { }
+        private readonly float m_Unten;
+
+        public KurzeSeite(IVerwaltungsService p_VerwaltungsService) : this(p_VerwaltungsService, 180) { }
+
+        protected KurzeSeite(IVerwaltungsService p_VerwaltungsService, float p_Unten) : base(p_VerwaltungsService)
+        {
+            m_Unten = p_Unten;
+        }
 
         public override void DefaultBorder_mm(ref float r_Links, ref float r_Oben, ref float r_Rechts, ref float r_Unten)
         {
             base.DefaultBorder_mm(ref r_Links, ref r_Oben, ref r_Rechts, ref r_Unten);
-            r_Unten = 180;
+            r_Unten = m_Unten;
         }
     }
 
@@ -64,7 +71,7 @@ namespace omron.druck.Tests
     /// </summary>
     public class ErgebnisOhneWpf : omron.ergebnis.services.ErgebnisOberflaecheService, IErgebnisOberflaecheService
     {
-        private readonly IAntwortHelperService m_Antwort;
+        protected readonly IAntwortHelperService m_Antwort;
 
         public ErgebnisOhneWpf(IUnityContainer p_C, IAntwortHelperService p_A, IVerwaltungsService p_V, IGeneratorOberflaecheService p_G, IStandortService p_S, IEventAggregator p_E)
             : base(p_C, p_A, p_V, p_G, p_S, p_E)
@@ -72,7 +79,7 @@ namespace omron.druck.Tests
             m_Antwort = p_A;
         }
 
-        public new IAntwortObjekt<Image> GetDiagramm(DiagrammArt p_Art, IWechselrichter p_Wr, IPVModul p_Modul, int p_Mpp, int p_Straenge, int p_Module, double p_Breite, double p_Hoehe)
+        public new virtual IAntwortObjekt<Image> GetDiagramm(DiagrammArt p_Art, IWechselrichter p_Wr, IPVModul p_Modul, int p_Mpp, int p_Straenge, int p_Module, double p_Breite, double p_Hoehe)
         {
             var bild = new Bitmap((int)p_Breite, (int)p_Hoehe);
             bild.SetResolution(96, 96);
@@ -278,29 +285,20 @@ namespace omron.druck.Tests
         }
 
         /// <summary>Eine halbe Seite: 100 mm unterer Rand, die Standorttabelle passt, ihr Hinweis nicht mehr.</summary>
-        public class HalbeSeite : AufzeichnendeEngine
+        public class HalbeSeite : KurzeSeite
         {
-            public HalbeSeite(IVerwaltungsService p_VerwaltungsService) : base(p_VerwaltungsService) { }
-
-            public override void DefaultBorder_mm(ref float r_Links, ref float r_Oben, ref float r_Rechts, ref float r_Unten)
-            {
-                base.DefaultBorder_mm(ref r_Links, ref r_Oben, ref r_Rechts, ref r_Unten);
-                r_Unten = 100;
-            }
+            public HalbeSeite(IVerwaltungsService p_VerwaltungsService) : base(p_VerwaltungsService, 100) { }
         }
 
         /// <summary>Der Ergebnisdienst des Moduls, dessen Diagramme misslingen: eine Antwort ohne Erfolg und ohne Bild.</summary>
-        public class ErgebnisOhneDiagramme : omron.ergebnis.services.ErgebnisOberflaecheService, IErgebnisOberflaecheService
+        public class ErgebnisOhneDiagramme : ErgebnisOhneWpf
         {
-            private readonly IAntwortHelperService m_Antwort;
-
             public ErgebnisOhneDiagramme(IUnityContainer p_C, IAntwortHelperService p_A, IVerwaltungsService p_V, IGeneratorOberflaecheService p_G, IStandortService p_S, IEventAggregator p_E)
                 : base(p_C, p_A, p_V, p_G, p_S, p_E)
             {
-                m_Antwort = p_A;
             }
 
-            public new IAntwortObjekt<Image> GetDiagramm(DiagrammArt p_Art, IWechselrichter p_Wr, IPVModul p_Modul, int p_Mpp, int p_Straenge, int p_Module, double p_Breite, double p_Hoehe)
+            public override IAntwortObjekt<Image> GetDiagramm(DiagrammArt p_Art, IWechselrichter p_Wr, IPVModul p_Modul, int p_Mpp, int p_Straenge, int p_Module, double p_Breite, double p_Hoehe)
             {
                 return m_Antwort.GetAntwortObjekt<Image>(false, null);
             }
